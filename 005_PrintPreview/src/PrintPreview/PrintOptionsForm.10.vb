@@ -1,0 +1,185 @@
+Option Compare Text
+
+Namespace PrintPreview
+    Partial Friend NotInheritable Class PrintOptionsForm
+        Inherits System.Windows.Forms.Form
+
+        'Required by the Windows Form Designer
+
+#Region "Form Events"
+        Private Sub ApplySettings()
+            With CodeExtractor.Provider.Watermark.Margins
+                ' An out-of-range margin is replaced with a default that depends on the units, not
+                ' clamped to the nearest limit.
+                If .Top < TopMarginInput.Value Or .Top > TopMarginInput.Maximum Then
+                    .Top = CDec(IIf(.Units = "", 2, 0.5))
+                End If
+                If .Left < LeftMarginInput.Value Or .Left > LeftMarginInput.Maximum Then
+                    .Left = CDec(IIf(.Units = "", 2, 0.5))
+                End If
+                If .Right < RightMarginInput.Value Or .Right > RightMarginInput.Maximum Then
+                    .Right = CDec(IIf(.Units = "", 2, 0.5))
+                End If
+                If .Bottom < BottomMarginInput.Minimum Or .Bottom > BottomMarginInput.Maximum Then
+                    .Bottom = CDec(IIf(.Units = "", 2, 0.5))
+                End If
+            End With
+        End Sub
+
+        Private Sub OnFontSelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            ' IsFolder acts as a reentrancy guard. Handlers set it while they change controls or
+            ' rebuild the preview, so change events raised by that work return here without doing
+            ' anything.
+            If Not CodeExtractor.IsFolder Then
+                CodeExtractor.Provider._fonts.UseEditorFonts = GetLineNumberCheck.Checked
+                ' The wait cursor and disabled form block further input while fonts are imported
+                ' and the preview is regenerated.
+                Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
+                Me.Enabled = False
+                ' When editor fonts are not used, the font and color settings are imported and
+                ' saved before the preview is rebuilt.
+                If Not GetLineNumberCheck.Checked Then
+                    CodeExtractor.Provider.ImportFontsAndColors()
+                    CodeExtractor.Provider.WriteSettings()
+                End If
+                Dim o As Object = CType(GetStyleList.Items(0), PaperSizeItem)
+                ' The preview is regenerated only when exactly one style is selected. With none or
+                ' several selected, it is left unchanged.
+                If GetStyleList.SelectedItems.Count = 1 Then
+                    o = CType(GetStyleList.SelectedItem, PaperSizeItem)
+                    ApplyPrintState(CType(o, PaperSizeItem).GetText(), True)
+                End If
+                Me.Enabled = True
+                Me.Cursor = System.Windows.Forms.Cursors.Default
+            End If
+        End Sub
+
+        Private Sub OnApplyFontsClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            Dim procName As String = ""
+            Try
+                If Not CodeExtractor.IsFolder Then
+                    ' Bold is applied to every selected style, and the preview is then rebuilt
+                    ' once after the loop rather than once per style.
+                    For Each item As PaperSizeItem In GetStyleList.SelectedItems
+                        Dim oFont As Object = CodeExtractor.Provider._fonts.Item(item.GetText())
+                        CType(oFont, S1PrintPreviewControl.clsFont).Bold = GetBoldCheck.Checked
+                    Next
+                    BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
+                End If
+            Catch ex As Exception
+                CodeExtractor.ShowError(ex, procName)
+            End Try
+        End Sub
+
+        Private Sub OnFontComboChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            Dim mode As TokenParser.KeyBeta
+            Dim o As Object
+            Dim procName As String = ""
+            If Not CodeExtractor.IsFolder Then
+                Try
+                    ' The flag is raised before the combo item is read, so the rebuild below
+                    ' cannot re-enter this handler.
+                    o = CType(ColorModeCombo.SelectedItem, PaperSizeItem)
+                    CodeExtractor.IsFolder = True
+                    ' The item text holds the numeric mode. Text that is not a number makes CInt
+                    ' throw, and the Catch reports it.
+                    mode = CType(CInt(CType(o, PaperSizeItem).GetText()), TokenParser.KeyBeta)
+                    ' The mode is stored on the provider before the rebuild so the preview uses
+                    ' it.
+                    CodeExtractor.Provider.Logo.Mode = mode
+                    BuildPrintPreview(False, mode)
+                    CodeExtractor.IsFolder = False
+                Catch ex As Exception
+                    CodeExtractor.ShowError(ex, procName)
+                End Try
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' The flag stops each control updated during the reload from firing its handler and
+        ''' rebuilding the preview many times.
+        ''' </summary>
+        Private Sub OnResetClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            CodeExtractor.IsFolder = True
+            LoadSettingsIntoControls()
+            CodeExtractor.IsFolder = False
+        End Sub
+
+        Private Sub OnColorReset(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            Dim procName As String = ""
+            If Not CodeExtractor.IsFolder Then
+                Try
+                    CodeExtractor.IsFolder = True
+                    ' The controls are set while the flag is raised, so their change events do not
+                    ' rebuild. Their values are then copied into the layout, and the preview is
+                    ' built once.
+                    LineColorPicker.Color = IsolatedSettingsStore.GetColor(187, 170)
+                    LineWidthInput.Value = 30
+                    CodeExtractor.Provider.Layout.LineColor = LineColorPicker.Color
+                    CodeExtractor.Provider.Layout.LineWidth = LineWidthInput.Value
+                    BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
+                    CodeExtractor.IsFolder = False
+                Catch ex As Exception
+                    CodeExtractor.ShowError(ex, procName)
+                End Try
+            End If
+        End Sub
+
+        Private Sub OnMarginChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            Dim value As Decimal
+            Dim procName As String = ""
+            If Not CodeExtractor.IsFolder Then
+                Try
+                    value = LineWidthInput.Value
+                    ' The preview is rebuilt only when the width actually differs, so setting the
+                    ' same value again costs nothing.
+                    If CodeExtractor.Provider.Layout.LineWidth <> value Then
+                        CodeExtractor.Provider.Layout.LineWidth = value
+                        CodeExtractor.IsFolder = True
+                        BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
+                        CodeExtractor.IsFolder = False
+                    End If
+                Catch ex As Exception
+                    CodeExtractor.ShowError(ex, procName)
+                End Try
+            End If
+        End Sub
+
+        Private Sub OnColorChanged2(ByVal sender As System.Object, ByVal e As VSNETcodePrint2010.ColorEventArgs)
+            Dim procName As String = ""
+            If Not CodeExtractor.IsFolder Then
+                Try
+                    CodeExtractor.Provider.Layout.LineColor = e.color
+                    CodeExtractor.IsFolder = True
+                    BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
+                    CodeExtractor.IsFolder = False
+                Catch ex As Exception
+                    CodeExtractor.ShowError(ex, procName)
+                End Try
+            End If
+        End Sub
+
+        Private Sub OnOrientationChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            Dim procName As String = ""
+            If Not CodeExtractor.IsFolder Then
+                Try
+                    CodeExtractor.Provider.Layout.ShowLines = GetShowHeaderCheck.Checked
+                    CodeExtractor.IsFolder = True
+                    ' The line color and width controls are usable only while lines are shown.
+                    LineColorPicker.Enabled = CodeExtractor.Provider.Layout.ShowLines
+                    LineWidthInput.Enabled = CodeExtractor.Provider.Layout.ShowLines
+                    LineColorLabel.Enabled = CodeExtractor.Provider.Layout.ShowLines
+                    LineWidthLabel.Enabled = CodeExtractor.Provider.Layout.ShowLines
+                    LineWidthLabel.Enabled = CodeExtractor.Provider.Layout.ShowLines
+                    BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
+                    CodeExtractor.IsFolder = False
+                Catch ex As Exception
+                    CodeExtractor.ShowError(ex, procName)
+                End Try
+            End If
+        End Sub
+
+#End Region
+
+    End Class
+End Namespace

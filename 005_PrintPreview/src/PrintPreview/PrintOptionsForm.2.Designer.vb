@@ -1,0 +1,71 @@
+Namespace PrintPreview
+Partial Friend NotInheritable Class PrintOptionsForm
+    Inherits System.Windows.Forms.Form
+
+	Friend WithEvents headingLabel As System.Windows.Forms.Label
+	Friend WithEvents actionButton As System.Windows.Forms.Button
+	Friend WithEvents imageList As System.Windows.Forms.ImageList
+	Friend WithEvents pathLabel As System.Windows.Forms.Label
+	Friend WithEvents optionsTree As System.Windows.Forms.TreeView
+	Friend WithEvents optionsGroup As System.Windows.Forms.GroupBox
+	Friend WithEvents enableCheck As System.Windows.Forms.CheckBox
+	Friend WithEvents enabledCheckBox As System.Windows.Forms.CheckBox
+	Friend WithEvents sizeCaptionLabel As System.Windows.Forms.Label
+	Friend WithEvents fontGroup As System.Windows.Forms.GroupBox
+	Friend WithEvents pathTextBox As System.Windows.Forms.TextBox
+	Friend WithEvents toolBarButton As System.Windows.Forms.ToolBarButton
+	Friend WithEvents footerTextBox As System.Windows.Forms.TextBox
+	Friend WithEvents colorLabel2 As System.Windows.Forms.Label
+	Friend WithEvents fontList As System.Windows.Forms.ListBox
+	Friend WithEvents groupPaper As System.Windows.Forms.GroupBox
+	Friend WithEvents colorPicker As VSNETcodePrint2010.ColorPicker
+	Friend WithEvents sizeCombo As System.Windows.Forms.ComboBox
+	Friend WithEvents SizeSpinner As System.Windows.Forms.NumericUpDown
+	Friend WithEvents FontPreviewLabel As System.Windows.Forms.Label
+	Friend WithEvents StyleLabel As System.Windows.Forms.Label
+	Friend WithEvents HeightLabel As System.Windows.Forms.Label
+	Friend WithEvents TitleLabel As System.Windows.Forms.Label
+	Friend WithEvents PrintTab As System.Windows.Forms.TabPage
+	Friend WithEvents MarginGroup As System.Windows.Forms.GroupBox
+	Friend WithEvents MarginLabel As System.Windows.Forms.Label
+	Friend WithEvents BorderGroup As System.Windows.Forms.GroupBox
+	Friend WithEvents ZoomCombo As System.Windows.Forms.ComboBox
+	Friend WithEvents LineSpacingCombo As System.Windows.Forms.ComboBox
+	Friend WithEvents FontNameCombo As System.Windows.Forms.ComboBox
+	Friend WithEvents PageLabel As System.Windows.Forms.Label
+	Friend WithEvents HeaderLabel As System.Windows.Forms.Label
+	Friend WithEvents ReferenceLabel As System.Windows.Forms.Label
+	Friend WithEvents HeaderCombo As System.Windows.Forms.ComboBox
+	Friend WithEvents OptionsCombo As System.Windows.Forms.ComboBox
+	Friend WithEvents ColumnCombo As System.Windows.Forms.ComboBox
+	Friend WithEvents FooterLabel As System.Windows.Forms.Label
+	Friend WithEvents DateLabel As System.Windows.Forms.Label
+	Friend WithEvents PageNumberLabel As System.Windows.Forms.Label
+	Friend WithEvents ColorTab As System.Windows.Forms.TabPage
+	Friend WithEvents PrintGroup As System.Windows.Forms.GroupBox
+	Friend WithEvents ScaleLabel As System.Windows.Forms.Label
+	Friend WithEvents LayoutLabel As System.Windows.Forms.Label
+	Friend WithEvents TextColorPicker As VSNETcodePrint2010.ColorPicker
+	Friend WithEvents BoldCheck As System.Windows.Forms.CheckBox
+	Friend WithEvents ResetButton As System.Windows.Forms.Button
+	Friend WithEvents BackgroundColorPicker As VSNETcodePrint2010.ColorPicker
+	Friend WithEvents LineNumberCheck As System.Windows.Forms.CheckBox
+	Friend WithEvents LineNumberLabel As System.Windows.Forms.Label
+	Friend WithEvents ItalicCheck As System.Windows.Forms.CheckBox
+	Friend WithEvents FontCombo As System.Windows.Forms.ComboBox
+	Friend WithEvents OrientationCombo As System.Windows.Forms.ComboBox
+	Friend WithEvents StyleList As System.Windows.Forms.ListBox
+	Friend WithEvents SizeLabel As System.Windows.Forms.Label
+	Friend WithEvents ScaleNoteLabel As System.Windows.Forms.Label
+	Friend WithEvents SpacingLabel As System.Windows.Forms.Label
+	Friend WithEvents MainTabs As System.Windows.Forms.TabControl
+	Friend WithEvents ShowHeaderCheck As System.Windows.Forms.CheckBox
+	Friend WithEvents PrintBackgroundCheck As System.Windows.Forms.CheckBox
+	Friend WithEvents ColorGroup As System.Windows.Forms.GroupBox
+	Friend WithEvents ColorNoteLabel As System.Windows.Forms.Label
+	Friend WithEvents HighlightCheck As System.Windows.Forms.CheckBox
+	Friend WithEvents ShowPreviewCheck As System.Windows.Forms.CheckBox
+	Friend WithEvents PlainRadio As System.Windows.Forms.RadioButton
+
+End Class
+End Namespace

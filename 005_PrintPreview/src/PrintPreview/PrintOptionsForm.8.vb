@@ -1,0 +1,237 @@
+Namespace PrintPreview
+Partial Friend NotInheritable Class PrintOptionsForm
+	Inherits System.Windows.Forms.Form
+
+	''' <summary>
+	''' Fills every control from CodeExtractor.Provider. isLoaded is False while this runs and True
+	''' afterwards, even when loading fails.
+	''' </summary>
+	Private Sub LoadSettingsIntoControls()
+		Cursor = Cursors.WaitCursor
+		isLoaded = False
+		Try
+			Dim j As NumericUpDown
+			j = GetCopiesUpDown()
+			With j
+				' Copies are capped at 100. Value is assigned from the saved setting further down,
+				' so the cap must be in place before that.
+				TextScanner.SetRange(j, 1D, 231, 148)
+				.Maximum = 100D
+				TextScanner.SetRange(j, 1D, 259, 375)
+			End With
+
+			j = Nothing
+			j = GetLeftMarginUpDown()
+			With j
+				' Margin controls are capped at 10.5. The margin checks below compare the saved
+				' margins against this Maximum.
+				TextScanner.SetRange(j, 0.3D, 17, 98)
+				.Maximum = 10.5D
+				TextScanner.SetRange(j, 0.01D, 919, 995)
+			End With
+
+			j = Nothing
+			j = GetRightMarginUpDown()
+			With j
+				TextScanner.SetRange(j, 0.3D, 54, 69)
+				.Maximum = 10.5D
+				TextScanner.SetRange(j, 0.01D, 139, 255)
+			End With
+
+			j = Nothing
+			j = GetTopMarginUpDown()
+			With j
+				TextScanner.SetRange(j, 0.3D, 461, 446)
+				.Maximum = 10.5D
+				TextScanner.SetRange(j, 0.01D, 864, 788)
+			End With
+
+			j = Nothing
+			j = GetBottomMarginUpDown()
+			With j
+				TextScanner.SetRange(j, 0.3D, 510, 397)
+				.Maximum = 10.5D
+				TextScanner.SetRange(j, 0.01D, 317, 329)
+			End With
+
+			j = Nothing
+
+			' Any scope not listed falls back to the Solution radio.
+			If CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.Document Then
+				GetDocumentRadio().Checked = True
+			ElseIf CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.Project Then
+				GetProjectRadio().Checked = True
+			ElseIf CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.Solution Then
+				GetSolutionRadio().Checked = True
+			ElseIf CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.OpenDocuments Then
+				GetOpenDocumentsRadio().Checked = True
+			ElseIf CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.Selection Then
+				GetSelectionRadio().Checked = True
+			Else
+				GetSolutionRadio().Checked = True
+			End If
+
+			' Any mode not listed falls back to Preview.
+			If CodeExtractor.Provider.Borders.Mode = CodeExtractor.PreviewMode.Preview Then
+				GetPreviewRadio().Checked = True
+			ElseIf CodeExtractor.Provider.Borders.Mode = CodeExtractor.PreviewMode.Print Then
+				GetPrintRadio().Checked = True
+			ElseIf CodeExtractor.Provider.Borders.Mode = CodeExtractor.PreviewMode.Export Then
+				GetExportRadio().Checked = True
+			Else
+				GetPreviewRadio().Checked = True
+			End If
+
+			' The paper list is filled before any selection by format, kind or name is made.
+			PopulatePaperSizes()
+			SelectComboItem(PageBuilder.NormalizeText(CodeExtractor.Provider.Date.Format, 290, 294))
+			SelectPaperKind(CodeExtractor.Provider.Watermark.PaperKind)
+			SelectPaperByName(CodeExtractor.Provider.Watermark.Page.PaperName)
+
+			' Assigning a NumericUpDown a Value above Maximum throws ArgumentOutOfRangeException.
+			' A saved margin above Maximum, or below the control's current Value, is replaced in
+			' the settings by that current Value, so setting and control agree. For example, a
+			' saved 12 with Maximum 10.5 is overwritten. Or evaluates both comparisons.
+			If Decimal.Compare(CodeExtractor.Provider.Watermark.Page.LeftMargin, GetLeftMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Page.LeftMargin, GetLeftMarginUpDown().Maximum) > 0 Then
+				CodeExtractor.Provider.Watermark.Page.LeftMargin = GetLeftMarginUpDown().Value
+				GetLeftMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.LeftMargin
+			Else
+				GetLeftMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.LeftMargin
+			End If
+
+			If Decimal.Compare(CodeExtractor.Provider.Watermark.Page.RightMargin, GetRightMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Page.RightMargin, GetRightMarginUpDown().Maximum) > 0 Then
+				CodeExtractor.Provider.Watermark.Page.RightMargin = GetRightMarginUpDown().Value
+				GetRightMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.RightMargin
+			Else
+				GetRightMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.RightMargin
+			End If
+
+			If Decimal.Compare(CodeExtractor.Provider.Watermark.Page.TopMargin, GetTopMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Page.TopMargin, GetTopMarginUpDown().Maximum) > 0 Then
+				CodeExtractor.Provider.Watermark.Page.TopMargin = GetTopMarginUpDown().Value
+				GetTopMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.TopMargin
+			Else
+				GetTopMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.TopMargin
+			End If
+
+			If Decimal.Compare(CodeExtractor.Provider.Watermark.Page.BottomMargin, GetBottomMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Page.BottomMargin, GetBottomMarginUpDown().Maximum) > 0 Then
+				CodeExtractor.Provider.Watermark.Page.BottomMargin = GetBottomMarginUpDown().Value
+				GetBottomMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.BottomMargin
+			Else
+				GetBottomMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.BottomMargin
+			End If
+
+			SelectComboItem(PageBuilder.NormalizeText(CodeExtractor.Provider.Date.Format, 262, 258))
+			SelectPaperKind(CodeExtractor.Provider.Watermark.PaperKind)
+
+			' Any orientation other than Landscape shows Portrait.
+			Select Case CodeExtractor.Provider.Watermark.PageOrientation
+				Case CodeExtractor.ResourceMarker.Portrait
+					GetPortraitRadio().Checked = True
+				Case CodeExtractor.ResourceMarker.Landscape
+					GetLandscapeRadio().Checked = True
+				Case Else
+					GetPortraitRadio().Checked = True
+			End Select
+
+			' Only 50, 100, 150 and 200 check a radio. Any other zoom leaves all four unchecked.
+			GetZoom100Radio().Checked = (CodeExtractor.Provider.Watermark.Zoom = 100)
+			GetZoom150Radio().Checked = (CodeExtractor.Provider.Watermark.Zoom = 150)
+			GetZoom200Radio().Checked = (CodeExtractor.Provider.Watermark.Zoom = 200)
+			GetZoom50Radio().Checked = (CodeExtractor.Provider.Watermark.Zoom = 50)
+
+			GetCopiesCheck().Checked = CodeExtractor.Provider.Borders.UseCopies
+			' A saved count outside the control's range throws here and ends the load through the
+			' Catch.
+			GetCopiesUpDown().Value = CodeExtractor.Provider.Borders.Copies
+			GetCopiesUpDown().Enabled = GetCopiesCheck().Checked
+			GetCopiesLabel().Enabled = GetCopiesCheck().Checked
+			GetCopiesLabel().Enabled = GetCopiesCheck().Checked
+
+			GetFileNameCheck().Checked = CodeExtractor.Provider.Margins.ShowFileName
+			GetPageNumberCheck().Checked = CodeExtractor.Provider.Paper.ShowPageNumber
+			GetPageNumberTextBox().Text = CodeExtractor.Provider.Paper.PageNumberFormat
+			GetFileNameTextBox().Text = CodeExtractor.Provider.Margins.FileNameFormat
+
+			' Footer controls are enabled from the saved flag, not from the check box.
+			GetFooterCheck().Checked = CodeExtractor.Provider.Footer.Enabled
+			GetFooterColorPicker().Enabled = CodeExtractor.Provider.Footer.Enabled
+			GetFooterFontLabel().Enabled = CodeExtractor.Provider.Footer.Enabled
+			GetFooterSizeTextBox().Enabled = CodeExtractor.Provider.Footer.Enabled
+			GetFooterFontButton().Enabled = CodeExtractor.Provider.Footer.Enabled
+
+			GetIncludeOutlineCheck().Checked = CodeExtractor.Provider.Orientation.IncludeOutline
+			GetIncludeCommentsCheck().Checked = CodeExtractor.Provider.Orientation.IncludeComments
+			GetIncludeRegionsCheck().Checked = CodeExtractor.Provider.Orientation.IncludeRegions
+			GetPrintBackgroundCheck().Checked = CodeExtractor.Provider.Orientation.PrintBackground
+			GetPrinterTextBox().Text = CodeExtractor.Provider._printerName
+
+			' Items(0) throws on an empty list, and the rest of the load is skipped.
+			Dim selectedItem As Object = CType(GetStyleList().Items(0), PaperSizeItem)
+			ApplyPrintState(CType(selectedItem, PaperSizeItem).GetText(), True)
+
+			' The italic box shows the inverse of ColorMode. The two colour pickers are usable
+			' only when ColorMode is True.
+			GetItalicCheck().Checked = Not CodeExtractor.Provider._fonts.ColorMode
+			GetLineNumberCheck().Checked = CodeExtractor.Provider._fonts.UseEditorFonts
+			GetBackgroundColorPicker().Enabled = CodeExtractor.Provider._fonts.ColorMode
+			GetTextColorPicker().Enabled = CodeExtractor.Provider._fonts.ColorMode
+
+			With GetBorderColorPicker()
+				.Color = CodeExtractor.Provider.Layout.BorderColor
+			End With
+
+			With GetBorderWidthUpDown()
+				.Value = CodeExtractor.Provider.Layout.BorderWidth
+				.Refresh()
+			End With
+
+			' Border colour and width controls are usable only while ShowBorder is True.
+			GetShowHeaderCheck().Checked = CodeExtractor.Provider.Layout.ShowBorder
+			GetBorderColorPicker().Enabled = CodeExtractor.Provider.Layout.ShowBorder
+			GetBorderWidthUpDown().Enabled = CodeExtractor.Provider.Layout.ShowBorder
+			GetBorderWidthLabel().Enabled = CodeExtractor.Provider.Layout.ShowBorder
+			GetBorderColorLabel().Enabled = CodeExtractor.Provider.Layout.ShowBorder
+			GetBorderColorLabel().Enabled = CodeExtractor.Provider.Layout.ShowBorder
+
+			Dim titleBlock As CodeExtractor.TitleBlock = CodeExtractor.Provider.Colors.Title
+			GetColumnCombo().Text = titleBlock.ColumnText
+			GetHeaderCombo().Text = titleBlock.HeaderText
+			GetOptionsCombo().Text = titleBlock.OptionsText
+
+			Dim bodyBlock = CodeExtractor.Provider.Colors.Body
+			GetLineSpacingCombo().Text = bodyBlock.LineSpacing
+			GetZoomCombo().Text = bodyBlock.Zoom
+			GetFontNameCombo().Text = bodyBlock.FontName
+
+			GetCopiesUpDown().Value = CodeExtractor.Provider.Borders.Copies
+			GetHeaderTextBox().Text = CodeExtractor.Provider.Header.Text
+			' At most one alignment button is pushed. An alignment other than Left, Center or
+			' Right leaves none pushed.
+			GetAlignmentToolBar().Buttons(0).Pushed = (CodeExtractor.Provider.Header.Alignment = CodeExtractor.ValueKind.Left)
+			GetAlignmentToolBar().Buttons(1).Pushed = (CodeExtractor.Provider.Header.Alignment = CodeExtractor.ValueKind.Center)
+			GetAlignmentToolBar().Buttons(2).Pushed = (CodeExtractor.Provider.Header.Alignment = CodeExtractor.ValueKind.Right)
+
+			selectedItem = CType(GetPageOptionList().Items(0), PaperSizeItem)
+			' The first item's text must parse as an integer. Otherwise CInt throws and the load
+			' ends in the Catch.
+			ApplyPageOption(CType(CInt(CType(selectedItem, PaperSizeItem).GetText()), CodeExtractor.ColorItemKind))
+
+			GetFooterColorPicker().Color = CodeExtractor.Provider.Footer.Font.Color
+			GetFooterSizeTextBox().Text = CStr(CodeExtractor.Provider.Footer.Font.Style)
+
+			Dim currentStyle = CodeExtractor.Provider.CurrentIndentStyle()
+			' The reset button is only disabled here, never enabled.
+			If CodeExtractor.Provider._fonts.UseEditorFonts Then
+				GetResetButton().Enabled = False
+			End If
+		Catch ex As Exception
+			Cursor = Cursors.Default
+			CodeExtractor.ShowError(ex, "OptionsDlg_Load")
+		End Try
+		isLoaded = True
+		' Runs after every load, whether it succeeded or failed.
+		CodeExtractor.ResetState()
+		Cursor = Cursors.Default
+	End Sub
+End Class
+End Namespace
