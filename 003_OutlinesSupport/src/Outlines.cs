@@ -273,7 +273,7 @@ namespace OutlinesSupport {
             // the last line.
             textSpan[0] = GetDocumentSpan(textLines);
 
-            int result = session.EnumHiddenRegions(0, (uint)HiddenRegionCookie, textSpan, out textEnum);
+            int result = session.EnumHiddenRegions(0, (IntPtr)HiddenRegionCookie, textSpan, out textEnum);
 
             uint fetched;
             IVsHiddenRegion[] regions = new IVsHiddenRegion[1];
@@ -303,12 +303,12 @@ namespace OutlinesSupport {
                             uint state;
                             regions[0].GetState(out state);
                             // Any state other than hrsExpanded is reported as not expanded.
-                            outline.IsExpanded = state == (uint)_HIDDEN_REGION_STATE.hrsExpanded;
+                            outline.IsExpanded = state == (uint)HIDDEN_REGION_STATE.hrsExpanded;
                             uint behavior;
                             regions[0].GetBehavior(out behavior);
                             // Only the client-controlled behavior counts as editor controlled; any
                             // other behavior value gives false.
-                            outline.IsEditorControlled = behavior == (uint)_HIDDEN_REGION_BEHAVIOR.hrbClientControlled;
+                            outline.IsEditorControlled = behavior == (uint)HIDDEN_REGION_BEHAVIOR.hrbClientControlled;
                             TextSpan[] ts1 = new TextSpan[1];
                             ts1[0].iStartLine = 0;
                             ts1[0].iStartIndex = 0;
