@@ -361,6 +361,7 @@ Public Class CommandBarControlModel
         End Get
         Set(value As String)
             _text = value
+            Parent.Bars.Touch()
         End Set
     End Property
 

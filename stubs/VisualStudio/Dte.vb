@@ -9,6 +9,7 @@ Public Class Dte
     Inherits Played
 
     Private Const E_NOINTERFACE As Integer = &H80004002
+    Private Shared ReadOnly IID_IUnknown As New Guid("00000000-0000-0000-C000-000000000046")
 
     Public ReadOnly Property Solution As SolutionModel
     Public ReadOnly Property Windows As WindowsModel
@@ -136,8 +137,7 @@ Public Class Dte
         Dim service As Played = Nothing
         If guidService = GetType(SVsRunningDocumentTable).GUID Then service = RunningDocumentTable
         If guidService = GetType(SVsTextManager).GUID Then service = TextManager
-        Dim wanted = riid
-        If service Is Nothing OrElse Not (wanted = New Guid("00000000-0000-0000-C000-000000000046") OrElse service.Plays(wanted)) Then
+        If service Is Nothing OrElse Not (riid = IID_IUnknown OrElse service.Plays(riid)) Then
             ppvObject = IntPtr.Zero
             Return E_NOINTERFACE
         End If

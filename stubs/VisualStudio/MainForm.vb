@@ -39,6 +39,10 @@ Public Class MainForm
         AddHandler _explorer.NodeMouseDoubleClick, AddressOf ExplorerOpened
         AddHandler _documents.SelectedIndexChanged, AddressOf DocumentTabChosen
         AddHandler _dte.DocumentsChanged, AddressOf ShowDocuments
+        Dim fileMenu = DirectCast(_dte.CommandBars.ActiveMenuBar.Controls.Item("File"), CommandBarControlModel)
+        Dim exitButton = fileMenu.Controls.Add(MsoControlType.msoControlButton, Nothing, Nothing, Nothing, Nothing)
+        exitButton.Caption = "Exit"
+        AddHandler exitButton.Click, Sub() Close()
         AddHandler _dte.CommandBars.Changed, AddressOf ShowBars
         ShowBars()
         ShowDocuments()
@@ -138,8 +142,6 @@ Public Class MainForm
     ''' </summary>
     Private Sub ShowBars()
         ShowControls(_menu.Items, _dte.CommandBars.ActiveMenuBar)
-        Dim fileMenu = _menu.Items.OfType(Of ToolStripMenuItem).FirstOrDefault(Function(m) m.Text = "File")
-        fileMenu?.DropDownItems.Add("Exit", Nothing, Sub() Close())
         _toolbars.Controls.Clear()
         For Each bar In _dte.CommandBars.List.Cast(Of CommandBarModel).Where(Function(b) b.Type = MsoBarType.msoBarTypeNormal AndAlso b.Visible AndAlso b.Controls.Count > 0)
             Dim strip As New ToolStrip With {.Dock = DockStyle.None, .GripStyle = ToolStripGripStyle.Hidden}

@@ -95,7 +95,7 @@ Public Class SolutionModel
                 projectFiles = ReadSolution(FullName)
             Else
                 FullName = IO.Path.Combine(path, IO.Path.GetFileName(path.TrimEnd(IO.Path.DirectorySeparatorChar)) & ".sln")
-                projectFiles = Directory.GetFiles(path, "*.*proj", SearchOption.AllDirectories).Where(Function(f) IsProjectFile(f) AndAlso Not IsBuildOutput(f))
+                projectFiles = Directory.GetFiles(path, "*.*proj", SearchOption.AllDirectories).Where(Function(f) IsProjectFile(f) AndAlso Not IsBuildOutput(f.Substring(path.Length)))
                 If Not projectFiles.Any() Then projectFiles = {path}
             End If
         ElseIf IsProjectFile(path) Then
@@ -201,7 +201,8 @@ Public Class ProjectModel
             files = ProjectFiles()
         End If
         Dim values = ReadProperties(Function(condition) condition = "")
-        RootNamespace = If(values.ContainsKey("RootNamespace"), values("RootNamespace"), Name)
+        ' MSBuild names the root namespace after the project; a folder has none.
+        RootNamespace = If(values.ContainsKey("RootNamespace"), values("RootNamespace"), If(Directory.Exists(path), "", Name))
         values("RootNamespace") = RootNamespace
         If Not values.ContainsKey("AssemblyName") Then values("AssemblyName") = Name
         values("FullPath") = Folder & IO.Path.DirectorySeparatorChar
