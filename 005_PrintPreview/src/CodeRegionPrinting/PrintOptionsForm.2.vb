@@ -1,7 +1,7 @@
 Option Compare Text
 Imports EnvDTE
 
-Namespace CodeRegionPrinting
+Namespace PrintPreview
     Partial Friend NotInheritable Class PrintOptionsForm
         Inherits Form
 

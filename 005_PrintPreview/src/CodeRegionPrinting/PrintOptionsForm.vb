@@ -1,23 +1,6 @@
-Namespace CodeRegionPrinting
+Namespace PrintPreview
     Partial Friend NotInheritable Class PrintOptionsForm
         Inherits System.Windows.Forms.Form
-
-        Private components As System.ComponentModel.IContainer
-        Private titleLabel As System.Windows.Forms.Label
-        Private previewControl As Global.S1PrintPreviewControl.S1PrintPreviewControl
-        Private toolTip As System.Windows.Forms.ToolTip
-        Private actionButton As System.Windows.Forms.Button
-        Private pathTextBox As System.Windows.Forms.TextBox
-        Private toolBarButton As System.Windows.Forms.ToolBarButton
-        Private footerTextBox As System.Windows.Forms.TextBox
-        Private generalTab As System.Windows.Forms.TabPage
-        Private fontList As System.Windows.Forms.ListBox
-        Private colorPicker As Global.VSNETcodePrint2010.ColorPicker
-        Private colorLabel3 As System.Windows.Forms.Label
-        Private sizeCombo As System.Windows.Forms.ComboBox
-        Private layoutTab As System.Windows.Forms.TabPage
-        Private colorLabel As System.Windows.Forms.Label
-        Private portraitRadio As System.Windows.Forms.RadioButton
 
 #Region "Resize TabControl"
         ''' <summary>

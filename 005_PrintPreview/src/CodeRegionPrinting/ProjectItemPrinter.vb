@@ -3,7 +3,7 @@ Option Compare Text
 Imports EnvDTE
 Imports S1PrintPreviewControl
 
-Namespace CodeRegionPrinting
+Namespace PrintPreview
     Partial Friend NotInheritable Class ProjectItemPrinter
 
         ''' <summary>

@@ -4,7 +4,7 @@ Namespace PrintPreview
 Friend NotInheritable Class CheckableTreeView
 	Inherits System.Windows.Forms.TreeView
 	
-	Private Structure TvItem
+	Friend Structure TvItem
 		Friend Mask As Integer
 		Friend HItem As IntPtr
 		Friend State As Integer
@@ -17,12 +17,12 @@ Friend NotInheritable Class CheckableTreeView
 		Friend LParam As Integer
 	End Structure
 	
-	Private Structure NativePoint
+	Friend Structure NativePoint
 		Friend X As Integer
 		Friend Y As Integer
 	End Structure
 	
-	Private Structure HitTestInfo
+	Friend Structure HitTestInfo
 		Friend Location As NativePoint
 		Friend Flags As Integer
 		Friend ItemHandle As IntPtr

@@ -13,7 +13,6 @@ Namespace PrintPreview
         Private fontIndex As Integer
         Private blankLineStyle As Integer
         Private lineOffset As Integer
-        Private caretColumn As Integer
         Private _headerHeight As Integer
         Private _footerHeight As Integer
         Private _colorIndex As Integer

@@ -36,7 +36,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
 #Region "COMBO BOX CODE ITEMS"
 
-    Private NotInheritable Class PaperSizeItem
+    Friend NotInheritable Class PaperSizeItem
         Private label As String
         ''' <summary>
         ''' Created before the constructor body runs, so assigning Title there cannot hit a null

@@ -529,7 +529,7 @@ Namespace PrintPreview
             End Property
         End Structure
 
-        Private NotInheritable Class StyleTable
+        Friend NotInheritable Class StyleTable
             Inherits DictionaryBase
 
             ''' <summary>

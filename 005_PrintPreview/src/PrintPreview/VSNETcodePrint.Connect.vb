@@ -357,7 +357,7 @@ Partial Friend NotInheritable Class FontColorImporter
                 _lineCount = 2
                 Me._defaultSettings.Style = 1
             Else
-                Me.caretColumn = ReadIntProperty(TokenParser.DecodeCachedString(3, 667825213, Nothing), StringDecryptor.LookupString(7, GetType(CodeRegionPrinting.RegionData.Entry), 272579362), ProjectItemPrinter.PadText(2, ControlChars.Tab, 13))
+                Me._caretColumn = ReadIntProperty(TokenParser.DecodeCachedString(3, 667825213, Nothing), StringDecryptor.LookupString(7, GetType(CodeRegionPrinting.RegionData.Entry), 272579362), ProjectItemPrinter.PadText(2, ControlChars.Tab, 13))
                 Me._defaultSettings.Width = ReadIntProperty(TokenParser.DecodeCachedString(7, 667825209, Nothing), CodeTreeForm.ReadCachedText(4, 1926743974, "r"c), ProjectItemPrinter.PadText(2, ChrW(&H321), 805))
                 Me.fontIndex = ReadIntProperty(TokenParser.DecodeCachedString(6, 667825208, Nothing), StringDecryptor.LookupString(0, GetType(Tokenizer), 272578622), ProjectItemPrinter.PadText(2, ChrW(&H3D2), 982))
                 Me._defaultSettings.Height = ReadIntProperty(TokenParser.DecodeCachedString(8, 667825206, Nothing), StringDecryptor.LookupString(1, GetType(TextUtilities.Segment), 272579364), ProjectItemPrinter.PadText(2, ChrW(&H2A4), 672))

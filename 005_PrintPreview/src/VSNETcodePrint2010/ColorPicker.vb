@@ -6,6 +6,8 @@ Imports System.Runtime.InteropServices
 Imports System.Drawing.Design
 
 Namespace VSNETcodePrint2010
+    Public Delegate Sub colorEventHandler(ByVal sender As Object, ByVal e As ColorEventArgs)
+
     '/// <summary>
     '/// Allows the user to pick a color by clicking a drop-down button.
     '/// </summary>
@@ -159,7 +161,7 @@ Namespace VSNETcodePrint2010
         Public Event ColorChanged As colorEventHandler
         Private pickerSvc As WindowsFormsEditorService
 
-        Private NotInheritable Class DropDownForm
+        Friend NotInheritable Class DropDownForm
             Inherits Form
 
             Private wasDeactivated As Boolean

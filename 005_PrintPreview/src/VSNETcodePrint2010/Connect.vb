@@ -262,11 +262,11 @@ Partial Public Class Connect
         statusMessage = message
     End Sub
 
-    Private Sub licenseEvents_Finish(ByRef status As CodeExtractor.ConnectStatus) Handles licenseEvents.Finish
+    Private Sub licenseEvents_Finish(ByRef status As CodeExtractor.ConnectStatus) Handles licenseEvents.Finished
         licenseStatus = status
     End Sub
 
-    Private Sub licenseEvents_Start(ByRef value As Short) Handles licenseEvents.Start
+    Private Sub licenseEvents_Start(ByRef value As Short) Handles licenseEvents.Started
     End Sub
 
     ''' <summary>
@@ -451,6 +451,10 @@ Partial Public Class Connect
             controlTransparent.RebuildTree()
         End If
         CodeExtractor.ShowDialog = True
+    End Sub
+
+    Public Sub OnConnection(ByVal application As Object, ByVal connectMode As ext_ConnectMode, ByVal addInInst As Object, ByRef custom As System.Array) Implements IDTExtensibility2.OnConnection
+
     End Sub
 
     Public Sub OnAddInsUpdate(ByRef custom As System.Array) Implements IDTExtensibility2.OnAddInsUpdate
