@@ -231,5 +231,8 @@ Friend NotInheritable Class MainForm
         End Try
     End Sub
 
+    Friend Structure StopwatchHolder
+        Friend Watch As Stopwatch
+    End Structure
 End Class
 End Namespace

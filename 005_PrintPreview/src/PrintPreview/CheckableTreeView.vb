@@ -281,4 +281,21 @@ Friend NotInheritable Class CheckableTreeView
         Return node
     End Function
 End Class
+
+''' <summary>
+''' The check state of a tree node: the index of its state image, saved as that number.
+''' Checked is the name the tree builders and ExportForm give the selected state.
+''' </summary>
+Friend Enum TreeLoadMode
+    [Error] = 0
+    Unselected = 1
+    Selected = 2
+    PartiallySelected = 3
+    Checked = Selected
+    Standard = Checked
+End Enum
+
+Friend Enum TreeNodeKind
+    Project = TreeLoadMode.Checked
+End Enum
 End Namespace

@@ -9,6 +9,11 @@ Namespace PrintPreview
 Partial Friend Class SourceCodeRenderer
     Inherits OutlineRenderer
 
+    ' Stands for a hidden string: the text is made from the numbers that name it.
+    Friend Shared Function LookupString(ByVal id As Integer, ByVal seed As Long, ByVal key As Integer) As String
+        Return "s" & (id Xor key)
+    End Function
+
 #Region "Procedures"
 
 #Region "Renderer"

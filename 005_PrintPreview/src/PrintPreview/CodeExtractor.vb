@@ -273,6 +273,537 @@ Namespace PrintPreview
         End Structure
 
         ''' <summary>
+        ''' One licence status under the names EventHub (Primary, Secondary), Connect (Registered,
+        ''' Activated, Rejected) and ProjectItemPrinter (Valid, Matched, Mismatched, Unregistered)
+        ''' give it.
+        ''' </summary>
+        Friend Enum ConnectStatus
+            None = 0
+            Valid = None
+            Primary = 1
+            Registered = Primary
+            Matched = Primary
+            Secondary = 2
+            Activated = Secondary
+            Mismatched = Secondary
+            Rejected = 3
+            Unregistered = Rejected
+        End Enum
+
+        Friend Enum ActionKind
+            StandardAll
+            StandardHighlight
+            StandardMarginalSelectionBar
+            StandardPrintFrame
+            StandardFrameBehindLineNumbers
+            StandardNumberFrame
+            StandardFrameBehindTitle
+            SharePointTitle
+            SharePointFooter
+            SharePointHighlight
+            SharePointMarginalSelectionBar
+            Options
+            SelectElements
+            Localize
+            About
+            PrintPreview
+            SplashScreen
+        End Enum
+
+        Friend Enum CommandKind
+            Namespaces
+            Classes
+            Modules
+            Interfaces
+            Structures
+            Enums
+            Delegates
+            Events
+            Properties
+            Functions
+            Variables
+            Attributes
+            AllElements
+            Solution
+            ActiveProject
+            SelectedProjects
+            ProjectPage
+            ProjectItem
+            SelectedItems
+            DocumentItem
+            PreviewDocument
+            FileCodeModel
+            CodeElement
+            Selection
+            SelectedLines
+            TreeElements
+            Detail
+        End Enum
+
+        ''' <summary>
+        ''' What a print command produces. Connect names the same three values after the scope
+        ''' segment of its command names.
+        ''' </summary>
+        Friend Enum ContextKind
+            Print = 0
+            Preview = 1
+            Export = 2
+            Solution = Print
+            Project = Preview
+            Document = Export
+        End Enum
+
+        Friend Enum ItemState
+            Idle
+            Started
+            Collecting
+            Rendering
+            Reporting
+            Printing
+            Active
+            Item
+            Document
+            Project
+            Header
+            Body
+            Export
+        End Enum
+
+        Friend Enum ExtractorState
+            Started
+            Running
+        End Enum
+
+        ''' <summary>
+        ''' The bars and lines of the progress window.
+        ''' </summary>
+        Friend Enum LogLevel
+            None = 0
+            Info = 1
+            Normal
+            Solution
+            Overall = Solution
+            Project
+            File
+            Item = File
+            Line
+            Column = Line
+            Element
+            Detail
+            Secondary
+            Progress
+        End Enum
+
+        Friend Enum ProjectKind
+            None
+            Solution
+            Project
+            Document
+            OpenDocuments
+            Selection
+            Web
+            Preview
+            Index
+            Indexed
+            NoIndex
+            RawTextNoColor
+            SmartColor
+            UsePreview
+            UseCmdLine
+            UseCrystalReport
+        End Enum
+
+        ''' <summary>
+        ''' How pages are numbered: on through the run, again from 1 for each item, or for each
+        ''' element. The border radios store the same three values.
+        ''' </summary>
+        Friend Enum PreviewMode
+            Preview = 0
+            Print = 1
+            Export = 2
+            Normal = Preview
+            Framed = Print
+            Lined = Export
+            PerElement = Export
+            ResetPages = Export
+        End Enum
+
+        Friend Enum PageLayout2
+            None
+            Print
+            Preview
+            Export
+        End Enum
+
+        ''' <summary>
+        ''' Index into the font entries and element styles: 1 function, 2 class, 3 namespace; 0 is
+        ''' no colour.
+        ''' </summary>
+        Friend Enum ColorItemKind
+            None = 0
+            Plain = None
+            Member = 1
+            Procedure = Member
+            Text = Member
+            TextEditor = Member
+            Code = Member
+            Type = 2
+            ClassBlock = Type
+            Keyword = Type
+            Printing = Type
+            Outline = Type
+            [Namespace] = 3
+            NamespaceBlock = [Namespace]
+            Comment = [Namespace]
+            PrintHeader = [Namespace]
+            Header = [Namespace]
+        End Enum
+
+        ''' <summary>
+        ''' Kinds of the items the tokenizers emit; the renderers test them by number.
+        ''' </summary>
+        Friend Enum CodeItemKind
+            ErrorNode = 0
+            Whitespace = 3
+            Text = Whitespace
+            Literal = Whitespace
+            Heading = 4
+            Comment = 5
+            Keyword = 13
+            CharLiteral = 21
+            Marker = CharLiteral
+            Identifier = 22
+            TypeName = 23
+            StringLiteral = 24
+            CompoundOperator = StringLiteral
+            NumberLiteral = 25
+            Number = NumberLiteral
+            Preprocessor = 26
+            Delimiter = 27
+            Bracket = Delimiter
+            OperatorSign = 28
+            [Operator] = OperatorSign
+            Symbol = OperatorSign
+            Directive = 29
+            Separator = 30
+            NewLine = 900
+            LineBreak = NewLine
+            LineContinuation = 901
+            EndOfText = 902
+            EndOfFile = EndOfText
+            EndOfList = EndOfText
+        End Enum
+
+        Friend Enum OutlineKind
+            Outlining
+        End Enum
+
+        ''' <summary>
+        ''' Alignment 1 left, 2 center, 3 right. The header toolbar stores its three buttons as the
+        ''' same values.
+        ''' </summary>
+        Friend Enum ValueKind
+            None = 0
+            Left = 1
+            Center = 2
+            Right = 3
+            TextSettings = Left
+            Formatting = Center
+            LinesAndPages = Right
+        End Enum
+
+        ''' <summary>
+        ''' FontStyle of an element style: 1 colours it, 2 and 3 break the page or the section
+        ''' before it. StyleFlag of an item style: standard, custom or plain.
+        ''' </summary>
+        Friend Enum FontStyleFlag
+            Normal = 0
+            Colored = 1
+            PageBreak = 2
+            SectionBreak = 3
+            Standard = 0
+            Custom = 1
+            Plain = 2
+        End Enum
+
+        Friend Enum ResourceMarker
+            Portrait = 0
+            Landscape = 1
+            List = 0
+            Tree = 1
+        End Enum
+
+        Friend Enum PrintMode
+            [Default]
+            ClassView
+            VisualBasic
+            Web
+            Cpp
+            Script
+        End Enum
+
+        Friend Enum OptionPage
+            Page1 = 1
+            Page2 = 2
+            Page3 = 3
+            Page5 = 5
+            Page6 = 6
+            Page7 = 7
+            Page9 = 9
+            Page10 = 10
+            Page11 = 11
+            Page12 = 12
+            Page13 = 13
+            Page15 = 15
+            Page16 = 16
+            Page17 = 17
+            Page18 = 18
+        End Enum
+
+        ''' <summary>
+        ''' The tab an options tree node shows, by the page in its tag: the top nodes in tree
+        ''' order.
+        ''' </summary>
+        Friend Enum OptionsPage
+            PageSetup = OptionPage.Page11
+            Header = OptionPage.Page17
+            Footer = OptionPage.Page13
+            Colors = OptionPage.Page1
+            Fonts = OptionPage.Page5
+            Print = OptionPage.Page16
+            Outline = OptionPage.Page9
+            Margins = OptionPage.Page2
+            Numbering = OptionPage.Page3
+            Filter = OptionPage.Page6
+            Index = OptionPage.Page18
+            Advanced = OptionPage.Page10
+        End Enum
+
+        Friend Structure LayoutInfo
+            Friend Enabled As Boolean
+            Friend Color As System.Drawing.Color
+            Friend Size As Decimal
+            Friend Spacing As Integer
+            Friend BackColor As System.Drawing.Color
+            Friend ShowBorder As Boolean
+            Friend BorderColor As System.Drawing.Color
+            Friend BorderWidth As Decimal
+            Friend ShowLines As Boolean
+            Friend LineColor As System.Drawing.Color
+            Friend LineWidth As Decimal
+            Friend UseAlternativeColor As Boolean
+            Friend AlternativeColor As System.Drawing.Color
+            Friend AlphaBlend As Integer
+        End Structure
+
+        Friend Structure FooterInfo
+            Friend Enabled As Boolean
+            Friend Visible As Boolean
+            Friend ShowConnectingLines As Boolean
+            Friend Font As FontInfo
+            Friend Line As LineInfo
+            Friend LineStyle As LineInfo
+
+            Friend Structure FontInfo
+                Friend Color As System.Drawing.Color
+                Friend Size As Single
+                Friend Style As Single
+            End Structure
+
+            Friend Structure LineInfo
+                Friend Color As System.Drawing.Color
+                Friend Style As Integer
+                Friend Width As Short
+                Friend Thickness As Integer
+            End Structure
+        End Structure
+
+        Friend Structure MarginInfo
+            Friend Enabled As Boolean
+            Friend Text As String
+            Friend HeaderFooterText As String
+            Friend ShowFileName As Boolean
+            Friend FileNameFormat As String
+            Friend ShowGrid As Boolean
+            Friend ShowHeader As Boolean
+        End Structure
+
+        Friend Structure PrinterInfo
+            Friend Culture As String
+            Friend CultureName As String
+        End Structure
+
+        Friend Structure OrientationInfo
+            Friend Kind As ProjectKind
+            Friend Scope As ProjectKind
+            Friend PrintFromClipboard As ProjectKind
+            Friend Enabled As Boolean
+            Friend Reversed As Boolean
+            Friend Mirrored As Boolean
+            Friend Visible As Boolean
+            Friend IsLandscape As Boolean
+            Friend IsAuto As Boolean
+            Friend IsMirrored As Boolean
+            Friend IsReversed As Boolean
+            Friend Project As Boolean
+            Friend Command As String
+            Friend IncludeOutline As Boolean
+            Friend IncludeComments As Boolean
+            Friend IncludeRegions As Boolean
+            Friend PrintBackground As Boolean
+        End Structure
+
+        Friend Structure ColorInfo
+            Friend Title As TitleBlock
+            Friend Body As FontEntry
+            Friend Header As HeaderBlock
+            Friend Footer As TitleBlock
+            Friend Foreground As FontEntry
+            Friend Background As FontEntry
+        End Structure
+
+        Friend Structure BorderInfo
+            Friend Enabled As Boolean
+            Friend Visible As Boolean
+            Friend Width As Decimal
+            Friend Rounded As Boolean
+            Friend Mode As PreviewMode
+            Friend UseCopies As Boolean
+            Friend Copies As Decimal
+            Friend SymbolGap As Decimal
+            Friend ShowLineNumbers As Boolean
+            Friend LineNumberIncrement As Decimal
+        End Structure
+
+        Friend Structure DateInfo
+            Friend Name As String
+            Friend Format As String
+        End Structure
+
+        Friend Structure TimeInfo
+            Friend Format As String
+            Friend Separator As String
+            Friend Pattern As String
+            Friend Suffix As String
+        End Structure
+
+        Friend Structure PaperInfo
+            Friend Enabled As Boolean
+            Friend Text As String
+            Friend Name As String
+            Friend UseDefault As Boolean
+            Friend Description As String
+            Friend ShowFooter As Boolean
+            Friend ShowPageNumber As Boolean
+            Friend PageNumberFormat As String
+        End Structure
+
+#Region "Decoder type anchors"
+        ' Types that the code names only as the type argument of a hidden-string lookup.
+        Friend NotInheritable Class ElementInfo
+        End Class
+
+        Friend NotInheritable Class SolutionInfo
+        End Class
+
+        Friend NotInheritable Class StringKey
+        End Class
+
+        Friend NotInheritable Class SettingsKey
+        End Class
+
+        Friend NotInheritable Class SectionKind
+        End Class
+
+        Friend NotInheritable Class ResourceKey
+        End Class
+
+        Friend NotInheritable Class ReportType
+        End Class
+
+        Friend NotInheritable Class ReportSection
+        End Class
+
+        Friend NotInheritable Class ReportPart
+        End Class
+
+        Friend NotInheritable Class PrintMode2
+        End Class
+
+        Friend NotInheritable Class PrefixLocation
+        End Class
+
+        Friend NotInheritable Class OutlineData
+        End Class
+
+        Friend NotInheritable Class MarkerKind
+        End Class
+
+        Friend NotInheritable Class LayoutSettings
+        End Class
+
+        Friend NotInheritable Class ItemFlags
+        End Class
+
+        Friend NotInheritable Class IndentSettings
+        End Class
+
+        Friend NotInheritable Class ImageTag
+        End Class
+
+        Friend NotInheritable Class HeaderKind
+        End Class
+
+        Friend NotInheritable Class FooterSettings
+        End Class
+
+        Friend NotInheritable Class FooterKind
+        End Class
+
+        Friend NotInheritable Class ElementFlags
+        End Class
+
+        Friend NotInheritable Class ElapsedFormat
+        End Class
+
+        Friend NotInheritable Class ColumnSettings
+        End Class
+
+        Friend NotInheritable Class CommandNames
+        End Class
+
+        Friend NotInheritable Class StringTable
+        End Class
+
+        Friend NotInheritable Class FileMarkers
+        End Class
+
+        Friend NotInheritable Class KindTable
+        End Class
+
+        Friend NotInheritable Class LanguageKeys
+        End Class
+
+        Friend NotInheritable Class TemplateKeys
+        End Class
+
+        Friend NotInheritable Class ResourceTable
+        End Class
+
+        Friend NotInheritable Class FormControls
+        End Class
+
+        Friend NotInheritable Class PrintHelper
+        End Class
+
+        Friend NotInheritable Class TypeMarker
+        End Class
+
+        Friend NotInheritable Class CodeSection
+        End Class
+#End Region
+
+        ''' <summary>
         ''' This is the ANSI entry point, so the string arguments are marshalled in the system code
         ''' page. A return value above 32 means success.
         ''' </summary>

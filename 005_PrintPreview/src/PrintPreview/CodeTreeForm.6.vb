@@ -43,7 +43,7 @@ Namespace PrintPreview
                             CurrentItem = CType(mySelectedCode, EnvDTE.CodeClass)
                             CodeExtractor.Logger.Trace(String.Format("Reading {0}", CurrentItem.Name))
 
-                            NewNode = TreeNodeFactory.AddNode(myNode.Nodes, CurrentItem.Name, 0, TreeLoadMode.Standard)
+                            NewNode = treeView.AddNode(myNode.Nodes, CurrentItem.Name, 0, TreeLoadMode.Standard)
                             NewNode.ForeColor = CharBuffer.GetNodeColor(501, "Ɣ"c)
                             ' Recursion overwrites this text for every descendant, so after the
                             ' walk it shows the last element visited, not this class.
@@ -104,7 +104,7 @@ Namespace PrintPreview
                             ' Modules and structures both end their node text with "|s". Functions
                             ' use "|f", properties use "|p", and classes, namespaces and
                             ' interfaces add no suffix.
-                            NewNode = TreeNodeFactory.AddNode(myNode.Nodes, CurrentItem.Name & "|s", 0, TreeLoadMode.Standard)
+                            NewNode = treeView.AddNode(myNode.Nodes, CurrentItem.Name & "|s", 0, TreeLoadMode.Standard)
                             NewNode.ForeColor = CharBuffer.GetNodeColor(293, "ń"c)
                             InputBox.Text = "Module: " & CurrentItem.Name
 
@@ -150,7 +150,7 @@ Namespace PrintPreview
                             CurrentItem = CType(mySelectedCode, EnvDTE.CodeStruct)
                             CodeExtractor.Logger.Trace(String.Format("Reading {0}", CurrentItem.Name))
 
-                            NewNode = TreeNodeFactory.AddNode(myNode.Nodes, CurrentItem.Name & "|s", 0, TreeLoadMode.Standard)
+                            NewNode = treeView.AddNode(myNode.Nodes, CurrentItem.Name & "|s", 0, TreeLoadMode.Standard)
                             InputBox.Text = "Structure: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()
@@ -193,7 +193,7 @@ Namespace PrintPreview
                             CurrentItem = CType(mySelectedCode, EnvDTE.CodeNamespace)
                             CodeExtractor.Logger.Trace(String.Format("Reading {0}", CurrentItem.Name))
 
-                            NewNode = TreeNodeFactory.AddNode(myNode.Nodes, CurrentItem.Name, 0, TreeLoadMode.Standard)
+                            NewNode = treeView.AddNode(myNode.Nodes, CurrentItem.Name, 0, TreeLoadMode.Standard)
                             NewNode.ForeColor = CharBuffer.GetNodeColor(466, "Ƴ"c)
                             InputBox.Text = "Namespace: " & CurrentItem.Name
 
@@ -237,7 +237,7 @@ Namespace PrintPreview
                             CurrentItem = CType(mySelectedCode, EnvDTE.CodeInterface)
                             CodeExtractor.Logger.Trace(String.Format("Reading {0}", CurrentItem.Name))
 
-                            NewNode = TreeNodeFactory.AddNode(myNode.Nodes, CurrentItem.Name, 0, TreeLoadMode.Standard)
+                            NewNode = treeView.AddNode(myNode.Nodes, CurrentItem.Name, 0, TreeLoadMode.Standard)
                             InputBox.Text = "Interface: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()
@@ -288,7 +288,7 @@ Namespace PrintPreview
                                 End If
                             Next
 
-                            NewNode = TreeNodeFactory.AddNode(myNode.Nodes, CurrentItem.Name & "   @ " & vbFunction & "|f", 0, TreeLoadMode.Standard)
+                            NewNode = treeView.AddNode(myNode.Nodes, CurrentItem.Name & "   @ " & vbFunction & "|f", 0, TreeLoadMode.Standard)
                             InputBox.Text = "Function: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()
@@ -316,7 +316,7 @@ Namespace PrintPreview
                             name = "Property"
                             ' A property node always reads "<name>   @ Property|p", whatever the
                             ' property's type or accessors are.
-                            NewNode = TreeNodeFactory.AddNode(myNode.Nodes, CurrentItem.Name & "   @ " & name & "|p", 0, TreeLoadMode.Standard)
+                            NewNode = treeView.AddNode(myNode.Nodes, CurrentItem.Name & "   @ " & name & "|p", 0, TreeLoadMode.Standard)
                             InputBox.Text = "Property: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()

@@ -2,6 +2,11 @@ Namespace PrintPreview
 Partial Friend NotInheritable Class CodeTreeForm
     Inherits System.Windows.Forms.Form
 
+    ' Stands for a hidden string: the text is made from the numbers that name it.
+    Friend Shared Function ReadCachedText(ByVal key As Integer, ByVal id As Integer, ByVal marker As Char) As String
+        Return "s" & (id Xor key)
+    End Function
+
 #Region " Windows Form Designer generated code "
 
 #End Region

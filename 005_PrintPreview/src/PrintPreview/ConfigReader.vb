@@ -204,5 +204,21 @@ Friend NotInheritable Class ConfigReader
         Friend Source As TextScanner
         Friend Finished As Boolean
     End Class
+
+    Friend NotInheritable Class StateHolder
+        Friend Cipher As ResourceLookup
+    End Class
+
+    Friend NotInheritable Class Entry
+    End Class
+
+    Friend NotInheritable Class SectionKind
+    End Class
+
+    Friend NotInheritable Class EntryKind
+    End Class
+
+    Friend NotInheritable Class EntryKey
+    End Class
 End Class
 End Namespace

@@ -35,5 +35,7 @@ Friend NotInheritable Class OptionDictionary
 
     End Sub
 
+    Friend NotInheritable Class Entry
+    End Class
 End Class
 End Namespace

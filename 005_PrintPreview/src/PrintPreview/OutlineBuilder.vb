@@ -155,6 +155,8 @@ Namespace PrintPreview
             End Sub
         End Class
 
+        Friend Interface OutlineNode
+        End Interface
     End Class
 
 End Namespace

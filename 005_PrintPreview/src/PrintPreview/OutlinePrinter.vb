@@ -13,6 +13,12 @@ Namespace PrintPreview
     ''' in order.
     ''' </summary>
     Friend NotInheritable Class OutlinePrinter
+
+        ' Stands for a hidden string: the text is made from the numbers that name it.
+        Friend Shared Function DecodeString(ByVal key As Integer, ByVal text As Object, ByVal id As Integer) As String
+            Return "s" & (id Xor key)
+        End Function
+
         Private firstFlag As Boolean
         Private scanner As TextScanner
         Private firstCounter As Integer = 0

@@ -600,6 +600,8 @@ Namespace PrintPreview
             GC.SuppressFinalize(Me)
         End Sub
 
+        Friend NotInheritable Class Frame
+        End Class
     End Class
 
 End Namespace

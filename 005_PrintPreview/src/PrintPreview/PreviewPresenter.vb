@@ -14,6 +14,11 @@ Friend NotInheritable Class PreviewPresenter
     Inherits OutlineRenderer
     Implements IDisposable
 
+    ' Stands for a hidden string: the text is made from the numbers that name it.
+    Friend Shared Function LookupString(ByVal id As Integer, ByVal key As Integer, ByVal marker As Char) As String
+        Return "s" & (id Xor key)
+    End Function
+
 #Region "Declarations"
 
     Private mColLineNumber As New Collections.ArrayList

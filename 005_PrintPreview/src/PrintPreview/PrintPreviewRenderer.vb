@@ -618,5 +618,15 @@ Friend NotInheritable Class PrintPreviewRenderer : Inherits OutlineRenderer : Im
         Friend Sub New()
         End Sub
     End Class
+
+    ''' <summary>
+    ''' What OutlineFormatter keeps between the lines it reads.
+    ''' </summary>
+    Friend NotInheritable Class RenderState
+        Friend Level As Integer
+        Friend InBlock As Boolean
+        Friend IsSuspended As Boolean
+        Friend IsPending As Boolean
+    End Class
 End Class
 End Namespace

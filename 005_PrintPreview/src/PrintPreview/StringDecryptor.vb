@@ -6,6 +6,11 @@ Namespace PrintPreview
 
     Friend NotInheritable Class StringDecryptor
 
+        ' Stands for a hidden string: the text is made from the numbers that name it.
+        Friend Shared Function LookupString(ByVal key As Integer, ByVal anchor As Type, ByVal id As Integer) As String
+            Return "s" & (id Xor key)
+        End Function
+
         Friend Shared Function DecryptAes(ByVal cipherText As String, ByVal key() As Byte, ByVal phrase As String, ByVal ivText As String) As String
             ' The IV must encode to exactly 16 ASCII bytes, the default 128-bit block size, or
             ' CreateDecryptor throws.

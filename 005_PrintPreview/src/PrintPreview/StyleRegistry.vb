@@ -555,6 +555,21 @@ Namespace PrintPreview
 
 #End Region
 
+        ''' <summary>
+        ''' What SourceCodeRenderer keeps between the lines it renders.
+        ''' </summary>
+        Friend NotInheritable Class RenderContext
+            Friend Tokens As ArrayList
+            Friend CodeLines As SortedList
+            Friend IndexBuilder As PrintIndexBuilder
+            Friend RenderArea As S1PrintPreviewControl.S1RenderArea
+            Friend Outlines As SortedList
+            Friend IsContinued As Boolean
+            Friend Printer As OutlinePrinter
+            Friend Session As ParseSession
+            Friend CurrentStyle As C1.C1Preview.Style
+            Friend Level As Integer
+        End Class
     End Class
 
 End Namespace

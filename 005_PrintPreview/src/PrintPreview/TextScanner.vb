@@ -346,6 +346,21 @@ Namespace PrintPreview
             End Select
         End Sub
 
+        ''' <summary>
+        ''' The comment and quote rules to scan by. The values are the language values of
+        ''' TokenParser.KeyBeta, which callers cast to this type.
+        ''' </summary>
+        Friend Enum ScanMode
+            VisualBasic = TokenParser.KeyBeta.VisualBasic
+            CSharp = TokenParser.KeyBeta.CSharp
+            Html = TokenParser.KeyBeta.Html
+            CPlusPlus = TokenParser.KeyBeta.CPlusPlus
+            Xml = TokenParser.KeyBeta.Xml
+            Xaml = TokenParser.KeyBeta.Xaml
+            Sql = TokenParser.KeyBeta.Sql
+            PlainText = TokenParser.KeyBeta.PlainText
+        End Enum
+
         Friend NotInheritable Class AboutFormControls
             Friend HelpLink As LinkLabel
             Friend LogoPicture As PictureBox
@@ -372,4 +387,15 @@ Namespace PrintPreview
 
     End Class
 
+End Namespace
+
+Namespace s
+    ''' <summary>
+    ''' Current and end position of a TextScanner in its text.
+    ''' </summary>
+    Friend NotInheritable Class ScanState
+        Friend CurPos As Integer
+        Friend EndPos As Integer
+        Friend Disposed As Boolean
+    End Class
 End Namespace

@@ -9,5 +9,10 @@ Namespace PrintPreview
 	Partial Friend NotInheritable Class TokenParser
 		Implements IDisposable
 
+		' Stands for a hidden string: the text is made from the numbers that name it.
+		Friend Shared Function DecodeCachedString(ByVal key As Integer, ByVal id As Integer, ByVal text As Object) As String
+			Return "s" & (id Xor key)
+		End Function
+
 	End Class
 End Namespace

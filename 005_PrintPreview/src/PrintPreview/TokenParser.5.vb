@@ -58,5 +58,112 @@ Namespace PrintPreview
                 End Set
             End Property
         End Structure
+
+        ''' <summary>
+        ''' A language, or one of the keyword sections ConfigStore loads (0, 1, 4, 5 and 8); the
+        ''' language combo lists 0, 1, 5, 8, 3, 7, 6 and 2 as Mode0 to Mode8. The other names of a
+        ''' value are the names its callers give it.
+        ''' </summary>
+        Friend Enum KeyBeta
+            VisualBasic = 0
+            CSharp = 1
+            Aspx = 2
+            Html = 3
+            CPlusPlus = 4
+            JScript = 5
+            Xml = 6
+            Xaml = 7
+            Sql = 8
+            PlainText = 9
+            Css = 10
+            TrimLineEnd = 11
+            Preview = 12
+            Layout = 13
+            Normal = 14
+            Refresh = Html
+            Basic = VisualBasic
+            None = VisualBasic
+            [Default] = VisualBasic
+            Statement = VisualBasic
+            Brace = CSharp
+            Web = CSharp
+            Cpp = CPlusPlus
+            Native = CPlusPlus
+            Script = JScript
+            Model = JScript
+            Setup = Sql
+            Markup = Html
+            Source = PlainText
+            Mode0 = 0
+            Mode1 = 1
+            Mode2 = 2
+            Mode3 = 3
+            Mode5 = 5
+            Mode6 = 6
+            Mode7 = 7
+            Mode8 = 8
+        End Enum
+
+        Friend Enum ActionKind
+            Text
+            Comment
+            Keyword
+            Identifier
+            Number
+            StringLiteral
+            CharLiteral
+            InlineCode
+            EmbeddedCode
+            ServerCode
+            ScriptBlock
+            StyleBlock
+            Attribute
+            Word
+            [Operator]
+            TagName
+            Preprocessor
+            Region
+            Delimiter
+            Markup
+            DocComment
+            ErrorText
+            Entity
+            Cdata
+            LineBreak
+            EndOfText
+            Declaration
+            Doctype
+            [Error]
+            Hidden
+            Literal
+            Name
+            Plain
+            Processing
+            QuotedValue
+            StringValue
+            Value
+            Whitespace
+        End Enum
+
+        Friend Enum ParseState
+            Idle
+            Content
+            Markup
+            Tag
+            TagName
+            Attribute
+            Attributes
+            AttributeValue
+            Element
+            ElementText
+            Value
+            Text
+            Comment
+            Declaration
+            Processing
+            Validation
+            CloseTag
+            Failed
+        End Enum
     End Class
 End Namespace

@@ -4,6 +4,11 @@ Namespace PrintPreview
 
     Partial Friend NotInheritable Class Tokenizer
 
+        ' Stands for a hidden string: the text is made from the numbers that name it.
+        Friend Shared Function ReadTableString(ByVal seed As Integer, ByVal id As Integer, ByVal text As Object, ByVal key As Integer) As String
+            Return "s" & (id Xor key)
+        End Function
+
         ''' <summary>
         ''' Remembers which quote character opened the current quoted value, so the other quote kind
         ''' inside it does not close it.
@@ -315,6 +320,30 @@ Namespace PrintPreview
             End If
             AddToken(TokenKind.NewLine, "")
         End Sub
+
+        Friend Enum TokenKind
+            Text
+            Key
+            Value
+            Delimiter
+            Comment
+            Whitespace
+            NewLine
+            EndOfText
+            Keyword
+            StringLiteral
+            Identifier
+            Number
+            [Operator]
+            RegionStart
+            RegionEnd
+        End Enum
+
+        Friend Enum ScanMode
+            Text
+            Key
+            Value
+        End Enum
 
         Friend Structure Token
             Private kindValue As TokenKind

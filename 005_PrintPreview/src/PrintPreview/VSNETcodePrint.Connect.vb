@@ -173,7 +173,7 @@ Partial Friend NotInheritable Class FontColorImporter
                 .Printer.Culture = CStr(ParseValue(sSection, TokenParser.DecodeCachedString(6, 667825411, Nothing), TextHelpers.GetCultureName(ProjectItemPrinter.GetCurrentCulture(944, ChrW(&H3AA)), ChrW(27), "e"c), -1, -1))
             End With
 
-            sSection = StringDecryptor.LookupString(4, GetType(My.MyProject.WebServices), 272579328)
+            sSection = StringDecryptor.LookupString(4, GetType(My.MyProject.MyWebServices), 272579328)
             ' The flag is stored as a number. Any value above zero turns it on, and the default 0
             ' leaves it off.
             CodeExtractor.Provider._showFooter = ParseValue(sSection, SourceCodeRenderer.LookupString(1345250286, 14, 4), 0, -1, -1) > 0

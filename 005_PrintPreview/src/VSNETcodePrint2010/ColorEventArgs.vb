@@ -33,6 +33,22 @@ Namespace VSNETcodePrint2010
             End Get
 
         End Property
+
+        ''' <summary>
+        ''' What PagePreviewRenderer keeps between the lines it renders.
+        ''' </summary>
+        Friend Structure RenderState
+            Friend Entries As ArrayList
+            Friend Lines As ArrayList
+            Friend Layout As PrintPreview.ResourceLookup
+            Friend SourceCode As S1PrintPreviewControl.S1RenderSourceCode
+            Friend Area As S1PrintPreviewControl.S1RenderArea
+            Friend SortedIndex As SortedList
+            Friend IsEnabled As Boolean
+            Friend Caption As String
+            Friend CurrentStyle As C1.C1Preview.Style
+            Friend OutlineNode As OutlinesSupport.Outline
+        End Structure
     End Class
 
 

@@ -1,0 +1,6 @@
+Namespace CodeRegionPrinting
+    Friend NotInheritable Class RegionData
+        Friend NotInheritable Class Entry
+        End Class
+    End Class
+End Namespace

@@ -1,0 +1,4 @@
+Namespace PrintPreview
+    Friend NotInheritable Class CharBuffer
+    End Class
+End Namespace

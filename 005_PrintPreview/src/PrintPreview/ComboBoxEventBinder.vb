@@ -1,0 +1,4 @@
+Namespace PrintPreview
+    Friend NotInheritable Class ComboBoxEventBinder
+    End Class
+End Namespace

@@ -1,0 +1,4 @@
+Namespace PrintPreview
+    Friend NotInheritable Class GenericHelpers
+    End Class
+End Namespace

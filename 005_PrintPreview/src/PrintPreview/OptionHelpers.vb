@@ -1,0 +1,4 @@
+Namespace PrintPreview
+    Friend NotInheritable Class OptionHelpers
+    End Class
+End Namespace
