@@ -15,6 +15,8 @@ Public Module BasPrintPreviewMain
         Close = 3
         OpenClose = 4
         Continuous = 5
+        [Continue] = None
+        Last = Close
     End Enum
     Friend Declare Function ShellExecuteA Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Integer, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
     Friend stateHelper As New TraceLogger()

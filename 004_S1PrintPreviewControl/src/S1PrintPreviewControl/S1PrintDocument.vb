@@ -123,6 +123,22 @@ Public Class S1PrintDocument
         TOKEN_MAIN_HEADER = 190
         TOKEN_SUB_HEADER = 191
         TOKEN_COLUMN_HEADER = 192
+        Code = 300
+        Comment = 301
+        Heading = 302
+        Identifier = 303
+        Keyword = 304
+        Number = 305
+        OperatorText = 306
+        Preprocessor = 307
+        StringLiteral = 308
+        TypeName = 309
+        HEADER_FOOTER = 310
+        IndexTitle = 311
+        Stl_GRID_LABEL = 312
+        enStyleData = 313
+        enStyleTOCLevel1 = 314
+        p_Tagname = 315
 
     End Enum
 
@@ -298,6 +314,13 @@ Public Class S1PrintDocument
 
         Return objStyle
 
+    End Function
+
+    ''' <summary>
+    ''' The same lookup as getStyle.
+    ''' </summary>
+    Public Function Styles(ByVal StyleId As S1PrintDocument.enSTYLES) As C1.C1Preview.Style
+        Return getStyle(StyleId)
     End Function
 
     <Description("Returns or sets the color mode on color printers.")> _

@@ -221,6 +221,7 @@ Namespace S1PrintPreviewControl
                     .PreviewPane.ZoomMode = CType(3, C1.Win.C1Preview.ZoomModeEnum)
                     .PreviewPane.MouseMode = CType(1, C1.Win.C1Preview.MouseModeEnum)
                     S1MultiDocument.SetCompatibilityOption(My.MyApplication.GetCompatibilityOptions(.PreviewPane, 243, 232), True, 851, 890)
+                    AddHandler .PreviewPane.Paint, AddressOf PreviewPane_Paint
                 End With
 
                 Dim outlineView As C1.Win.C1Preview.C1PreviewOutlineView = CType(FindControl(PrintPreviewTool2, GetType(C1.Win.C1Preview.C1PreviewOutlineView)), C1.Win.C1Preview.C1PreviewOutlineView)
@@ -340,7 +341,7 @@ Namespace S1PrintPreviewControl
             End Get
         End Property
 
-        Public Property NavigationPanel() As Boolean
+        Public Property NavigationPanelVisible() As Boolean
             Get
                 Return PrintPreviewTool2.NavigationPanelVisible
             End Get
@@ -410,7 +411,7 @@ Namespace S1PrintPreviewControl
         ''' Draws a green triangle to the left of the render object picked in the outline tree. It
         ''' runs on every repaint of the pane, so the marker follows scrolling and zooming.
         ''' </summary>
-        Private Sub PreviewPane_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PrintPreviewTool2.PreviewPane.Paint
+        Private Sub PreviewPane_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
             If tree1selected IsNot Nothing Then
                 ' Only the first fragment is used, so an object that spans several pages is marked
                 ' on the page of its first part.

@@ -438,6 +438,21 @@ Namespace S1PrintPreviewControl
         End Sub
 
         ''' <summary>
+        ''' Adds a row after the last one for each line of the data, split on RowSeparator, with the
+        ''' line's values, split on the column separator, in its cells.
+        ''' </summary>
+        Public Sub AddRows(ByVal Data As String)
+            For Each line As String In Data.Split(Me.CellSeparator)
+                Me.itsCurrentRowIndex = Me.Rows.Count
+                Me.Rows.Insert(Me.itsCurrentRowIndex, 1)
+                Dim values() As String = line.Split(Me.itsColumnSeparator)
+                For j As Integer = 0 To values.Length - 1
+                    CellText(j, values(j))
+                Next
+            Next
+        End Sub
+
+        ''' <summary>
         ''' Moves to the next cell to the right of the current cell. Sets the currentColumn
         ''' pointer to the next column unless it already is at or past the last column.
         ''' </summary>

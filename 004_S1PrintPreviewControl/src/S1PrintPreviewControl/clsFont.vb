@@ -74,6 +74,27 @@ Public Class clsFont
         End Set
     End Property
 
+    ''' <summary>
+    ''' The key the font is kept under in clsFonts: the same as FontFor.
+    ''' </summary>
+    Public Property Key() As String
+        Get
+            Return _FontFor
+        End Get
+        Set(ByVal Value As String)
+            _FontFor = Value
+        End Set
+    End Property
+
+    Public Property Index() As Integer
+        Get
+            Return Me.Font.Length
+        End Get
+        Set(ByVal Value As Integer)
+            Font.Length = Value
+        End Set
+    End Property
+
     Public Property ID() As Integer
         Get
             Return Me.Font.Length
@@ -167,6 +188,18 @@ Public Class clsFont
         End Set
     End Property
 #End Region
+
+    ''' <summary>
+    ''' Selector 0 sets colour printing and 1 the landscape orientation. Any other value changes nothing.
+    ''' </summary>
+    Friend Shared Sub ConfigurePageSettings(ByVal settings As C1.C1Preview.C1PageSettings, ByVal value As Boolean, ByVal key1 As Short, ByVal key2 As Integer)
+        Select Case (key1 Xor key2) - 60
+            Case 0
+                settings.Color = value
+            Case 1
+                settings.Landscape = value
+        End Select
+    End Sub
 
     ''' <summary>
     ''' Auto layout lets the runtime reorder fields, so this structure cannot be marshalled to

@@ -43,5 +43,12 @@ Namespace App.Rendering
             End Get
         End Property
 
+        Friend Function GetFragmentDocument(ByVal fragment As Global.C1.C1Preview.RenderFragment, ByVal key1 As Integer, ByVal key2 As Integer) As Global.C1.C1Preview.C1PrintDocument
+            If (key1 Xor key2) - 24 = 0 Then
+                Return fragment.Document
+            End If
+            Return Nothing
+        End Function
+
     End Module
 End Namespace

@@ -53,6 +53,28 @@ Friend NotInheritable Class TraceLogger
         listener = Nothing
     End Sub
 
+    ''' <summary>
+    ''' The pane's horizontal (selector 0) or vertical (selector 1) resolution, in dots per inch.
+    ''' </summary>
+    Friend Shared Function GetDpi(Of T0 As C1.Win.C1Preview.C1PreviewPane)(ByVal pane As T0, ByVal key1 As Integer, ByVal key2 As Integer) As Single
+        Using g As Graphics = pane.CreateGraphics()
+            Select Case (key1 Xor key2) - 50
+                Case 0
+                    Return g.DpiX
+                Case 1
+                    Return g.DpiY
+            End Select
+        End Using
+        Return 0
+    End Function
+
+    Friend Shared Function ToRectangleF(ByVal rect As C1.C1Preview.RectangleD, ByVal key1 As Integer, ByVal key2 As Integer) As RectangleF
+        If (key1 Xor key2) - 57 = 0 Then
+            Return rect.ToRectangleF()
+        End If
+        Return RectangleF.Empty
+    End Function
+
 #Region " IDisposable Support "
     Public Sub Dispose() Implements IDisposable.Dispose
         ReleaseResources(True)
