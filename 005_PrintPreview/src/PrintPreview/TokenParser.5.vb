@@ -60,9 +60,9 @@ Namespace PrintPreview
         End Structure
 
         ''' <summary>
-        ''' A language, or one of the keyword sections ConfigStore loads (0, 1, 4, 5 and 8); the
-        ''' language combo lists 0, 1, 5, 8, 3, 7, 6 and 2 as Mode0 to Mode8. The other names of a
-        ''' value are the names its callers give it.
+        ''' A language; ConfigStore loads a keyword section for 0, 1, 4, 5 and 8, and TextScanner
+        ''' scans by the same values. ModeN is value N. The other names of a value are the names
+        ''' its callers give it.
         ''' </summary>
         Friend Enum KeyBeta
             VisualBasic = 0
