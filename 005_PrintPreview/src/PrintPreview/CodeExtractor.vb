@@ -913,6 +913,12 @@ Namespace PrintPreview
         Friend Buffer As New ConfigStore
         Friend Messages As VSNETcodePrint2010.clsMessages
         Friend Provider As FontColorImporter
+        ' The handlers and the print pipeline share their options through the settings object itself.
+        Friend ReadOnly Property ConnectContext As FontColorImporter
+            Get
+                Return Provider
+            End Get
+        End Property
         Friend Logger As New TraceLogger
 
 #End Region
