@@ -94,7 +94,7 @@ Namespace C1.C1Preview
     End Class
 
     ''' <summary>Named items (images) a document's objects refer to.</summary>
-    Public Class C1Dictionary
+    Public Class Dictionary
         Inherits Collection(Of DictionaryItem)
 
         Public Function IndexByName(ByVal name As String) As Integer
@@ -181,7 +181,7 @@ Namespace C1.C1Preview
         Private ReadOnly _body As DocumentBody
         Public ReadOnly Property Style As New Style()
         Public ReadOnly Property PageLayouts As New PageLayouts()
-        Public ReadOnly Property Dictionary As New C1Dictionary()
+        Public ReadOnly Property Dictionary As New Dictionary()
         Public Property DefaultUnit As UnitTypeEnum
         Public Property ResolvedUnit As UnitTypeEnum
         Public Property AllowNonReflowableDocs As Boolean

@@ -46,6 +46,7 @@ Namespace C1.C1Preview.Export
         Inherits PagesExporter
         Public ReadOnly Property Security As New PdfSecurity()
         Public Property Compress As Boolean
+        ''' <summary>Fonts are embedded (the characters used) whether set or not.</summary>
         Public Property EmbedFonts As Boolean
         Public Event LongOperation(ByVal sender As Object, ByVal e As LongOperationEventArgs)
 
@@ -92,7 +93,7 @@ Namespace C1.C1Preview.Export
                     End Using
                 ElseIf b.Text IsNot Nothing Then
                     Dim style As XFontStyleEx = If(b.Font.Bold, XFontStyleEx.Bold, 0) Or If(b.Font.Italic, XFontStyleEx.Italic, 0) Or If(b.Font.Underline, XFontStyleEx.Underline, 0)
-                    Dim font As New XFont(b.Font.Name, b.Font.SizeInPoints, style, New XPdfFontOptions(If(EmbedFonts, PdfFontEmbedding.EmbedCompleteFontFile, PdfFontEmbedding.TryComputeSubset)))
+                    Dim font As New XFont(b.Font.Name, b.Font.SizeInPoints, style)
                     g.DrawString(p.TextOf(b), font, New XSolidBrush(XColor.FromArgb(b.Color.ToArgb())), r, XStringFormats.TopLeft)
                 End If
             Next

@@ -64,15 +64,13 @@ Namespace C1.C1Preview
         End Function
     End Class
 
-    ''' <summary>Measures text in points on a screen-independent surface.</summary>
+    ''' <summary>Measures text in points (measured in pixels, which every GDI+ gives alike).</summary>
     Friend Module Measure
         Private ReadOnly Surface As Graphics = CreateSurface()
         Friend ReadOnly Format As StringFormat = CreateFormat()
 
         Private Function CreateSurface() As Graphics
-            Dim g As Graphics = Graphics.FromImage(New Bitmap(1, 1))
-            g.PageUnit = GraphicsUnit.Point
-            Return g
+            Return Graphics.FromImage(New Bitmap(1, 1))
         End Function
 
         Private Function CreateFormat() As StringFormat
@@ -83,7 +81,7 @@ Namespace C1.C1Preview
 
         Friend Function TextWidth(ByVal text As String, ByVal font As Font) As Double
             SyncLock Surface
-                Return Surface.MeasureString(text, font, PointF.Empty, Format).Width
+                Return Surface.MeasureString(text, font, PointF.Empty, Format).Width * 72 / Surface.DpiX
             End SyncLock
         End Function
 

@@ -61,21 +61,18 @@ Public Class S1RenderArea
         SetPageHeaderFooter(Header, Footer, HeaderStyle, Height, HeaderExists, FooterExists)
     End Sub
 
+    Private Shared ReadOnly Surface As Graphics = Graphics.FromImage(New Bitmap(1, 1))
+
     ''' <summary>
-    ''' The width of the text in the style's font (the area's when Nothing), in twips.
+    ''' The width of the text in the style's font (the area's when Nothing), in twips. It is
+    ''' measured in pixels, which every GDI+ gives alike whatever the page unit.
     ''' </summary>
     Public Function MeasureText(ByVal Text As String, ByVal TextStyle As Style) As Double
-        Dim g As Graphics = BasPrintPreviewMain.PreviewGraphics
         Dim format As StringFormat = CType(StringFormat.GenericTypographic.Clone(), StringFormat)
 
         format.FormatFlags = format.FormatFlags Or StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap
-        If g Is Nothing Then
-            g = Graphics.FromImage(New Bitmap(1, 1))
-            g.PageUnit = GraphicsUnit.Document
-        End If
-        SyncLock g
-            ' The shared Graphics measures in 1/300 inch, and a twip is 1/1440 inch.
-            Return g.MeasureString(Text, If(TextStyle, Me.Style).Font, PointF.Empty, format).Width * 1440 / 300
+        SyncLock Surface
+            Return Surface.MeasureString(Text, If(TextStyle, Me.Style).Font, PointF.Empty, format).Width * 1440 / Surface.DpiX
         End SyncLock
     End Function
 

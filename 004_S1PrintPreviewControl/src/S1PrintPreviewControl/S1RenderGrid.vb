@@ -397,7 +397,7 @@ Namespace S1PrintPreviewControl
             first = Me.Rows.Count
 
             For k = first To first + Lines.Length - 1
-                Values = Data.Split("|"c)
+                Values = Lines(k - first).Split("|"c)
 
                 ' Columns before CurrentColumnIndex are left untouched. If CurrentColumnIndex is
                 ' already at or past the number of values, nothing is written.
