@@ -283,6 +283,7 @@ Namespace S1PrintPreviewControl
             ' The handlers are added again on every call, so after n calls one click runs Print or
             ' Save n times.
             PrintPreviewTool2.Document = doc
+            _document = TryCast(doc, S1MultiDocument)
             AddHandler PrintPreviewTool2.ToolBars.File.Print.Click, AddressOf Print_Clicked
             AddHandler PrintPreviewTool2.ToolBars.File.Save.Click, AddressOf Save_Clicked
             PrintPreviewTool2.ToolBars.File.Print.Tag = Nothing
