@@ -273,21 +273,21 @@ Partial Public Class Connect
     ''' All code model and project item handlers follow one rule: rebuild the tree only if the
     ''' export window exists, and always set CodeExtractor.ShowDialog.
     ''' </summary>
-    Private Sub OnCodeElementAdded(ByVal Element As EnvDTE.CodeElement)
+    Private Sub OnCodeElementAdded(ByVal Element As EnvDTE.CodeElement) Handles objEvents.ElementAdded
         If Not controlTransparent Is Nothing Then
             controlTransparent.RebuildTree()
         End If
         CodeExtractor.ShowDialog = True
     End Sub
 
-    Private Sub OnCodeElementChanged(ByVal Element As EnvDTE.CodeElement, ByVal ChangeKind As EnvDTE80.vsCMChangeKind)
+    Private Sub OnCodeElementChanged(ByVal Element As EnvDTE.CodeElement, ByVal ChangeKind As EnvDTE80.vsCMChangeKind) Handles objEvents.ElementChanged
         If Not controlTransparent Is Nothing Then
             controlTransparent.RebuildTree()
         End If
         CodeExtractor.ShowDialog = True
     End Sub
 
-    Private Sub OnCodeElementDeleted(ByVal parent As Object, ByVal Element As EnvDTE.CodeElement)
+    Private Sub OnCodeElementDeleted(ByVal parent As Object, ByVal Element As EnvDTE.CodeElement) Handles objEvents.ElementDeleted
         If Not controlTransparent Is Nothing Then
             controlTransparent.RebuildTree()
         End If
@@ -438,7 +438,7 @@ Partial Public Class Connect
         frmStartup.ShowDialog()
     End Sub
 
-    Private Sub closeTransparent()
+    Private Sub closeTransparent() Handles sEvents.BeforeClosing
         If Not controlTransparent Is Nothing Then
             controlTransparent.RebuildTree()
             controlTransparent.Close()
@@ -446,15 +446,87 @@ Partial Public Class Connect
         CodeExtractor.ShowDialog = True
     End Sub
 
-    Private Sub refreshTransparent()
+    Private Sub refreshTransparent() Handles sEvents.Opened
         If Not controlTransparent Is Nothing Then
             controlTransparent.RebuildTree()
         End If
         CodeExtractor.ShowDialog = True
     End Sub
 
+    ''' <summary>
+    ''' Keeps the host objects where the add-in reads them. The connection that sets up the user
+    ''' interface registers every command that executeCommand routes, on a menu under Tools and on
+    ''' a toolbar; every other connection loads the settings and messages, checks the licence, adds
+    ''' the element-kind combo box to that toolbar and listens to the host's events.
+    ''' </summary>
     Public Sub OnConnection(ByVal application As Object, ByVal connectMode As ext_ConnectMode, ByVal addInInst As Object, ByRef custom As System.Array) Implements IDTExtensibility2.OnConnection
+        Dim bars As CommandBars
+        Dim commandPrefix As String
+        Dim separator As String
+        Dim menu As CommandBarPopup
+        Dim popup As CommandBarPopup
+        Dim toolbar As CommandBar
+        Dim hostEvents As EnvDTE80.Events2
+        Try
+            CodeExtractor.HostInstance = CType(application, EnvDTE80.DTE2)
+            CodeExtractor.DteInstance = CodeExtractor.HostInstance
+            CodeExtractor.AddInHost = CType(addInInst, AddIn)
+            bars = CType(CodeExtractor.HostInstance.CommandBars, CommandBars)
 
+            If connectMode = ext_ConnectMode.ext_cm_UISetup Then
+                ' A name is the segments that executeCommand splits. Its first segment, which
+                ' executeCommand skips, is the prefix it searches for, so the name is found
+                ' whatever the host puts between the ProgID and the name.
+                separator = ResourceLookup.GetText(Nothing, Nothing, 1348462693, 3)
+                commandPrefix = CodeExtractor.AddInHost.ProgID & CodeTreeForm.ReadCachedText(6, 1926742155, ChrW(2)) & separator
+                menu = AddPopup(CType(bars.Item("MenuBar").Controls.Item("Tools"), CommandBarPopup), CodeExtractor.AddInHost.ProgID, CodeExtractor.AddInHost.Name)
+                toolbar = CType(CodeExtractor.HostInstance.Commands.AddCommandBar(CodeExtractor.AddInHost.Name, vsCommandBarType.vsCommandBarTypeToolbar), CommandBar)
+                For Each scope As String In New String() {CodeTreeForm.ReadCachedText(0, 1926743046, ChrW(&H92)), CodeTreeForm.ReadCachedText(7, 1926743218, ChrW(&H9C)), CodeTreeForm.ReadCachedText(5, 1926743413, ChrW(&HD6))}
+                    popup = AddPopup(menu, scope, scope)
+                    For Each kind As String In New String() {StringDecryptor.LookupString(4, GetType(CheckableTreeView.TvItem), 272578451), OutlinePrinter.DecodeString(4, Nothing, 2027932787), _
+                            OutlinePrinter.DecodeString(7, Nothing, 2027933077), TokenParser.DecodeCachedString(2, 667826109, Nothing), SourceCodeRenderer.LookupString(1345252642, 14L, 0), _
+                            ResourceLookup.GetText(Nothing, Nothing, 1348463033, 0), Tokenizer.ReadTableString(0, 8850864, Nothing, 4), CodeTreeForm.ReadCachedText(7, 1926743142, ChrW(&HD8)), _
+                            TokenParser.DecodeCachedString(8, 667826048, Nothing), PreviewPresenter.LookupString(1270821144, 1, " "c), ResourceLookup.GetText(Nothing, Nothing, 1348463063, 5), _
+                            Tokenizer.ReadTableString(15, 8850816, Nothing, 4), StringDecryptor.LookupString(8, GetType(OutlineBuilder), 272578013)}
+                        AddCommand(commandPrefix & scope & separator & kind, kind, kind, 0).AddControl(popup.CommandBar, popup.Controls.Count + 1)
+                    Next
+                    AddCommand(commandPrefix & scope, scope, scope, 0).AddControl(toolbar, toolbar.Controls.Count + 1)
+                Next
+                For Each window As String In New String() {StringDecryptor.LookupString(6, GetType(Tokenizer.ScanMode), 272578003), OutlinePrinter.DecodeString(3, Nothing, 2027933474), _
+                        TokenParser.DecodeCachedString(2, 667825336, Nothing), PreviewPresenter.LookupString(1270821521, 8, ChrW(&H94)), SourceCodeRenderer.LookupString(1345253352, 6L, 7)}
+                    AddCommand(commandPrefix & window, window, window, 0).AddControl(menu.CommandBar, menu.Controls.Count + 1)
+                Next
+            Else
+                CodeExtractor.Provider = New FontColorImporter()
+                CodeExtractor.Provider.LoadSettings(False)
+                CodeExtractor.Messages = New clsMessages()
+                CodeExtractor.Messages.LoadDocument("clsMessages.xml", False)
+                CodeExtractor.Translator = New CodeTreeForm()
+                CodeExtractor.IsPrinting = True
+                Call CheckLicense()
+
+                hostEvents = CType(CodeExtractor.HostInstance.Events, EnvDTE80.Events2)
+                objEvents = hostEvents.CodeModelEvents()
+                pItemsEvents = hostEvents.ProjectItemsEvents
+                sEvents = hostEvents.SolutionEvents
+
+                ' The combo box is the toolbar's one temporary control, which RemoveControls deletes.
+                highlightBtn = bars.Item(CodeExtractor.AddInHost.Name).Controls.Add(MsoControlType.msoControlComboBox, Temporary:=True)
+                highlightBtn.BeginGroup = True
+                highlightCombo = CType(highlightBtn, CommandBarComboBox)
+                For Each kind As String In New String() {StringDecryptor.LookupString(2, GetType(Bootstrapper.Stage), 272579484), SourceCodeRenderer.LookupString(1345252972, 10L, 3), _
+                        StringDecryptor.LookupString(4, GetType(My.MyApplication), 272579495), SourceCodeRenderer.LookupString(1345249668, 6L, 7), StringDecryptor.LookupString(0, GetType(CodeExtractor.ReportType), 272579505), _
+                        SourceCodeRenderer.LookupString(1345249681, 6L, 4), StringDecryptor.LookupString(4, GetType(TokenParser), 272579137), SourceCodeRenderer.LookupString(1345249700, 13L, 1), _
+                        StringDecryptor.LookupString(3, GetType(Resources2), 272579159), PreviewPresenter.LookupString(1270821818, 2, ChrW(&H86)), OutlinePrinter.DecodeString(7, Nothing, 2027933412), _
+                        CodeTreeForm.ReadCachedText(2, 1926743908, ChrW(&H1E)), ResourceLookup.GetText(Nothing, Nothing, 1348463581, 0)}
+                    highlightCombo.AddItem(kind)
+                Next
+                highlightCombo.ListIndex = 1
+                highlightCmb_Change(highlightCombo)
+            End If
+        Catch ex As Exception
+            CodeExtractor.ShowError(ex, Nothing)
+        End Try
     End Sub
 
     Public Sub OnAddInsUpdate(ByRef custom As System.Array) Implements IDTExtensibility2.OnAddInsUpdate
@@ -531,7 +603,7 @@ Partial Public Class Connect
     ''' Maps the combo box text to the element kind used by later toolbar prints. Text that matches
     ''' no case leaves the previous kind in place.
     ''' </summary>
-    Private Sub highlightCmb_Change(ByVal Ctrl As CommandBarComboBox)
+    Private Sub highlightCmb_Change(ByVal Ctrl As CommandBarComboBox) Handles highlightCombo.Change
         Dim methodName As String = ResourceLookup.GetText(Nothing, Nothing, 1348464052, 0)
         Try
             CodeExtractor.Logger.Initialize(Tokenizer.ReadTableString(21, 8850532, Nothing, 4), CodeTreeForm.ReadCachedText(6, 1926743934, ChrW(4)), ResourceLookup.GetText(Nothing, Nothing, 1348464048, 4))
@@ -571,14 +643,14 @@ Partial Public Class Connect
         End Try
     End Sub
 
-    Private Sub OnProjectItemChanged(ByVal Item As EnvDTE.ProjectItem)
+    Private Sub OnProjectItemChanged(ByVal Item As EnvDTE.ProjectItem) Handles pItemsEvents.ItemAdded, pItemsEvents.ItemRemoved
         If Not controlTransparent Is Nothing Then
             controlTransparent.RebuildTree()
         End If
         CodeExtractor.ShowDialog = True
     End Sub
 
-    Private Sub OnProjectItemRenamed(ByVal Item As EnvDTE.ProjectItem, ByVal OldName As String)
+    Private Sub OnProjectItemRenamed(ByVal Item As EnvDTE.ProjectItem, ByVal OldName As String) Handles pItemsEvents.ItemRenamed
         If Not controlTransparent Is Nothing Then
             controlTransparent.RebuildTree()
         End If
@@ -653,7 +725,7 @@ Partial Public Class Connect
     End Sub
 
     'Remove event handler
-    Private Sub rptComplete(ByVal solution As EnvDTE.Project)
+    Private Sub rptComplete(ByVal solution As EnvDTE.Project) Handles sEvents.ProjectRemoved
         If Not controlTransparent Is Nothing Then
             controlTransparent.RebuildTree()
         End If
@@ -661,7 +733,7 @@ Partial Public Class Connect
     End Sub
 
     'rename event handler
-    Private Sub projRenamed(ByVal sln As Project, ByVal oldname As String)
+    Private Sub projRenamed(ByVal sln As Project, ByVal oldname As String) Handles sEvents.ProjectRenamed
         If Not controlTransparent Is Nothing Then
             controlTransparent.RebuildTree()
         End If

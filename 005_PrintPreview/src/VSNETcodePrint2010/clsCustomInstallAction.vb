@@ -12,7 +12,7 @@ Namespace VSNETcodePrint2010
 ''' This class provides custom install actions for the add-in setup.
 ''' </summary>
 ''' <remarks></remarks>
-<RunInstaller(True)> Partial Public Class clsCustomInstallAction
+<RunInstaller(True)> Public Class clsCustomInstallAction
     Inherits System.Configuration.Install.Installer
 
     Protected Overrides Sub Dispose( _

@@ -12,6 +12,12 @@ Public Class clsMessages
     Dim disposedValue As Boolean   ' to detect redundant calls
     Private storedDoc As IsolatedSettingsStore.StoredDocument
 
+    ''' <summary>
+    ''' The installer's messages: {0} is the add-in file, {1} the target folder, {2} the error.
+    ''' </summary>
+    Friend Const AddinInstall_FileDoesNotExist As String = "AddinInstall_FileDoesNotExist {0} {1}"
+    Friend Const Installer_CopyAddinFileError As String = "Installer_CopyAddinFileError {0} {1} {2}"
+
     ' IDisposable
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         ' A second Dispose call does nothing.
@@ -181,7 +187,7 @@ Public Class clsMessages
         Dim sPath As String = ""
 
         Try
-            sPath = IO.Path.Combine(CodeExtractor.GetAssemblyDirectory(), "")
+            sPath = IO.Path.Combine(CodeExtractor.GetAssemblyDirectory(), fileName)
 
             If IO.File.Exists(sPath) Then
                 ' Load replaces any previously loaded content; True is returned only after a
