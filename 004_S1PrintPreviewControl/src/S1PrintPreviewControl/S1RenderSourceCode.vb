@@ -34,6 +34,12 @@ Public Class S1RenderSourceCode
     Public Property AlternativeLineColor As Color = Color.Empty
     Public Property DrawConnectingLines As Boolean
     Public Property ConnectingLinesColor As Color = Color.Gray
+    ''' <summary>Width of the connecting lines in points.</summary>
+    Public Property ConnectingLinesThickness As Double = 0.5
+    ''' <summary>Opacity (0-255) of the shading of every other line.</summary>
+    Public Property AlternativeLineColorAlphaBlend As Integer = 255
+    ''' <summary>The current line sits one level to the left, so its connecting lines stop a level short.</summary>
+    Public Property IndentLeft As Boolean
     ''' <summary>The next outline marker shows a closed outline.</summary>
     Public Property isClosedOutline As Boolean
     ''' <summary>The next line is numbered 1 again.</summary>
@@ -116,7 +122,7 @@ Public Class S1RenderSourceCode
         mLineNumber += 1
         ' Every other line is shaded when a colour is given.
         If mLineCount Mod 2 = 0 AndAlso AlternativeLineColor.A > 0 Then
-            mLine.Style.BackColor = AlternativeLineColor
+            mLine.Style.BackColor = Color.FromArgb(Math.Max(0, Math.Min(255, AlternativeLineColorAlphaBlend)), AlternativeLineColor)
         End If
         If OutputLineNumbers Then
             ' Only every LineNumberIncrement-th number is printed, in a column of fixed width.
@@ -147,7 +153,7 @@ Public Class S1RenderSourceCode
         Dim indent As Double = mArea.MeasureText(Space(Math.Max(IndentSize, 1)), mLastStyle)
         Dim start As Double = If(OutputLineNumbers, mArea.MeasureText("000000 ", LineNumberStyle), 0)
 
-        For level As Integer = 1 To IndentLevel
+        For level As Integer = 1 To If(IndentLeft, IndentLevel - 1, IndentLevel)
             Dim top As Double = 0
             Dim height As Double = mLineHeight
             If level = IndentLevel AndAlso LineConnection = LineConnectionType.Open Then
@@ -159,7 +165,7 @@ Public Class S1RenderSourceCode
             Dim connector As New RenderEmpty()
             connector.X = New Unit(start + (level - 0.5) * indent, UnitTypeEnum.Twips)
             connector.Y = New Unit(top, UnitTypeEnum.Point)
-            connector.Width = New Unit(0.5, UnitTypeEnum.Point)
+            connector.Width = New Unit(ConnectingLinesThickness, UnitTypeEnum.Point)
             connector.Height = New Unit(height, UnitTypeEnum.Point)
             connector.Style.BackColor = ConnectingLinesColor
             mLine.Children.Add(connector)

@@ -142,7 +142,7 @@ Partial Friend Class SourceCodeRenderer
             End If
 
             If IsOutlinePrintable(m_Outline) Then
-                bannerText = VSNETcodePrint2010.ColorPicker.GetBannerText(m_Outline, ChrW(461), 398)
+                bannerText = m_Outline.BannerText
                 If TraceLogger2.MatchText(bannerText, LookupString(1345251956, 6L, 1), 552, 579) Then
                     bannerText = ResourceLookup.GetString(Nothing, Nothing, 1348464316, 1)
                     text = PrintOptionsForm.JoinStrings(text, ResourceLookup.GetString(Nothing, Nothing, 1348464315, 6), ChrW(173), 221)
@@ -230,8 +230,9 @@ Partial Friend Class SourceCodeRenderer
                 trimmed = item.GetText()
                 If item.GetFlag() Then
                     Obfuscation = True
+                Else
+                    Obfuscation = item.IsMarked()
                 End If
-                Obfuscation = item.IsMarked()
 
                 Select Case CInt(item.GetKind())
 
@@ -398,6 +399,7 @@ Partial Friend Class SourceCodeRenderer
                 If endOfLine Then Exit Do
 
                 errorContext = OutlinePrinter.DecodeString(4, Line, 2027932312)
+                m_LastElement = item
                 item = GetRenderItem(items, itemIndex)
             Loop
 

@@ -261,7 +261,7 @@ Namespace PrintPreview
                 ' For a printable outline the line's items are collected first. The banner text is
                 ' then appended as a single kind-4 item.
                 If IsOutlinePrintable(oCurrentOutline) Then
-                    sBanner = VSNETcodePrint2010.ColorPicker.GetBannerText(oCurrentOutline, ChrW(334), 269)
+                    sBanner = oCurrentOutline.BannerText
                     If TraceLogger2.MatchText(sBanner, SourceCodeRenderer.LookupString(1345251952, 13L, 5), 420, 463) Then
                         sBanner = ResourceLookup.GetString(Nothing, Nothing, 1348464318, 3)
                         sLine = sLine & ResourceLookup.GetString(Nothing, Nothing, 1348464316, 1)
@@ -495,6 +495,7 @@ Namespace PrintPreview
                     End Select
                     ' ProcStr is updated so that ShowError names the current stage.
                     ProcStr = OutlinePrinter.DecodeString(7, sHeader, 2027932315)
+                    lastElement = oItem
                     oItem = GetRenderItem(oItems, iItem)
                 Loop
             Catch ex As Exception
@@ -529,6 +530,22 @@ Namespace PrintPreview
             ReleaseResources(True)
             GC.SuppressFinalize(Me)
         End Sub
+
+        Friend Shared Function CountEntries(Of T0 As SortedList)(ByVal list As T0, ByVal key1 As Char, ByVal key2 As Char) As Integer
+            Return list.Count
+        End Function
+
+        Friend Shared Function FileInfoExists(ByVal info As System.IO.FileInfo, ByVal key1 As Integer, ByVal key2 As Char) As Boolean
+            Return info.Exists
+        End Function
+
+        Friend Shared Function GetExecutablePath(ByVal key1 As Char, ByVal key2 As Integer) As String
+            Return System.Windows.Forms.Application.ExecutablePath
+        End Function
+
+        Friend Shared Function GetTreeNode(Of T0 As System.Windows.Forms.TreeNodeCollection)(ByVal nodes As T0, ByVal index As Integer, ByVal key1 As Integer, ByVal key2 As Integer) As System.Windows.Forms.TreeNode
+            Return nodes(index)
+        End Function
 
         ''' <summary>
         ''' This is a plain field holder with no behaviour of its own.

@@ -143,6 +143,26 @@ Namespace PrintPreview
 
         End Function
 
+        Friend Shared Sub ClearSortedList(Of T0 As SortedList)(ByVal list As T0, ByVal key1 As Integer, ByVal key2 As Char)
+            list.Clear()
+        End Sub
+
+        Friend Shared Function ContainsSortedKey(Of T0 As SortedList, T1)(ByVal list As T0, ByVal key As T1, ByVal key1 As Integer, ByVal key2 As Integer) As Boolean
+            Return list.ContainsKey(key)
+        End Function
+
+        Friend Shared Function GetAssemblyVersion(Of T0 As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo)(ByVal info As T0, ByVal key1 As Integer, ByVal key2 As Char) As Version
+            Return info.Version
+        End Function
+
+        Friend Shared Function IsIdentifierChar(ByVal c As Char, ByVal key1 As Integer, ByVal key2 As Char) As Boolean
+            Return Char.IsLetterOrDigit(c)
+        End Function
+
+        Friend Shared Sub SetSelectedTab(Of T0 As TabControl)(ByVal tabs As T0, ByVal index As Integer, ByVal key1 As Integer, ByVal key2 As Integer)
+            tabs.SelectedIndex = index
+        End Sub
+
         Friend NotInheritable Class PreviewOptionsForm
             Friend components As System.ComponentModel.IContainer
             Friend filterTextBox As TextBox

@@ -44,6 +44,41 @@ Namespace PrintPreview
             End Get
         End Property
 
+        Friend Shared Function GetBufferText(ByVal builder As System.Text.StringBuilder, ByVal key1 As Char, ByVal key2 As Integer) As String
+            Return builder.ToString()
+        End Function
+
+        Friend Shared Function GetBuilderText(ByVal builder As System.Text.StringBuilder, ByVal key1 As Char, ByVal key2 As Integer) As String
+            Return builder.ToString()
+        End Function
+
+        ''' <summary>
+        ''' The colour is the system's text colour, black on a printed page.
+        ''' </summary>
+        Friend Shared Function GetColor(ByVal key1 As Integer, ByVal key2 As Integer) As System.Drawing.Color
+            Return System.Drawing.SystemColors.ControlText
+        End Function
+
+        Friend Shared Function GetHandCursor(ByVal key1 As Integer, ByVal key2 As Integer) As System.Windows.Forms.Cursor
+            Return System.Windows.Forms.Cursors.Hand
+        End Function
+
+        Friend Shared Function GetSelectedItem(Of T0 As System.Windows.Forms.ListBox)(ByVal list As T0, ByVal key1 As Char, ByVal key2 As Integer) As Object
+            Return list.SelectedItem
+        End Function
+
+        Friend Shared Sub SetAlternativeLineColorAlphaBlend(Of T0 As S1PrintPreviewControl.S1RenderSourceCode)(ByVal source As T0, ByVal value As Integer, ByVal key1 As Integer, ByVal key2 As Integer)
+            source.AlternativeLineColorAlphaBlend = value
+        End Sub
+
+        Friend Shared Sub SetConnectingLinesThickness(Of T0 As S1PrintPreviewControl.S1RenderSourceCode)(ByVal source As T0, ByVal value As Integer, ByVal key1 As Integer, ByVal key2 As Char)
+            source.ConnectingLinesThickness = value
+        End Sub
+
+        Friend Shared Sub SetDocument(Of T0 As S1PrintPreviewControl.S1MultiDocument, T1 As S1PrintPreviewControl.S1PrintPreviewControl)(ByVal control As T1, ByVal document As T0, ByVal key1 As Integer, ByVal key2 As Integer)
+            control.Document = document
+        End Sub
+
         ''' <summary>
         ''' The constructor sets nothing, so every field starts as Nothing or False.
         ''' </summary>

@@ -19,6 +19,21 @@ Namespace PrintPreview
             Return "s" & (id Xor key)
         End Function
 
+        Friend Shared Function CountChars(Of T0 As Class)(ByVal text As T0, ByVal key1 As Integer, ByVal key2 As Integer) As Integer
+            Return Len(CStr(CObj(text)))
+        End Function
+
+        Friend Shared Function GetPageLayout(Of T0 As C1.C1Preview.C1PrintDocument)(ByVal document As T0, ByVal key1 As Integer, ByVal key2 As Integer) As C1.C1Preview.PageLayout
+            Return document.PageLayout
+        End Function
+
+        ''' <summary>
+        ''' The number is an OLE colour, red in the low byte.
+        ''' </summary>
+        Friend Shared Function ToColor(ByVal number As Integer, ByVal key1 As Integer, ByVal key2 As Char) As System.Drawing.Color
+            Return System.Drawing.ColorTranslator.FromOle(number)
+        End Function
+
         Private firstFlag As Boolean
         Private scanner As TextScanner
         Private firstCounter As Integer = 0
@@ -37,7 +52,7 @@ Namespace PrintPreview
         ''' </summary>
         Friend Function IsOutlineVisible(ByVal outline As Outline) As Boolean
             Dim result As Boolean = False
-            If (outline Is Nothing) = False AndAlso (outline.Collapsed And Not CodeExtractor.ConnectContext.CommandRouter.ExpandCollapsed) Then result = True
+            If (outline Is Nothing) = False AndAlso (outline.IsCollapsed And Not CodeExtractor.ConnectContext.CommandRouter.ExpandCollapsed) Then result = True
 
             Return result
         End Function

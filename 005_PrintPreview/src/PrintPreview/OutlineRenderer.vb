@@ -211,6 +211,30 @@ Public Class OutlineRenderer
         Return AboutDialog.GetPrintDocument(_renderSource, 586, 624).getStyle(c)
     End Function
 
+    Friend Shared Sub AddRenderObject(Of T0 As C1.C1Preview.RenderObjectCollection, T1 As C1.C1Preview.RenderObject)(ByVal children As T0, ByVal item As T1, ByVal key1 As Char, ByVal key2 As Integer)
+        children.Add(item)
+    End Sub
+
+    Friend Shared Function GetLastWriteTime(Of T0 As Class)(ByVal path As T0, ByVal key1 As Integer, ByVal key2 As Integer) As Date
+        Return System.IO.File.GetLastWriteTime(CStr(CObj(path)))
+    End Function
+
+    Friend Shared Function MatchesText(Of T0 As Class, T1 As Class)(ByVal first As T0, ByVal second As T1, ByVal comparison As StringComparison, ByVal key1 As Integer, ByVal key2 As Char) As Boolean
+        Return String.Equals(CStr(CObj(first)), CStr(CObj(second)), comparison)
+    End Function
+
+    Friend Shared Sub SetTrace(Of T0 As S1PrintPreviewControl.S1RenderSourceCode)(ByVal source As T0, ByVal value As Boolean, ByVal key1 As Char, ByVal key2 As Integer)
+        source.Trace = value
+    End Sub
+
+    Friend Shared Sub TrimList(Of T0 As ArrayList)(ByVal list As T0, ByVal key1 As Char, ByVal key2 As Integer)
+        list.TrimToSize()
+    End Sub
+
+    Friend Shared Sub WaitForEvents(ByVal key1 As Char, ByVal key2 As Char)
+        Application.DoEvents()
+    End Sub
+
     ''' <summary>
     ''' The New initializer runs before the constructor body, so _state exists when Cipher is
     ''' assigned.

@@ -111,7 +111,7 @@ Namespace PrintPreview
 			If outlineItem Is Nothing Then
 				Return result
 			Else
-				If outlineItem.Collapsed And Not CodeExtractor.ConnectContext.CommandRouter.IsCancelled Then
+				If outlineItem.IsCollapsed And Not CodeExtractor.ConnectContext.CommandRouter.IsCancelled Then
 					result = True
 				End If
 				Return result
@@ -380,7 +380,7 @@ Namespace PrintPreview
 							' A Literal needs a collapsed, printable outline and a matching
 							' scanner. In that case two more characters are taken. Otherwise the
 							' single character is a Number.
-							If IsPrintable(outlineItem) And state.Source.Equals(StringDecryptor.LookupString(7, GetType(TokenParser.ParseState), 272578952)) Then
+							If IsPrintable(outlineItem) And state.Source.StartsWithNext(StringDecryptor.LookupString(7, GetType(TokenParser.ParseState), 272578952)) Then
 								token = state.Source.Read()
 								sb.Append(token)
 								token = state.Source.Read()
@@ -525,6 +525,14 @@ Namespace PrintPreview
 		End Sub	'Dispose
 
 #End Region
+
+		Friend Shared Function FormatText(Of T0 As Class, T1, T2)(ByVal format As T0, ByVal arg0 As T1, ByVal arg1 As T2, ByVal key1 As Char, ByVal key2 As Integer) As String
+			Return String.Format(CStr(CObj(format)), CObj(arg0), CObj(arg1))
+		End Function
+
+		Friend Shared Function GetAttributeValue(Of T0 As System.Xml.XmlNode)(ByVal node As T0, ByVal key1 As Char, ByVal key2 As Char) As String
+			Return node.Value
+		End Function
 
 		<System.Runtime.InteropServices.StructLayout(System.Runtime.InteropServices.LayoutKind.Auto)> _
 		Structure WriterState

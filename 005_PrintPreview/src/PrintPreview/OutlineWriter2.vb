@@ -604,6 +604,30 @@ Finish:
             End Try
         End Sub
 
+        Friend Shared Sub ClearTable(Of T0 As Hashtable)(ByVal table As T0, ByVal key1 As Integer, ByVal key2 As Integer)
+            table.Clear()
+        End Sub
+
+        Friend Shared Function ColorToHtml(ByVal color As System.Drawing.Color, ByVal key1 As Char, ByVal key2 As Char) As String
+            Return System.Drawing.ColorTranslator.ToHtml(color)
+        End Function
+
+        Friend Shared Function GetChildNodes(Of T0 As System.Windows.Forms.TreeNode)(ByVal node As T0, ByVal key1 As Integer, ByVal key2 As Integer) As System.Windows.Forms.TreeNodeCollection
+            Return node.Nodes
+        End Function
+
+        Friend Shared Function GetIndentSize(Of T0 As S1RenderSourceCode)(ByVal source As T0, ByVal key1 As Char, ByVal key2 As Integer) As Integer
+            Return source.IndentSize
+        End Function
+
+        Friend Shared Sub SetBreakAfter(Of T0 As C1.C1Preview.RenderObject)(ByVal item As T0, ByVal value As C1.C1Preview.BreakEnum, ByVal key1 As Integer, ByVal key2 As Char)
+            item.BreakAfter = value
+        End Sub
+
+        Friend Shared Sub SetIndentLeft(Of T0 As S1RenderSourceCode)(ByVal source As T0, ByVal value As Boolean, ByVal key1 As Char, ByVal key2 As Integer)
+            source.IndentLeft = value
+        End Sub
+
         ''' <summary>
         ''' Holds a piece of text together with the render area it is paired with. It contains no
         ''' logic of its own.

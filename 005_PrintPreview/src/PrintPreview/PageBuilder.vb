@@ -468,7 +468,7 @@ Namespace PrintPreview
                                             Case VSLangProj.prjReferenceType.prjReferenceTypeAssembly
                                                 s = "Assembly"
                                             Case VSLangProj.prjReferenceType.prjReferenceTypeActiveX
-                                                s = "Assembly"
+                                                s = "ActiveX"
                                         End Select
                                         ' The version is shown as Major.Minor.Build.Revision, for
                                         ' example 4.0.0.0.
@@ -531,6 +531,45 @@ Namespace PrintPreview
         Friend Sub New()
             m_Context.Text = ""
             m_RowIndex = 0
+        End Sub
+
+        Friend Shared Function ConvertToBool(Of T0)(ByVal value As T0, ByVal key1 As Integer, ByVal key2 As Integer) As Boolean
+            Return CBool(CObj(value))
+        End Function
+
+        Friend Shared Function DirectoryInfoExists(ByVal info As System.IO.DirectoryInfo, ByVal key1 As Integer, ByVal key2 As Char) As Boolean
+            Return info.Exists
+        End Function
+
+        Friend Shared Function GetCaptureValue(Of T0 As System.Text.RegularExpressions.Capture)(ByVal capture As T0, ByVal key1 As Integer, ByVal key2 As Integer) As String
+            Return capture.Value
+        End Function
+
+        Friend Shared Function GetPrintDocument(Of T0 As S1RenderArea)(ByVal area As T0, ByVal key1 As Integer, ByVal key2 As Integer) As S1PrintDocument
+            Return area.S1PrintDocument
+        End Function
+
+        Friend Shared Function GetSelectedItem(Of T0 As ComboBox)(ByVal combo As T0, ByVal key1 As Integer, ByVal key2 As Char) As Object
+            Return combo.SelectedItem
+        End Function
+
+        ''' <summary>
+        ''' Drops the leading and trailing spaces; Nothing gives an empty text.
+        ''' </summary>
+        Friend Shared Function NormalizeText(Of T0 As Class)(ByVal text As T0, ByVal key1 As Integer, ByVal key2 As Integer) As String
+            Return Trim(CStr(CObj(text)))
+        End Function
+
+        Friend Shared Sub SetColorMode(Of T0 As clsFonts)(ByVal fonts As T0, ByVal value As Boolean, ByVal key1 As Char, ByVal key2 As Integer)
+            fonts.ColorMode = value
+        End Sub
+
+        Friend Shared Sub SetItemHeight(Of T0 As ComboBox)(ByVal combo As T0, ByVal value As Integer, ByVal key1 As Integer, ByVal key2 As Integer)
+            combo.ItemHeight = value
+        End Sub
+
+        Friend Shared Sub SetSelectionStart(Of T0 As TextBoxBase)(ByVal box As T0, ByVal value As Integer, ByVal key1 As Char, ByVal key2 As Char)
+            box.SelectionStart = value
         End Sub
 
         ''' <summary>

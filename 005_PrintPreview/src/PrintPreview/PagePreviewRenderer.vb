@@ -14,7 +14,7 @@ Namespace PrintPreview
         Private sortedItems As SortedList
         Private indentCount As Integer
         Private indexBuilder As PrintIndexBuilder
-        Private formatter As OutlineFormatter
+        Private formatter As OutlineWriter2
         Private lastElement As CodeExtractor.CodeElement2
         Private session As ParseSession
         Private disposed As Boolean
@@ -44,7 +44,7 @@ Namespace PrintPreview
             Me.state.SortedIndex = outlines
             isNewReport = False
             Me.state.IsEnabled = False
-            formatter = New OutlineFormatter
+            formatter = New OutlineWriter2
             session = New ParseSession
         End Sub
 
@@ -200,10 +200,7 @@ Namespace PrintPreview
                 If CodeExtractor.IsEnabled Then
                     Return
                 End If
-                ' Only kind 4 wraps the text to the provider's maximum line length.
-                If kind = CType(4, TokenParser.KeyBeta) Then
-                    line = CodeExtractor.WrapText(text, CodeExtractor.Provider.GetMaxLineLength(), CType(9, TokenParser.KeyBeta))
-                End If
+                line = CodeExtractor.WrapText(text, CodeExtractor.Provider.GetMaxLineLength(), CType(9, TokenParser.KeyBeta))
                 state.CurrentStyle = GetStyle(CType(6, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
 
                 If Not isFlushing Then
@@ -233,9 +230,9 @@ Namespace PrintPreview
                         Next
                         chars = CharBuffer.ToChars(Of String)(trimmed, 272, 317)
                         position = 0
-                        Dim parser As New OutlineFormatter
-                        parser.ParseTokens(kind, chars, position, items, inComment, inString, element, forceNew, state.OutlineNode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 96, 107), OutlineWriter2.GetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, "y"c, 13))
-                        state.IsEnabled = formatter.IsBusy()
+                        Dim parser As New OutlineWriter2
+                        parser.WriteEntry(kind, chars, position, items, inComment, inString, element, forceNew, state.OutlineNode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 96, 107), OutlineWriter2.GetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, "y"c, 13))
+                        state.IsEnabled = formatter.IsActive()
                         Return
                     ElseIf TraceLogger2.MatchText(Of String, String)(trimmed, SourceCodeRenderer.LookupString(1345251393, 7L, 5), 401, 509) Then
                         Dim parts(6) As String
@@ -295,12 +292,12 @@ Namespace PrintPreview
                 End If
 
                 If IsOutlinePrintable(state.OutlineNode) Then
-                    banner = VSNETcodePrint2010.ColorPicker.GetBannerText(Of OutlinesSupport.Outline)(state.OutlineNode, "ʘ"c, 731)
+                    banner = state.OutlineNode.BannerText
                     If TraceLogger2.MatchText(Of String, String)(banner, SourceCodeRenderer.LookupString(1345251957, 7L, 0), 210, 185) Then
                         line = PrintOptionsForm.JoinStrings(Of String, String)(line, ResourceLookup.GetText(Nothing, Nothing, 1348464319, 2), ChrW(&H13), 99)
                         chars = CharBuffer.ToChars(Of String)(line, 942, 899)
                         position = 0
-                        formatter.ParseTokens(kind, chars, position, items, inComment, inString, element, forceNew, state.OutlineNode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 577, 586), OutlineWriter2.GetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, "ϡ"c, 917))
+                        formatter.WriteEntry(kind, chars, position, items, inComment, inString, element, forceNew, state.OutlineNode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 577, 586), OutlineWriter2.GetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, "ϡ"c, 917))
                     Else
                         ' The banner replaces the line and is padded to the line's indent. It
                         ' becomes a single kind 4 item, so the original text is not parsed.
@@ -319,18 +316,18 @@ Namespace PrintPreview
                 Else
                     chars = CharBuffer.ToChars(Of String)(line, 653, 672)
                     position = 0
-                    formatter.ParseTokens(kind, chars, position, items, inComment, inString, element, forceNew, state.OutlineNode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 520, 515), OutlineWriter2.GetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, "ɫ"c, 543))
+                    formatter.WriteEntry(kind, chars, position, items, inComment, inString, element, forceNew, state.OutlineNode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 520, 515), OutlineWriter2.GetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, "ɫ"c, 543))
                 End If
 
                 ' When the router is inactive, a line whose first item is a comment (kind 5) is
                 ' not drawn at all.
                 If Not CodeExtractor.Provider.Router.IsActive Then
                     index = -1
-                    item = GetRenderItem(items, index)
-                    If item.Kind <> CType(3, CodeExtractor.CodeItemKind) Then
-                        If item.Kind = CType(5, CodeExtractor.CodeItemKind) Then
-                            Return
-                        End If
+                    Do
+                        item = GetRenderItem(items, index)
+                    Loop While item.Kind = CType(3, CodeExtractor.CodeItemKind)
+                    If item.Kind = CType(5, CodeExtractor.CodeItemKind) Then
+                        Return
                     End If
                 End If
 
@@ -525,6 +522,7 @@ Namespace PrintPreview
                         End Select
                     End If
                     errorContext = OutlinePrinter.DecodeString(3, Nothing, 2027932319)
+                    lastElement = item
                     item = GetRenderItem(items, index)
                 Loop
             Catch ex As Exception

@@ -177,6 +177,33 @@ Friend NotInheritable Class PreviewPresenter
 
 #End Region
 
+    ''' <summary>
+    ''' Drops the given characters from the end of the text, or the white space when none are given.
+    ''' </summary>
+    Friend Shared Function CharTable(Of T0 As Class)(ByVal text As T0, ByVal chars As Char(), ByVal key1 As Integer, ByVal key2 As Char) As String
+        Return CStr(CObj(text)).TrimEnd(chars)
+    End Function
+
+    Friend Shared Function ColorHelper(ByVal color As System.Drawing.Color, ByVal key1 As Integer, ByVal key2 As Integer) As Byte
+        Return color.G
+    End Function
+
+    Friend Shared Function CompareStrings(Of T0 As Class, T1 As Class)(ByVal first As T0, ByVal second As T1, ByVal ignoreCase As Boolean, ByVal key1 As Integer, ByVal key2 As Integer) As Integer
+        Return String.Compare(CStr(CObj(first)), CStr(CObj(second)), ignoreCase)
+    End Function
+
+    Friend Shared Function GetReserved(Of T0 As S1PrintDocument)(ByVal document As T0, ByVal key1 As Char, ByVal key2 As Char) As Boolean
+        Return document.Reserved
+    End Function
+
+    Friend Shared Function GetTabPages(Of T0 As System.Windows.Forms.TabControl)(ByVal tabs As T0, ByVal key1 As Integer, ByVal key2 As Integer) As System.Windows.Forms.TabControl.TabPageCollection
+        Return tabs.TabPages
+    End Function
+
+    Friend Shared Sub SetMarkupProcessing(Of T0 As S1RenderSourceCode)(ByVal source As T0, ByVal value As Boolean, ByVal key1 As Char, ByVal key2 As Integer)
+        source.MarkupProcessing = value
+    End Sub
+
     Friend NotInheritable Class ControlBundle
         Friend Table As Collections.Hashtable
         Friend SolutionEvents As EnvDTE.SolutionEvents

@@ -401,7 +401,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
             ' Both renderers take their copy of recentFiles here, so anything meant to reach them
             ' must be in the list before these calls.
-            codeRenderer.CopyEntries(recentFiles)
+            codeRenderer.CopyEntries = recentFiles
             previewRenderer.CopyOutlineEntries(recentFiles)
 
             ' Starting at vsCMElementClass means the first sample line without a marker is

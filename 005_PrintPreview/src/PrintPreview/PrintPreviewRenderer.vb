@@ -167,12 +167,15 @@ Friend NotInheritable Class PrintPreviewRenderer : Inherits OutlineRenderer : Im
             ' No output at all while CodeExtractor.IsEnabled is set.
             If CodeExtractor.IsEnabled Then Exit Sub
 
-            ' Visual Basic and C#/C++ wrap to different widths taken from the provider.
+            ' C#/C++ wrap to the alternate width taken from the provider, the other languages to
+            ' the line width.
             Select Case language
                 Case TokenParser.KeyBeta.VisualBasic
                     lineBody = CodeExtractor.WrapText(lineText, CodeExtractor.Provider.GetLineWidth(), TokenParser.KeyBeta.PlainText)
                 Case TokenParser.KeyBeta.CSharp, TokenParser.KeyBeta.CPlusPlus
                     lineBody = CodeExtractor.WrapText(lineText, CodeExtractor.Provider.GetAlternateLineWidth(), TokenParser.KeyBeta.PlainText)
+                Case Else
+                    lineBody = CodeExtractor.WrapText(lineText, CodeExtractor.Provider.GetLineWidth(), TokenParser.KeyBeta.PlainText)
             End Select
 
             _currentStyle = Me.GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.Code)
@@ -251,7 +254,7 @@ Friend NotInheritable Class PrintPreviewRenderer : Inherits OutlineRenderer : Im
             ' A printable outline replaces the whole line with its banner. The banner is emitted
             ' as a single Heading item, indented to the same column as the source line.
             If IsOutlinePrintable(_currentOutline) Then
-                bannerText = VSNETcodePrint2010.ColorPicker.GetBannerText(_currentOutline, ChrW(&H36A), 809)
+                bannerText = _currentOutline.BannerText
                 If TraceLogger2.MatchText(bannerText, SourceCodeRenderer.LookupString(1345251953, 9L, 4), 500, 415) Then
                     bannerText = ResourceLookup.GetText(Nothing, Nothing, 1348464316, 1)
                     lineBody = PrintOptionsForm.JoinStrings(lineBody, ResourceLookup.GetText(Nothing, Nothing, 1348464317, 0), "+"c, 91)
@@ -283,12 +286,14 @@ Friend NotInheritable Class PrintPreviewRenderer : Inherits OutlineRenderer : Im
                 _outlineWriter.WriteEntry(language, bodyChars, bodyPos, items, isNewLine, continued, elementKind, inBlock, _currentOutline, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(_sourceCode, 87, 92), OutlineWriter2.GetIndentSize(_sourceCode, ChrW(&H289), 765))
             End If
 
-            ' When the router is inactive, a line whose first item is plain text or a comment is
-            ' not drawn at all.
+            ' When the router is inactive, a line whose first item after the leading white space is
+            ' a comment is not drawn at all.
             If Not CodeExtractor.Provider.Router.IsActive Then
                 itemIndex = -1
-                item = GetRenderItem(items, itemIndex)
-                If item.Kind = CodeExtractor.CodeItemKind.Text OrElse item.Kind = CodeExtractor.CodeItemKind.Comment Then
+                Do
+                    item = GetRenderItem(items, itemIndex)
+                Loop While item.Kind = CodeExtractor.CodeItemKind.Text
+                If item.Kind = CodeExtractor.CodeItemKind.Comment Then
                     Exit Sub
                 End If
             End If
@@ -322,7 +327,7 @@ Friend NotInheritable Class PrintPreviewRenderer : Inherits OutlineRenderer : Im
                                 If DirectCast(parsed, ParseOptions).IsLocked Then
                                     ParseSession.ApplyLineConnection(_sourceCode, S1PrintPreviewControl.BasPrintPreviewMain.LineConnectionType.Open, ChrW(&H18C), 419)
                                 ElseIf DirectCast(parsed, ParseOptions).IsReadOnly Then
-                                    ParseSession.ApplyLineConnection(_sourceCode, S1PrintPreviewControl.BasPrintPreviewMain.LineConnectionType.Close, ChrW(&H363), 844)
+                                    ParseSession.ApplyLineConnection(_sourceCode, S1PrintPreviewControl.BasPrintPreviewMain.LineConnectionType.OpenClose, ChrW(&H363), 844)
                                     TraceLogger2.SetIndentLevel(_sourceCode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(_sourceCode, 675, 680) - 1, ChrW(&H108), ChrW(&H17C))
                                 ElseIf DirectCast(parsed, ParseOptions).IsHidden Then
                                     ParseSession.ApplyLineConnection(_sourceCode, S1PrintPreviewControl.BasPrintPreviewMain.LineConnectionType.Last, ChrW(&HC0), 239)
@@ -355,8 +360,9 @@ Friend NotInheritable Class PrintPreviewRenderer : Inherits OutlineRenderer : Im
                 workText = item.Text
                 If item.NewLine Then
                     isNewLine = True
+                Else
+                    isNewLine = item.LineStart
                 End If
-                isNewLine = item.LineStart
                 itemKind = item.Kind
 
                 Select Case itemKind
@@ -517,6 +523,7 @@ Friend NotInheritable Class PrintPreviewRenderer : Inherits OutlineRenderer : Im
                 ' errorContext is updated per phase, so a reported error shows how far rendering
                 ' got. Output already added stays in the document.
                 errorContext = OutlinePrinter.DecodeString(8, elementName, 2027932308)
+                _lastElement = item
                 item = GetRenderItem(items, itemIndex)
             Loop
         Catch ex As Exception

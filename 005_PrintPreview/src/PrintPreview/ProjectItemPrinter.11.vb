@@ -219,11 +219,11 @@ Namespace PrintPreview
                         If CodeExtractor.IsTestProject(CodeExtractor.ActiveProject) Or intOverride = 8 Then
                             _state.Owner.EmitRow(strLine, vsCMElement.vsCMElementOther, ResourceLookup.GetString(Nothing, Nothing, 1348464055, 3), False, True, False, False, False, False, _printCursor, CodeExtractor.ConnectContext.CommandRouter.IsEnabled)
                         ElseIf CodeExtractor.IsWebProject(CodeExtractor.ActiveProject) Or intOverride = 9 Then
-                            _state.Cache.RenderLine(CType(1, TokenParser.KeyBeta), CodeExtractor.PageCount, strLine, vsCMElement.vsCMElementOther, ResourceLookup.GetString(Nothing, Nothing, 1348464055, 3), blnFirst, blnLast, False, False, True, _printCursor, CodeExtractor.ConnectContext.CommandRouter.IsEnabled)
+                            _state.Cache.RenderItem(CType(1, TokenParser.KeyBeta), CodeExtractor.PageCount, strLine, vsCMElement.vsCMElementOther, ResourceLookup.GetString(Nothing, Nothing, 1348464055, 3), blnFirst, blnLast, False, False, True, _printCursor, CodeExtractor.ConnectContext.CommandRouter.IsEnabled)
                         ElseIf CodeExtractor.IsModelProject(CodeExtractor.ActiveProject) Or intOverride = 11 Then
-                            _state.Cache.RenderLine(CType(5, TokenParser.KeyBeta), CodeExtractor.PageCount, strLine, vsCMElement.vsCMElementOther, ResourceLookup.GetString(Nothing, Nothing, 1348464053, 1), blnFirst, blnLast, False, False, True, _printCursor, CodeExtractor.ConnectContext.CommandRouter.IsEnabled)
+                            _state.Cache.RenderItem(CType(5, TokenParser.KeyBeta), CodeExtractor.PageCount, strLine, vsCMElement.vsCMElementOther, ResourceLookup.GetString(Nothing, Nothing, 1348464053, 1), blnFirst, blnLast, False, False, True, _printCursor, CodeExtractor.ConnectContext.CommandRouter.IsEnabled)
                         ElseIf CodeExtractor.IsSetupProject(CodeExtractor.ActiveProject) Or intOverride = 11 Then
-                            _state.Cache.RenderLine(CType(8, TokenParser.KeyBeta), CodeExtractor.PageCount, strLine, vsCMElement.vsCMElementOther, ResourceLookup.GetString(Nothing, Nothing, 1348464055, 3), blnFirst, blnLast, False, False, True, _printCursor, CodeExtractor.ConnectContext.CommandRouter.IsEnabled)
+                            _state.Cache.RenderItem(CType(8, TokenParser.KeyBeta), CodeExtractor.PageCount, strLine, vsCMElement.vsCMElementOther, ResourceLookup.GetString(Nothing, Nothing, 1348464055, 3), blnFirst, blnLast, False, False, True, _printCursor, CodeExtractor.ConnectContext.CommandRouter.IsEnabled)
                         End If
                     Next
                 End If

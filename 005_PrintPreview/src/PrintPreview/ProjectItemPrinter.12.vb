@@ -243,7 +243,7 @@ Namespace PrintPreview
                         _renderSource.IndentSize = CodeExtractor.Provider.GetCppIndent()
                         strLine = GetLineText(objEditPoint, intLine)
                         strLine = NormalizeText(strLine) & OutlinePrinter.DecodeString(7, Nothing, 2027932071)
-                        _fallbackWriter.WriteLine(TokenParser.KeyBeta.Native, intLine, strLine, enuKind, strLine, blnHeader, blnComment, False, False, True, _printCursor, CodeExtractor.Provider.Options.ColorKeywords)
+                        _fallbackWriter.RenderToken(TokenParser.KeyBeta.Native, intLine, strLine, enuKind, strLine, blnHeader, blnComment, False, False, True, _printCursor, CodeExtractor.Provider.Options.ColorKeywords)
                     End If
 
                     If IsOutlineAvailable() Then

@@ -143,7 +143,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                         Me.ApplyPrintSettings(doc)
                         AddWatermark(doc)
                         BuildStyledTable(doc)
-                        doc.Body.Children.Add(_state.Context.Format(doc))
+                        doc.Body.Children.Add(_state.Context.BuildRenderArea(doc))
                         GetMultiDocument().AddDocument(doc)
                     End If
                     Exit Sub

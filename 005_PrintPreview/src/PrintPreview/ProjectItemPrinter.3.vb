@@ -43,7 +43,7 @@ Namespace PrintPreview
             result = False
             If _state.CurrentOutline IsNot Nothing Then
                 ' True only when an outline exists, is collapsed and outlines are not suppressed.
-                If _state.CurrentOutline.Collapsed And Not CodeExtractor.Provider.CommandRouter.SuppressOutlines Then
+                If _state.CurrentOutline.IsCollapsed And Not CodeExtractor.Provider.CommandRouter.SuppressOutlines Then
                     result = True
                 End If
             End If

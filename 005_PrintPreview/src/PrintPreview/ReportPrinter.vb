@@ -239,6 +239,10 @@ Namespace PrintPreview
             Return form.ShowDialog(owner)
         End Function
 
+        Friend Shared Sub SetControlCursor(Of TControl As Control, TCursor)(ByVal control As TControl, ByVal cursor As TCursor, ByVal key As Integer, ByVal seed As Char)
+            control.Cursor = CType(CObj(cursor), Cursor)
+        End Sub
+
         ''' <summary>
         ''' The constructor leaves all three tables Nothing, so each one must be assigned before
         ''' use.
