@@ -191,6 +191,43 @@ Friend NotInheritable Class ConfigReader
     End Function
 #End Region
 
+    ''' <summary>
+    ''' 1 (the key pair's XOR less 111): text contains pattern; any other value: text is Like the
+    ''' pattern (wildcards * ? # and [list]).
+    ''' </summary>
+    Friend Shared Function MatchesText(Of T0 As Class, T1 As Class)(ByVal text As T0, ByVal pattern As T1, ByVal key1 As Integer, ByVal key2 As Char) As Boolean
+        Select Case (key1 Xor AscW(key2)) - 111
+            Case 1
+                Return InStr(CStr(CObj(text)), CStr(CObj(pattern))) > 0
+            Case Else
+                Return CStr(CObj(text)) Like CStr(CObj(pattern))
+        End Select
+    End Function
+
+    Friend Shared Function LookupSortedValue(Of T0, T1 As SortedList)(ByVal list As T1, ByVal key As T0, ByVal key1 As Char, ByVal key2 As Char) As Object
+        Return list(key)
+    End Function
+
+    ''' <summary>
+    ''' 0 (the key pair's XOR less 86) stops the combo's drawing while it is filled; 1 draws it again.
+    ''' </summary>
+    Friend Shared Sub RefreshComboBox(ByVal combo As ComboBox, ByVal key1 As Integer, ByVal key2 As Integer)
+        Select Case (key1 Xor key2) - 86
+            Case 0
+                combo.BeginUpdate()
+            Case 1
+                combo.EndUpdate()
+        End Select
+    End Sub
+
+    Friend Shared Sub SetPrinter(ByVal document As S1PrintPreviewControl.S1PrintDocument, ByVal printerName As String, ByVal key1 As Char, ByVal key2 As Char)
+        document.Printer = printerName
+    End Sub
+
+    Friend Shared Function GetListKeyAt(ByVal list As SortedList, ByVal index As Integer, ByVal key1 As Char, ByVal key2 As Integer) As Object
+        Return list.GetKey(index)
+    End Function
+
     Friend Structure BitSlot
         Friend FirstIndex As Byte
         Friend FirstBit As Byte

@@ -135,6 +135,17 @@ Namespace PrintPreview
         End Function
 
         ''' <summary>
+        ''' The renderers' names for TryReadEntry: whether the word is in the language's table.
+        ''' </summary>
+        Friend Function IsKeyword(ByVal key As String, ByVal section As TokenParser.KeyBeta) As Boolean
+            Return TryReadEntry(key, section)
+        End Function
+
+        Friend Function IsKnownIdentifier(ByVal key As String, ByVal section As TokenParser.KeyBeta) As Boolean
+            Return TryReadEntry(key, section)
+        End Function
+
+        ''' <summary>
         ''' Reads the XML file for one section from the assembly directory and adds each valid node
         ''' to that section's table, keyed by its setting text.
         ''' </summary>

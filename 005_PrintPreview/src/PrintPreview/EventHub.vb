@@ -50,6 +50,38 @@ Namespace PrintPreview
             reader = Nothing
         End Sub
 
+        Friend Sub AddStartHandler(ByVal handler As StartHandler)
+            AddHandler Started, handler
+        End Sub
+
+        Friend Sub RemoveStartHandler(ByVal handler As StartHandler)
+            RemoveHandler Started, handler
+        End Sub
+
+        Friend Sub AddChangeHandler(ByVal handler As ChangeHandler)
+            AddHandler Changed, handler
+        End Sub
+
+        Friend Sub RemoveChangeHandler(ByVal handler As ChangeHandler)
+            RemoveHandler Changed, handler
+        End Sub
+
+        Friend Sub AddProgressHandler(ByVal handler As ProgressHandler)
+            AddHandler Progress, handler
+        End Sub
+
+        Friend Sub RemoveProgressHandler(ByVal handler As ProgressHandler)
+            RemoveHandler Progress, handler
+        End Sub
+
+        Friend Sub AddFinishHandler(ByVal handler As FinishHandler)
+            AddHandler Finished, handler
+        End Sub
+
+        Friend Sub RemoveFinishHandler(ByVal handler As FinishHandler)
+            RemoveHandler Finished, handler
+        End Sub
+
         Friend Shared Sub SetTreeNodeImage(Of T0 As TreeNode)(ByVal node As T0, ByVal imageIndex As Integer, ByVal key1 As Short, ByVal key2 As Integer)
             node.SelectedImageIndex = imageIndex
         End Sub

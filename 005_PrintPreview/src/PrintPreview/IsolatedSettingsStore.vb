@@ -266,5 +266,29 @@ Namespace PrintPreview
             End Try
         End Sub
 
+        ''' <summary>
+        ''' Black, for what prints without colour (the key pair's XOR less 14 is 0); 3 gives the grey
+        ''' that a reset line colour starts from.
+        ''' </summary>
+        Friend Shared Function GetColor(ByVal key1 As Integer, ByVal key2 As Integer) As System.Drawing.Color
+            Select Case (key1 Xor key2) - 14
+                Case 3
+                    Return System.Drawing.Color.Gray
+                Case Else
+                    Return System.Drawing.Color.Black
+            End Select
+        End Function
+
+        Friend Shared Function GetFileLength(Of T0 As Class)(ByVal fileName As T0, ByVal key1 As Integer, ByVal key2 As Integer) As Long
+            Return FileLen(DirectCast(CObj(fileName), String))
+        End Function
+
+        ''' <summary>
+        ''' The element of instance at the arguments, found at run time as instance(arguments).
+        ''' </summary>
+        Friend Shared Function GetIndexedValue(Of T0)(ByVal instance As T0, ByVal arguments As Object(), ByVal argumentNames As String(), ByVal key1 As Char, ByVal key2 As Integer) As Object
+            Return Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateIndexGet(instance, arguments, argumentNames)
+        End Function
+
     End Class
 End Namespace

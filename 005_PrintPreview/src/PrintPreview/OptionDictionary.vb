@@ -35,6 +35,26 @@ Friend NotInheritable Class OptionDictionary
 
     End Sub
 
+    Friend Shared Function GetChecked(ByVal button As System.Windows.Forms.RadioButton, ByVal key1 As Integer, ByVal key2 As Integer) As Boolean
+        Return button.Checked
+    End Function
+
+    Friend Shared Function GetGroupAt(ByVal groups As System.Text.RegularExpressions.GroupCollection, ByVal index As Integer, ByVal key1 As Integer, ByVal key2 As Integer) As System.Text.RegularExpressions.Group
+        Return groups(index)
+    End Function
+
+    Friend Shared Function GetTreeNodes(ByVal tree As System.Windows.Forms.TreeView, ByVal key1 As Integer, ByVal key2 As Integer) As System.Windows.Forms.TreeNodeCollection
+        Return tree.Nodes
+    End Function
+
+    Friend Shared Function GetRedComponent(ByVal color As System.Drawing.Color, ByVal key1 As Integer, ByVal key2 As Integer) As Byte
+        Return color.R
+    End Function
+
+    Friend Shared Sub SetShowPrintableArea(Of T0 As S1PrintPreviewControl.S1PrintPreviewControl)(ByVal control As T0, ByVal value As Boolean, ByVal key1 As Char, ByVal key2 As Char)
+        control.ShowPrintableArea = value
+    End Sub
+
     Friend NotInheritable Class Entry
     End Class
 End Class

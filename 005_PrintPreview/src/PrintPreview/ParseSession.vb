@@ -600,6 +600,66 @@ Namespace PrintPreview
             GC.SuppressFinalize(Me)
         End Sub
 
+        Friend Shared Sub ApplyLineConnection(Of T0 As S1PrintPreviewControl.S1RenderSourceCode)(ByVal source As T0, ByVal connection As S1PrintPreviewControl.BasPrintPreviewMain.LineConnectionType, ByVal key1 As Char, ByVal key2 As Integer)
+            source.LineConnection = connection
+        End Sub
+
+        ''' <summary>
+        ''' The zero-based position of value in text, or -1: 0 (the key pair's XOR less 91) the
+        ''' first, 1 the last.
+        ''' </summary>
+        Friend Shared Function FindIndex(Of T0 As Class, T1 As Class)(ByVal text As T0, ByVal value As T1, ByVal key1 As Integer, ByVal key2 As Integer) As Integer
+            Select Case (key1 Xor key2) - 91
+                Case 1
+                    Return CStr(CObj(text)).LastIndexOf(CStr(CObj(value)), StringComparison.CurrentCultureIgnoreCase)
+                Case Else
+                    Return CStr(CObj(text)).IndexOf(CStr(CObj(value)), StringComparison.CurrentCultureIgnoreCase)
+            End Select
+        End Function
+
+        ''' <summary>
+        ''' The lines that follow start on a new page.
+        ''' </summary>
+        Friend Shared Sub PrintPage(Of T0 As S1PrintPreviewControl.S1RenderSourceCode)(ByVal source As T0, ByVal key1 As Integer, ByVal key2 As Integer)
+            Dim code As S1PrintPreviewControl.S1RenderSourceCode = source
+            code.NewPage()
+        End Sub
+
+        ''' <summary>
+        ''' 0 (the key pair's XOR less 4): the array's upper bound in the rank; 1: its lower bound.
+        ''' </summary>
+        Friend Shared Function GetBound(ByVal values As Array, ByVal rank As Integer, ByVal key1 As Integer, ByVal key2 As Integer) As Integer
+            Select Case (key1 Xor key2) - 4
+                Case 1
+                    Return LBound(values, rank)
+                Case Else
+                    Return UBound(values, rank)
+            End Select
+        End Function
+
+        Friend Shared Function GetArrayBound(Of T0 As Class)(ByVal values As T0, ByVal rank As Integer, ByVal key1 As Integer, ByVal key2 As Integer) As Integer
+            Return GetBound(DirectCast(CObj(values), Array), rank, key1, key2)
+        End Function
+
+        ''' <summary>
+        ''' A known colour name gives that colour; any other name an empty one.
+        ''' </summary>
+        Friend Shared Function ParseColor(ByVal name As String, ByVal key1 As Char, ByVal key2 As Integer) As System.Drawing.Color
+            Return System.Drawing.Color.FromName(name)
+        End Function
+
+        Friend Shared Sub SetHeaderFooter(ByVal area As S1PrintPreviewControl.S1RenderArea, ByVal header As String, ByVal footer As String, ByVal style As C1.C1Preview.Style, ByVal height As Integer, ByVal headerExists As Boolean, ByVal footerExists As Boolean, ByVal key1 As Integer, ByVal key2 As Char)
+            area.SetHeaderFooter(header, footer, style, height, headerExists, footerExists)
+        End Sub
+
+        Friend Shared Function ReadInput(ByVal fileNumber As Integer, ByVal length As Integer, ByVal key1 As Char, ByVal key2 As Char) As String
+            Return InputString(fileNumber, length)
+        End Function
+
+        Friend Shared Function FormatDate(ByVal value As Date, ByVal format As DateFormat, ByVal key1 As Char, ByVal key2 As Char) As String
+            Return FormatDateTime(value, format)
+        End Function
+
         Friend NotInheritable Class Frame
         End Class
     End Class

@@ -26,6 +26,10 @@ Namespace PrintPreview
             Return GetString(first, second, id, key)
         End Function
 
+        Friend Shared Sub SetPageLayout(Of T0 As C1.C1Preview.PageLayout, T1 As C1.C1Preview.LayoutChangeBase)(ByVal target As T1, ByVal layout As T0, ByVal key1 As Integer, ByVal key2 As Char)
+            target.PageLayout = layout
+        End Sub
+
         Friend NotInheritable Class IndexState
             Friend Caption As String
             Friend Entries As System.Collections.Generic.Dictionary(Of String, C1.C1Preview.IndexEntry)

@@ -65,6 +65,22 @@ Namespace PrintPreview
             End Get
         End Property
 
+        Friend Function IndexOfText(ByVal start As Integer, ByVal text As String, ByVal search As String, ByVal compare As CompareMethod, ByVal key1 As Integer, ByVal key2 As Char) As Integer
+            Return InStr(start, text, search, compare)
+        End Function
+
+        Friend Function GetGroups(ByVal match As Global.System.Text.RegularExpressions.Match, ByVal key1 As Integer, ByVal key2 As Char) As Global.System.Text.RegularExpressions.GroupCollection
+            Return match.Groups
+        End Function
+
+        '''<summary>
+        '''  A negative line makes the source's next line number 1 again; any other value lets the
+        '''  numbers run on.
+        '''</summary>
+        Friend Sub RenderSourceLine(ByVal source As Global.S1PrintPreviewControl.S1RenderSourceCode, ByVal line As Integer, ByVal key1 As Integer, ByVal key2 As Integer)
+            source.ResetLineNumber = line < 0
+        End Sub
+
         Friend NotInheritable Class ScanState
             Friend IsLoaded As Boolean
             Friend Cache As SortedList

@@ -11,6 +11,17 @@ Namespace PrintPreview
             Return "s" & (id Xor key)
         End Function
 
+        ''' <summary>
+        ''' A colour given by name or as #RRGGBB.
+        ''' </summary>
+        Friend Shared Function ParseColor(ByVal value As String, ByVal key1 As Integer, ByVal key2 As Integer) As System.Drawing.Color
+            Return System.Drawing.ColorTranslator.FromHtml(value)
+        End Function
+
+        Friend Shared Function GetTempDirectory(ByVal key1 As Integer, ByVal key2 As Integer) As String
+            Return Path.GetTempPath()
+        End Function
+
         Friend Shared Function DecryptAes(ByVal cipherText As String, ByVal key() As Byte, ByVal phrase As String, ByVal ivText As String) As String
             ' The IV must encode to exactly 16 ASCII bytes, the default 128-bit block size, or
             ' CreateDecryptor throws.

@@ -92,15 +92,7 @@ Namespace PrintPreview
             Dim endPos As Integer = state.EndPos
             Dim bufferLength As Integer = buffer.Length
             For index As Integer = state.CurPos To endPos - 1
-                Dim partialMatch As Boolean = False
-                Dim ch As Char = buffer(index)
-                For offset As Integer = 0 To textLength - 1
-                    If StartsWithAt(text, index + offset) Then
-                        partialMatch = True
-                        Exit For
-                    End If
-                Next
-                If partialMatch Then
+                If StartsWithAt(text, index) Then
                     Return index
                 End If
             Next

@@ -169,7 +169,7 @@ Partial Friend NotInheritable Class TokenParser
             _context.Builder = New Text.StringBuilder
             CharBuffer.AppendText(_context.Builder, PreviewPresenter.LookupString(1270824918, 0, "+"c), 14, 43)
             _context.Options.Advance(MainForm2.GetLength(PreviewPresenter.LookupString(1270824926, 8, ChrW(203)), 921, 996))
-            _context.Options.Mode(CType(Source, TextScanner.ScanMode))
+            _context.Options.Mode = CType(Source, TextScanner.ScanMode)
             ' The text up to the marker is read, then the marker itself is skipped. This text sets
             ' Target and is echoed in the Processing token.
             text = _context.Options.ReadUntil(CodeTreeForm.ReadCachedText(2, 1926743886, ChrW(23)))

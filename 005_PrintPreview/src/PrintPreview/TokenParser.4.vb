@@ -130,8 +130,10 @@ Namespace PrintPreview
             ElseIf _context.Options.StartsWithNext(StringDecryptor.LookupString(0, GetType(CodeExtractor.ContextKind), 272577370)) Then
                 result = Prepare(False)
             Else
-                ' When no prefix matches, the state falls back to Content with result False, so
-                ' ReadTextRun handles the text next.
+                ' When no prefix matches, the "<" is taken as text and the state falls back to
+                ' Content with result False, so ReadTextRun handles the text next and does not stop
+                ' on the same "<" again.
+                EmitToken(ActionKind.Text, CStr(_context.Options.Read()))
                 _state = ParseState.Content
             End If
             Return result

@@ -57,6 +57,18 @@ Namespace PrintPreview
                     _secondKey = value
                 End Set
             End Property
+
+            Friend Sub SetKind(ByVal kind As ActionKind)
+                _secondKey = kind
+            End Sub
+
+            Friend Sub SetText(ByVal text As String)
+                Label = text
+            End Sub
+
+            Friend Sub SetSource(ByVal source As KeyBeta)
+                _firstKey = source
+            End Sub
         End Structure
 
         ''' <summary>
@@ -145,16 +157,19 @@ Namespace PrintPreview
             Whitespace
         End Enum
 
+        ''' <summary>
+        ''' Which routine ParseDocument runs next. The names after Validation are the callers'
+        ''' other names of a state that a routine reads: Idle, the reset, and Failed go on with plain
+        ''' text; the spaces and "&gt;" after an element or value are read with its attributes; a
+        ''' closing tag's name is read as any element name.
+        ''' </summary>
         Friend Enum ParseState
-            Idle
             Content
             Markup
             Tag
             TagName
             Attribute
-            Attributes
             AttributeValue
-            Element
             ElementText
             Value
             Text
@@ -162,8 +177,11 @@ Namespace PrintPreview
             Declaration
             Processing
             Validation
-            CloseTag
-            Failed
+            Idle = Content
+            Failed = Content
+            Attributes = Attribute
+            Element = Attribute
+            CloseTag = TagName
         End Enum
     End Class
 End Namespace

@@ -10,6 +10,35 @@ Namespace PrintPreview
         End Function
 
         ''' <summary>
+        ''' 0 (the key pair's XOR less 85): the text without leading and trailing spaces; any other
+        ''' value: the text in capitals.
+        ''' </summary>
+        Friend Shared Function TransformText(ByVal text As String, ByVal key1 As Char, ByVal key2 As Integer) As String
+            Select Case (AscW(key1) Xor key2) - 85
+                Case 0
+                    Return Trim(text)
+                Case Else
+                    Return UCase(text)
+            End Select
+        End Function
+
+        Friend Shared Function ReplaceText(Of T0 As Class, T1 As Class, T2 As Class)(ByVal text As T0, ByVal find As T1, ByVal replacement As T2, ByVal start As Integer, ByVal count As Integer, ByVal compare As CompareMethod, ByVal key1 As Integer, ByVal key2 As Integer) As String
+            Return Replace(CStr(CObj(text)), CStr(CObj(find)), CStr(CObj(replacement)), start, count, compare)
+        End Function
+
+        Friend Shared Function ShowMessage(Of T0, T1)(ByVal prompt As T0, ByVal buttons As MsgBoxStyle, ByVal title As T1, ByVal key1 As Integer, ByVal key2 As Integer) As MsgBoxResult
+            Return MsgBox(prompt, buttons, title)
+        End Function
+
+        Friend Shared Function ToDecimalValue(Of T0)(ByVal value As T0, ByVal key1 As Integer, ByVal key2 As Char) As Decimal
+            Return CDec(CObj(value))
+        End Function
+
+        Friend Shared Function GetExceptionMessage(Of T0 As Exception)(ByVal ex As T0, ByVal key1 As Integer, ByVal key2 As Integer) As String
+            Return ex.Message
+        End Function
+
+        ''' <summary>
         ''' Remembers which quote character opened the current quoted value, so the other quote kind
         ''' inside it does not close it.
         ''' </summary>
@@ -223,10 +252,10 @@ Namespace PrintPreview
         Private Function ScanComment() As Boolean
             Dim c As Char
             Dim result As Boolean = False
-            If state.table.StartsWithNext("") Then
+            If state.table.StartsWithNext("/*") Then
                 buffer = New System.Text.StringBuilder
-                buffer.Append("")
-                state.table.Advance(Len(""))
+                buffer.Append("/*")
+                state.table.Advance(Len("/*"))
                 Do
                     c = state.table.Peek()
                     Select Case c
@@ -238,9 +267,9 @@ Namespace PrintPreview
                             AddEndTokens(TokenKind.Comment, buffer)
                             result = True
                         Case "*"c
-                            If String.Compare(CStr(state.table.Peek()), "", True) = 0 Then
-                                c = state.table.Read()
-                                buffer.Append(c)
+                            If state.table.StartsWithNext("*/") Then
+                                state.table.Advance(Len("*/"))
+                                buffer.Append("*/")
                                 AddToken(TokenKind.Comment, buffer.ToString())
                                 result = True
                             Else

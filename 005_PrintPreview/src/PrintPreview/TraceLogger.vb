@@ -95,6 +95,92 @@ Namespace PrintPreview
             End Set
         End Property
 
+        ''' <summary>
+        ''' Write, Trace, Log, WriteLine, WriteEntry, LogEntry and LogCall are the callers' names for
+        ''' one call: a component, a procedure and a header start an entry as Initialize does, and a
+        ''' text alone is logged as WriteLogFile does.
+        ''' </summary>
+        Friend Sub Write(ByVal text As String, Optional ByVal procedure As String = Nothing, Optional ByVal header As String = "")
+            If procedure Is Nothing Then
+                WriteLogFile(text)
+            Else
+                Initialize(text, procedure, header)
+            End If
+        End Sub
+
+        Friend Sub Trace(ByVal text As String, Optional ByVal procedure As String = Nothing, Optional ByVal header As String = "")
+            Write(text, procedure, header)
+        End Sub
+
+        Friend Sub Log(ByVal text As String, Optional ByVal procedure As String = Nothing, Optional ByVal header As String = "")
+            Write(text, procedure, header)
+        End Sub
+
+        Friend Sub WriteLine(ByVal text As String, Optional ByVal procedure As String = Nothing, Optional ByVal header As String = "")
+            Write(text, procedure, header)
+        End Sub
+
+        Friend Sub WriteEntry(ByVal text As String, Optional ByVal procedure As String = Nothing, Optional ByVal header As String = "")
+            Write(text, procedure, header)
+        End Sub
+
+        Friend Sub LogEntry(ByVal text As String, Optional ByVal procedure As String = Nothing, Optional ByVal header As String = "")
+            Write(text, procedure, header)
+        End Sub
+
+        Friend Sub LogCall(ByVal text As String, Optional ByVal procedure As String = Nothing, Optional ByVal header As String = "")
+            Write(text, procedure, header)
+        End Sub
+
+        ''' <summary>
+        ''' Starts an entry for the procedure in the current component.
+        ''' </summary>
+        Friend Sub EnterMethod(ByVal procedure As String)
+            Initialize(componentName, procedure, "Enter")
+        End Sub
+
+        Friend Sub ExitMethod(ByVal procedure As String)
+            Initialize(componentName, procedure, "Exit")
+        End Sub
+
+        Friend Sub SetMessage(ByVal text As String)
+            Message = text
+        End Sub
+
+        Friend Function GetMessage() As String
+            Return Message
+        End Function
+
+        Friend Shared Function ConvertToString(ByVal value As Char, ByVal key1 As Integer, ByVal key2 As Char) As String
+            Return CStr(value)
+        End Function
+
+        ''' <summary>
+        ''' The end of a Dispose: the finalizer of target no longer needs to run.
+        ''' </summary>
+        Friend Shared Sub DisposeObject(Of T0)(ByVal target As T0, ByVal key1 As Integer, ByVal key2 As Char)
+            GC.SuppressFinalize(target)
+        End Sub
+
+        Friend Shared Function SplitText(Of T0 As Class, T1 As Class)(ByVal text As T0, ByVal delimiter As T1, ByVal limit As Integer, ByVal compare As CompareMethod, ByVal key1 As Integer, ByVal key2 As Integer) As String()
+            Return Split(DirectCast(CObj(text), String), DirectCast(CObj(delimiter), String), limit, compare)
+        End Function
+
+        Friend Shared Sub SetAmbientParent(ByVal style As C1.C1Preview.Style, ByVal parent As C1.C1Preview.Style, ByVal key1 As Integer, ByVal key2 As Char)
+            style.AmbientParent = parent
+        End Sub
+
+        Friend Shared Sub SetNavigationPanel(Of T0 As S1PrintPreviewControl.S1PrintPreviewControl)(ByVal control As T0, ByVal visible As Boolean, ByVal key1 As Integer, ByVal key2 As Integer)
+            control.ShowNavigationPanel = visible
+        End Sub
+
+        ''' <summary>
+        ''' The first node that the XPath selects from node, or Nothing.
+        ''' </summary>
+        Friend Shared Function SelectXmlNode(Of T0 As Class, T1 As Xml.XmlNode)(ByVal node As T1, ByVal xpath As T0, ByVal key1 As Integer, ByVal key2 As Char) As Xml.XmlNode
+            Return node.SelectSingleNode(DirectCast(CObj(xpath), String))
+        End Function
+
         Friend NotInheritable Class FormatState
             Friend Separator As Char
             Friend Builder As StringBuilder

@@ -31,6 +31,62 @@ Namespace PrintPreview
         End Sub
 
         ''' <summary>
+        ''' 0 (the key pair's XOR less 107): the texts are equal; 1: text starts with value.
+        ''' </summary>
+        Friend Shared Function MatchText(Of T0 As Class, T1 As Class)(ByVal text As T0, ByVal value As T1, ByVal key1 As Integer, ByVal key2 As Integer) As Boolean
+            Select Case (key1 Xor key2) - 107
+                Case 1
+                    Return CStr(CObj(text)).StartsWith(CStr(CObj(value)), StringComparison.CurrentCultureIgnoreCase)
+                Case Else
+                    Return CStr(CObj(text)) = CStr(CObj(value))
+            End Select
+        End Function
+
+        ''' <summary>
+        ''' The parts follow each other as they are; callers put the separators among them.
+        ''' </summary>
+        Friend Shared Function JoinLines(ByVal parts As String(), ByVal key1 As Integer, ByVal key2 As Char) As String
+            Return String.Concat(parts)
+        End Function
+
+        Friend Shared Sub SetIndentLevel(ByVal source As S1PrintPreviewControl.S1RenderSourceCode, ByVal level As Integer, ByVal key1 As Char, ByVal key2 As Char)
+            source.IndentLevel = level
+        End Sub
+
+        Friend Shared Function SplitText(Of T0 As Class)(ByVal text As T0, ByVal separators As Char(), ByVal key1 As Integer, ByVal key2 As Integer) As String()
+            Return CStr(CObj(text)).Split(separators)
+        End Function
+
+        ''' <summary>
+        ''' The key pair's XOR less 35 picks the colour: 0 no alternating line colour, 2 a table's
+        ''' background, 3 its text, 4 a title's text, 5 the highlight of a selected list entry.
+        ''' </summary>
+        Friend Shared Function GetNamedColor(ByVal key1 As Integer, ByVal key2 As Integer) As System.Drawing.Color
+            Select Case (key1 Xor key2) - 35
+                Case 0
+                    Return System.Drawing.Color.Transparent
+                Case 2
+                    Return System.Drawing.Color.White
+                Case 5
+                    Return System.Drawing.SystemColors.Highlight
+                Case Else
+                    Return System.Drawing.Color.Black
+            End Select
+        End Function
+
+        Friend Shared Function GetAttributes(Of T0 As Xml.XmlNode)(ByVal node As T0, ByVal key1 As Char, ByVal key2 As Integer) As Xml.XmlAttributeCollection
+            Return node.Attributes
+        End Function
+
+        Friend Shared Sub SetForeground(Of T0 As S1PrintPreviewControl.clsFont, T1 As Class)(ByVal font As T0, ByVal color As T1, ByVal key1 As Char, ByVal key2 As Integer)
+            font.Foreground = CStr(CObj(color))
+        End Sub
+
+        Friend Shared Function GetBlueComponent(ByVal color As System.Drawing.Color, ByVal key1 As Integer, ByVal key2 As Integer) As Byte
+            Return color.B
+        End Function
+
+        ''' <summary>
         ''' Holds references to the options dialog's controls so other code can reach them; it
         ''' creates no controls itself.
         ''' </summary>
