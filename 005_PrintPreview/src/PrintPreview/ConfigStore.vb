@@ -175,7 +175,8 @@ Namespace PrintPreview
 
                 If MainForm2.FileExists(fileName, 313, "İ"c) Then
                     CharBuffer.LoadFile(document, fileName, "`"c, 42)
-                    Dim nodes As XmlNodeList = PreviewForm.QueryNodes(document, Tokenizer.ReadTableString(27, 8851243, Nothing, 7), ChrW(&H2CC), ChrW(&H2BA))
+                    ' The entries are the children of the table's root element.
+                    Dim nodes As XmlNodeList = PreviewForm.QueryNodes(document.DocumentElement, Tokenizer.ReadTableString(27, 8851243, Nothing, 7), ChrW(&H2CC), ChrW(&H2BA))
 
                     ' Each node has its own Try, so a malformed node or a thrown exception drops
                     ' only that entry and the loop goes on. LoadSection still returns True even if

@@ -69,6 +69,7 @@ Namespace PrintPreview
 							done = True
 						Case " "c
 							done = ReadSpacedText()
+							_context.Builder = New System.Text.StringBuilder()
 						Case "="c
 							EmitToken(ActionKind.Operator, CStr(_context.Options.Read()))
 							_state = ParseState.AttributeValue
