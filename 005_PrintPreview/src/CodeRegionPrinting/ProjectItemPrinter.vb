@@ -105,17 +105,17 @@ Namespace PrintPreview
                     ' A document left over is reused. Each printing branch sets it back to Nothing
                     ' after handing it to the multi-document, so every printed item normally
                     ' starts a fresh one.
-                    If _state.Document Is Nothing Then
-                        _state.Document = New S1PrintDocument(CodeExtractor.ConnectContext.PrintSettings)
-                        ApplyPrintSettings(_state.Document)
+                    If _state.PreviewDocument Is Nothing Then
+                        _state.PreviewDocument = New S1PrintDocument(CodeExtractor.ConnectContext.PrintSettings)
+                        ApplyPrintSettings(_state.PreviewDocument)
                     End If
                     ' The render area and source are rebuilt per item and bound to the current
                     ' document.
-                    _renderArea = New S1RenderArea(_state.Document)
-                    _renderSource = New S1RenderSourceCode(_renderArea, _state.Document)
+                    _renderArea = New S1RenderArea(_state.PreviewDocument)
+                    _renderSource = New S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                     PreviewPresenter.SetMarkupProcessing(_renderSource, False, "<"c, 47)
                     OutlineRenderer.SetTrace(_renderSource, CodeExtractor.ConnectContext.ShowTrace, "ǵ"c, 396)
-                    GetOutputWindow(_state.Document, _previewControl, _renderArea, _renderSource)
+                    GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
                     CodeExtractor.DiagnosticLog.Write(String.Format(ResourceLookup.GetString(Nothing, Nothing, 1348464266, 6), c.Name))
 
                     ' The header and footer go on the render area before any content is added.
@@ -126,7 +126,7 @@ Namespace PrintPreview
                             ' Array.BinarySearch finds names only if ResourceNames is sorted in
                             ' the default comparer's order. Otherwise the item is not opened.
                             If Array.BinarySearch(CodeExtractor.ResourceNames, fileKey) >= 0 Then
-                                c.Open(PreviewPresenter.LookupString(1270822296, 4, "Ç"c))
+                                _selectedItems.Add(c.Open(PreviewPresenter.LookupString(1270822296, 4, "Ç"c)))
                             End If
                         End If
                     Catch ex As Exception
@@ -179,12 +179,12 @@ Namespace PrintPreview
                         CodeExtractor.DiagnosticLog.Write(String.Format(CodeTreeForm.ReadCachedText(5, 1926742889, "Ø"c), c.Name))
                         PrintProjectItem4(c)
                         _renderSource.Flush()
-                        _state.Document.Body.Children.Add(_renderArea)
-                        AddWatermark(_state.Document)
-                        BuildStyledTable(_state.Document)
+                        _state.PreviewDocument.Body.Children.Add(_renderArea)
+                        AddWatermark(_state.PreviewDocument)
+                        BuildStyledTable(_state.PreviewDocument)
                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(2, 1926742479, "¤"c))
-                        GetMultiDocument().AddDocument(_state.Document)
-                        _state.Document = Nothing
+                        GetMultiDocument().AddDocument(_state.PreviewDocument)
+                        _state.PreviewDocument = Nothing
                         GetSessionState().SetStatus(ResourceLookup.GetString(Nothing, Nothing, 1348464051, 7))
                     ElseIf CodeExtractor.IsCppItem(c) Then
                         CodeExtractor.ActiveItem = c
@@ -196,12 +196,12 @@ Namespace PrintPreview
                         CodeExtractor.DiagnosticLog.Write(String.Format(StringDecryptor.LookupString(3, GetType(CodeExtractor.CommandNames), 272578421), c.Name))
                         PrintProjectItemLegacy(c)
                         _renderSource.Flush()
-                        _state.Document.Body.Children.Add(_renderArea)
-                        AddWatermark(_state.Document)
-                        BuildStyledTable(_state.Document)
+                        _state.PreviewDocument.Body.Children.Add(_renderArea)
+                        AddWatermark(_state.PreviewDocument)
+                        BuildStyledTable(_state.PreviewDocument)
                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(4, 1926742473, ChrW(&H1E)))
-                        GetMultiDocument().AddDocument(_state.Document)
-                        _state.Document = Nothing
+                        GetMultiDocument().AddDocument(_state.PreviewDocument)
+                        _state.PreviewDocument = Nothing
                         GetSessionState().SetStatus(ResourceLookup.GetString(Nothing, Nothing, 1348464053, 1))
                     ElseIf CodeExtractor.IsResourceItem(c) Then
                         CodeExtractor.ActiveItem = c
@@ -213,12 +213,12 @@ Namespace PrintPreview
                         CodeExtractor.DiagnosticLog.Write(String.Format(OutlinePrinter.DecodeString(7, Nothing, 2027932332), c.Name))
                         PrintProjectItem3(c)
                         _renderSource.Flush()
-                        _state.Document.Body.Children.Add(_renderArea)
-                        AddWatermark(_state.Document)
-                        BuildStyledTable(_state.Document)
+                        _state.PreviewDocument.Body.Children.Add(_renderArea)
+                        AddWatermark(_state.PreviewDocument)
+                        BuildStyledTable(_state.PreviewDocument)
                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(8, 1926742469, "j"c))
-                        GetMultiDocument().AddDocument(_state.Document)
-                        _state.Document = Nothing
+                        GetMultiDocument().AddDocument(_state.PreviewDocument)
+                        _state.PreviewDocument = Nothing
                         GetSessionState().SetStatus(ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2))
                     ElseIf CodeExtractor.PrintItemText(c) OrElse CodeExtractor.IsClassItem(c) OrElse CodeExtractor.IsDesignerItem(c) OrElse CodeExtractor.CanPrintItem(c) Then
                         CodeExtractor.DiagnosticLog.Write(String.Format(CodeTreeForm.ReadCachedText(0, 1926742862, "|"c), c.Name))
@@ -228,12 +228,12 @@ Namespace PrintPreview
                         CodeExtractor.State = CodeExtractor.ItemState.Item
                         PrintProjectItemContents(c)
                         _renderSource.Flush()
-                        _state.Document.Body.Children.Add(_renderArea)
-                        AddWatermark(_state.Document)
-                        BuildStyledTable(_state.Document)
+                        _state.PreviewDocument.Body.Children.Add(_renderArea)
+                        AddWatermark(_state.PreviewDocument)
+                        BuildStyledTable(_state.PreviewDocument)
                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(5, 1926742472, ChrW(&H90)))
-                        GetMultiDocument().AddDocument(_state.Document)
-                        _state.Document = Nothing
+                        GetMultiDocument().AddDocument(_state.PreviewDocument)
+                        _state.PreviewDocument = Nothing
                         GetSessionState().SetStatus(ResourceLookup.GetString(Nothing, Nothing, 1348464049, 5))
                     ElseIf CodeExtractor.IsCodeFile(c) Then
                         Try
@@ -290,7 +290,7 @@ Namespace PrintPreview
                                 ' The index is rebuilt per item, so it lists only this file's
                                 ' elements.
                                 If CodeExtractor.ConnectContext.CommandRouter.Kind = CodeExtractor.ProjectKind.Indexed Then
-                                    _state.Index.ClearEntries()
+                                    _state.Context.ClearEntries()
                                 End If
                                 GetSessionState().StartProgress(CodeExtractor.LogLevel.File, lineCount, c.Name)
                                 ' Document info is gathered into the cache cleared at the start of
@@ -317,14 +317,14 @@ Namespace PrintPreview
                                 ' The flush comes before the area is attached so buffered source
                                 ' text is part of it.
                                 _renderSource.Flush()
-                                _state.Document.Body.Children.Add(_renderArea)
-                                AddWatermark(_state.Document)
-                                BuildStyledTable(_state.Document)
+                                _state.PreviewDocument.Body.Children.Add(_renderArea)
+                                AddWatermark(_state.PreviewDocument)
+                                BuildStyledTable(_state.PreviewDocument)
                                 GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(1, 1926742476, "®"c))
-                                GetMultiDocument().AddDocument(_state.Document)
+                                GetMultiDocument().AddDocument(_state.PreviewDocument)
                                 ' Clearing the document makes the next item create its own instead
                                 ' of appending to this one.
-                                _state.Document = Nothing
+                                _state.PreviewDocument = Nothing
                                 GetSessionState().SetStatus(ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4))
                                 GetSessionState().CompleteProgress(CodeExtractor.LogLevel.File)
 
@@ -336,7 +336,7 @@ Namespace PrintPreview
                                         ' own, so it follows it in the multi-document.
                                         Dim indexDocument As New S1PrintDocument(CodeExtractor.ConnectContext.PrintSettings)
                                         ApplyPrintSettings(indexDocument)
-                                        indexDocument.Body.Children.Add(_state.Index.BuildRenderArea(indexDocument))
+                                        indexDocument.Body.Children.Add(_state.Context.BuildRenderArea(indexDocument))
                                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(2, 1926742479, ChrW(&H19)))
                                         GetMultiDocument().AddDocument(indexDocument)
                                         GetSessionState().SetStatus(ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2))

@@ -555,17 +555,17 @@ Namespace PrintPreview
             Friend BodyArea As S1PrintPreviewControl.S1RenderArea
             Friend CurrentOutline As OutlinesSupport.Outline
             Friend Style As C1.C1Preview.Style
-            Friend IsClosed As Boolean
-            Friend Entries As Boolean
+            Friend IsBusy As Boolean
+            Friend IsOutdated As Boolean
             Friend Context As PrintIndexBuilder
             Friend Owner As CodeRenderer
             Friend Lines As PreviewPresenter
             Friend Cache As PrintPreviewRenderer
             Friend PreviewDocument As S1PrintPreviewControl.S1PrintDocument
-            Friend OutputDocument As S1PrintPreviewControl.S1PrintDocument
-            Friend SourceDocument As S1PrintPreviewControl.S1PrintDocument
+            Friend SettingsDocument As S1PrintPreviewControl.S1PrintDocument
+            Friend TreeDocument As S1PrintPreviewControl.S1PrintDocument
             Friend Text As String
-            Friend HeaderArea As S1PrintPreviewControl.S1RenderArea
+            Friend SettingsArea As S1PrintPreviewControl.S1RenderArea
             Friend FooterArea As S1PrintPreviewControl.S1RenderArea
             Friend Counters As CheckableTreeView
 

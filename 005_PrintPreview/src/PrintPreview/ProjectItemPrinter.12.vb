@@ -69,7 +69,7 @@ Namespace PrintPreview
                 _printCursor = CodeExtractor.ColorItemKind.None
 
                 InitializeSettings()
-                objDocument = _state.Document
+                objDocument = _state.PreviewDocument
                 If PrintLine > 0 And c.StartPoint.Line > 1 Then
                     intStart = PrintLine
                 Else
@@ -97,7 +97,7 @@ Namespace PrintPreview
                     strParts = TraceLogger2.SplitText(strConstants, New Char() {","c}, 619, 615)
                     For i = 0 To strParts.Length - 1
                         strPair = TraceLogger2.SplitText(strParts(i), New Char() {"="c}, 657, 669)
-                        If MainForm2.GetLength(strConstants, 476, 417) > 1 Then
+                        If strPair.Length > 1 Then
                             TokenParser.FillSortedList(_outlineIndex, strPair(0), strPair(1), 81, "e"c)
                         End If
                     Next
@@ -189,7 +189,7 @@ Namespace PrintPreview
                             End If
 
                             ApplyStyle(CType(67, S1PrintDocument.enSTYLES))
-                            AddAnchor(objMember.AnchorName, objRender)
+                            AddAnchor(objMember.Signature, objRender)
                             Select Case enuKind
                                 Case vsCMElement.vsCMElementNamespace
                                     _printCursor = CodeExtractor.ColorItemKind.Namespace
@@ -223,7 +223,7 @@ Namespace PrintPreview
                         My.MyApplication.SetIndentSize(_renderSource, CodeExtractor.Provider.GetDefaultIndent(), 324, ChrW(381))
                         CodeExtractor.PageCount = intLine
                         strLine = PrintOptionsForm.JoinStrings(NormalizeText(strLine), OutlinePrinter.DecodeString(5, Nothing, 2027932069), ChrW(543), 623)
-                        _state.Renderer.EmitRow(strLine, enuKind, ResourceLookup.GetText(Nothing, Nothing, 1348464050, 6), blnHeader, True, False, False, False, False, _printCursor, CodeExtractor.Provider.Options.ColorKeywords)
+                        _state.Owner.EmitRow(strLine, enuKind, ResourceLookup.GetText(Nothing, Nothing, 1348464050, 6), blnHeader, True, False, False, False, False, _printCursor, CodeExtractor.Provider.Options.ColorKeywords)
                     ElseIf intMode = CodeExtractor.PrintMode.VisualBasic Then
                         My.MyApplication.SetIndentSize(_renderSource, CodeExtractor.Provider.GetVbIndent(), 548, ChrW(541))
                         ' This mode and the two below it re-read the line from the edit point.
@@ -231,12 +231,12 @@ Namespace PrintPreview
                         ' directive block. Default mode prints the earlier text.
                         strLine = GetLineText(objEditPoint, intLine)
                         strLine = PrintOptionsForm.JoinStrings(NormalizeText(strLine), OutlinePrinter.DecodeString(3, Nothing, 2027932067), "m"c, 29)
-                        _state.CodeWriter.WriteLine(TokenParser.KeyBeta.Basic, intLine, strLine, enuKind, strLine, blnHeader, blnComment, False, False, True, _printCursor, CodeExtractor.Provider.Options.ColorKeywords)
+                        _codeWriter.RenderElement(TokenParser.KeyBeta.Basic, intLine, strLine, enuKind, strLine, blnHeader, blnComment, False, False, True, _printCursor, CodeExtractor.Provider.Options.ColorKeywords)
                     ElseIf intMode = CodeExtractor.PrintMode.Web Or intMode = CodeExtractor.PrintMode.Script Then
                         My.MyApplication.SetIndentSize(_renderSource, CodeExtractor.Provider.GetWebIndent(), 536, ChrW(545))
                         strLine = GetLineText(objEditPoint, intLine)
                         strLine = PrintOptionsForm.JoinStrings(NormalizeText(strLine), OutlinePrinter.DecodeString(8, Nothing, 2027932072), ChrW(617), 537)
-                        _state.CodeWriter.WriteLine(TokenParser.KeyBeta.Markup, intLine, strLine, enuKind, strLine, blnHeader, blnComment, False, False, True, _printCursor, CodeExtractor.Provider.Options.ColorKeywords)
+                        _codeWriter.RenderElement(TokenParser.KeyBeta.Markup, intLine, strLine, enuKind, strLine, blnHeader, blnComment, False, False, True, _printCursor, CodeExtractor.Provider.Options.ColorKeywords)
                     ElseIf intMode = CodeExtractor.PrintMode.Cpp Then
                         ' Cpp mode sets the indent directly and writes through _fallbackWriter
                         ' instead of the code writer.

@@ -94,8 +94,15 @@ Partial Friend NotInheritable Class ProjectItemPrinter
 	End Function
 	
 	Friend Shared Function PadText(ByVal count As Integer, ByVal keyA As Char, ByVal keyB As Short) As String
-		' A count of 0 gives an empty string, and a negative count throws ArgumentException.
-		Return Space(count)
+		' The XOR of the two keys selects the result: 4 gives the number as text (12 gives "12"),
+		' 5 gives that many spaces, where a negative count throws ArgumentException.
+		Select Case (AscW(keyA) Xor keyB) - 4
+			Case 0
+				Return CStr(count)
+			Case 1
+				Return Space(count)
+		End Select
+		Return Nothing
 	End Function
 	
 	Friend Shared Function AppendRenderText(Of T0 As C1.C1Preview.Style, T1 As Class, T2 As S1PrintPreviewControl.S1RenderSourceCode)(ByVal source As T2, ByVal text As T1, ByVal style As T0, ByVal keyA As Integer, ByVal keyB As Char) As C1.C1Preview.RenderObject

@@ -54,14 +54,14 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Dim key As New CodeExtractor.CodeMember
                             Dim p As EnvDTE.Project
 
-                            key.NS = NSC.Name
+                            key.Name = NSC.Name
                             key.StartLine = NSC.StartPoint.Line
                             key.EndLine = NSC.EndPoint.Line
                             key.Kind = NSC.Kind
                             p = NSC.ProjectItem.ContainingProject
 
-                            key.Scope = CodeExtractor.BuildElementSignature(p, c)
-                            key.CodeElement = NSC
+                            key.Signature = CodeExtractor.BuildElementSignature(p, c)
+                            key.Element = NSC
 
                             key.ProjectName = NSC.ProjectItem.ContainingProject.Name
                             key.FileName = NSC.ProjectItem.Name
@@ -106,15 +106,15 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Catch ex As Exception
                             End Try
 
-                            key.NS = CC.Name
+                            key.Name = CC.Name
                             key.StartLine = startLine
                             key.EndLine = CC.EndPoint.Line
                             key.HeaderStartLine = headerLine
                             key.Kind = CC.Kind
                             p = CC.ProjectItem.ContainingProject
 
-                            key.Scope = CodeExtractor.BuildElementSignature(p, c)
-                            key.CodeElement = CC
+                            key.Signature = CodeExtractor.BuildElementSignature(p, c)
+                            key.Element = CC
 
                             key.ProjectName = CC.ProjectItem.ContainingProject.Name
                             key.FileName = CC.ProjectItem.Name
@@ -140,14 +140,14 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Dim key As New CodeExtractor.CodeMember
                             Dim p As EnvDTE.Project
 
-                            key.NS = MC.Name
+                            key.Name = MC.Name
                             key.StartLine = MC.StartPoint.Line
                             key.EndLine = MC.EndPoint.Line
                             key.Kind = MC.Kind
                             p = MC.ProjectItem.ContainingProject
 
-                            key.Scope = CodeExtractor.BuildElementSignature(p, c)
-                            key.CodeElement = MC
+                            key.Signature = CodeExtractor.BuildElementSignature(p, c)
+                            key.Element = MC
 
                             key.ProjectName = MC.ProjectItem.ContainingProject.Name
                             key.FileName = MC.ProjectItem.Name
@@ -170,14 +170,14 @@ Partial Friend NotInheritable Class ProjectItemPrinter
 
                             Dim key As New CodeExtractor.CodeMember
                             Dim p As EnvDTE.Project
-                            key.NS = SC.Name
+                            key.Name = SC.Name
                             key.StartLine = SC.StartPoint.Line
                             key.EndLine = SC.EndPoint.Line
                             key.Kind = SC.Kind
                             p = SC.ProjectItem.ContainingProject
 
-                            key.Scope = CodeExtractor.BuildElementSignature(p, c)
-                            key.CodeElement = SC
+                            key.Signature = CodeExtractor.BuildElementSignature(p, c)
+                            key.Element = SC
 
                             key.ProjectName = SC.ProjectItem.ContainingProject.Name
                             key.FileName = SC.ProjectItem.Name
@@ -202,14 +202,14 @@ Partial Friend NotInheritable Class ProjectItemPrinter
 
                             Dim key As New CodeExtractor.CodeMember
                             Dim p As EnvDTE.Project
-                            key.NS = IC.Name
+                            key.Name = IC.Name
                             key.StartLine = IC.StartPoint.Line
                             key.EndLine = IC.EndPoint.Line
                             key.Kind = IC.Kind
                             p = IC.ProjectItem.ContainingProject
 
-                            key.Scope = CodeExtractor.BuildElementSignature(p, c)
-                            key.CodeElement = IC
+                            key.Signature = CodeExtractor.BuildElementSignature(p, c)
+                            key.Element = IC
 
                             key.ProjectName = IC.ProjectItem.ContainingProject.Name
                             key.FileName = IC.ProjectItem.Name
@@ -228,14 +228,14 @@ Partial Friend NotInheritable Class ProjectItemPrinter
 
                             Dim key As New CodeExtractor.CodeMember
                             Dim p As EnvDTE.Project
-                            key.NS = DC.Name
+                            key.Name = DC.Name
                             key.StartLine = DC.StartPoint.Line
                             key.EndLine = DC.EndPoint.Line
                             key.Kind = DC.Kind
                             p = DC.ProjectItem.ContainingProject
 
-                            key.Scope = CodeExtractor.BuildElementSignature(p, c)
-                            key.CodeElement = DC
+                            key.Signature = CodeExtractor.BuildElementSignature(p, c)
+                            key.Element = DC
 
                             key.ProjectName = DC.ProjectItem.ContainingProject.Name
                             key.FileName = DC.ProjectItem.Name
@@ -278,7 +278,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Dim key As New CodeExtractor.CodeMember
                             Dim p As EnvDTE.Project
 
-                            key.NS = CF.Name
+                            key.Name = CF.Name
                             key.StartLine = startLine
                             key.HeaderStartLine = headerLine
                             key.EndLine = CF.EndPoint.Line
@@ -287,8 +287,8 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             key.Kind = CF.Kind
                             p = CF.ProjectItem.ContainingProject
 
-                            key.Scope = CodeExtractor.BuildElementSignature(p, c)
-                            key.CodeElement = CF
+                            key.Signature = CodeExtractor.BuildElementSignature(p, c)
+                            key.Element = CF
 
                             key.ProjectName = CF.ProjectItem.ContainingProject.Name
                             key.FileName = CF.ProjectItem.Name
@@ -337,7 +337,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Dim key As New CodeExtractor.CodeMember
                             Dim p As EnvDTE.Project
 
-                            key.NS = CP.Name
+                            key.Name = CP.Name
                             key.HeaderStartLine = headerLine
                             key.StartLine = startLine
                             key.EndLine = CP.EndPoint.Line
@@ -346,8 +346,8 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             key.Kind = CP.Kind
                             p = CP.ProjectItem.ContainingProject
 
-                            key.Scope = CodeExtractor.BuildElementSignature(p, c)
-                            key.CodeElement = CP
+                            key.Signature = CodeExtractor.BuildElementSignature(p, c)
+                            key.Element = CP
 
                             key.ProjectName = CP.ProjectItem.ContainingProject.Name
                             key.FileName = CP.ProjectItem.Name
@@ -381,15 +381,15 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Dim key As New CodeExtractor.CodeMember
                             Dim p As EnvDTE.Project
 
-                            key.NS = c.Name
+                            key.Name = c.Name
                             key.StartLine = startLine
                             key.EndLine = c.EndPoint.Line
                             key.DefinitionEndLine = eDefEndLine
                             key.Kind = c.Kind
                             p = c.ProjectItem.ContainingProject
 
-                            key.Scope = CodeExtractor.BuildElementSignature(p, c)
-                            key.CodeElement = c
+                            key.Signature = CodeExtractor.BuildElementSignature(p, c)
+                            key.Element = c
                             key.ProjectName = c.ProjectItem.ContainingProject.Name
                             key.FileName = c.ProjectItem.Name
 

@@ -56,7 +56,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             ' The line range runs from 1 to the element's end line, not from its
                             ' start line, so the lines before each element are also scanned.
                             For iLineCount = 1 To eachPara.EndPoint.Line
-                                kindName = PrintPreviewRenderer.EnumToName(CType(drwCustRef.Kind, [Enum]), 382, "Ē"c)
+                                kindName = PrintPreviewRenderer.EnumToName(drwCustRef.Kind, 382, "Ē"c)
                                 keyPrefix = StringDecryptor.LookupString(5, GetType(CodeExtractor.PageLayout2), 272576832)
                                 keyword = CodeExtractor.ExtractBetween(kindName, keyPrefix)
                                 lineText = GetLineText(myPage, iLineCount)

@@ -71,8 +71,9 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                            Not item.IsOpen(Tokenizer.ReadTableString(1, 8850003, Nothing, 7)) Then
                             ' BinarySearch needs ResourceNames sorted under its default comparer,
                             ' which Option Compare Text does not change.
-                            If Array.BinarySearch(CodeExtractor.ResourceNames, fileName) > 0 Then
+                            If Array.BinarySearch(CodeExtractor.ResourceNames, fileName) >= 0 Then
                                 openedWindow = item.Open(PreviewPresenter.LookupString(1270822302, 2, "4"c))
+                                _selectedItems.Add(openedWindow)
                             End If
                         End If
                     Catch ex As Exception

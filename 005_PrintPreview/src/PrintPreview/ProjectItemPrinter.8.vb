@@ -101,7 +101,7 @@ Namespace PrintPreview
                 CodeExtractor.ProjectKindName = ResourceLookup.GetText(Nothing, Nothing, 1348464048, 4)
 
                 _selectedItems.Clear()
-                _state.IndexBuilder.ClearEntries()
+                _state.Context.ClearEntries()
 
                 ' IsEnabled was cleared just above, so this branch runs only if
                 ' GetPagesPerDocument, the resource lookup or the clearing calls set it again. A
@@ -144,8 +144,8 @@ Namespace PrintPreview
                 Else
                     ' The solution tree is built only once and kept in _state across runs. The
                     ' outline step below reads it.
-                    If _state.SolutionTree Is Nothing Then
-                        _state.SolutionTree = CType(CodeExtractor.Translator.BuildTree(), CheckableTreeView)
+                    If _state.Counters Is Nothing Then
+                        _state.Counters = CodeExtractor.Translator.BuildTree(CodeExtractor.HostInstance.Solution, True)
                     End If
 
                     Select Case command
@@ -164,11 +164,11 @@ Namespace PrintPreview
                                 Dim project As EnvDTE.Project = GetSelectedProject()
                                 If project IsNot Nothing Then
                                     Dim builder As PageBuilder = New PageBuilder()
-                                    _state.ProjectDocument = New S1PrintDocument(CodeExtractor.ConnectContext.DocumentSettings)
-                                    ApplyPrintSettings(_state.ProjectDocument)
-                                    builder.BuildPage(project, _state.ProjectDocument)
+                                    _state.PreviewDocument = New S1PrintDocument(CodeExtractor.ConnectContext.DocumentSettings)
+                                    ApplyPrintSettings(_state.PreviewDocument)
+                                    builder.BuildPage(project, _state.PreviewDocument)
                                     GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(2, 1926742479, "l"c))
-                                    PreviewForm.AddDocument2(GetMultiDocument(), _state.ProjectDocument, ChrW(253), 221)
+                                    PreviewForm.AddDocument2(GetMultiDocument(), _state.PreviewDocument, ChrW(253), 221)
                                     GetSessionState().SetStatus(ResourceLookup.GetText(Nothing, Nothing, 1348464055, 3))
                                     builder.Dispose()
                                     builder = Nothing
@@ -183,11 +183,11 @@ Namespace PrintPreview
                                     Try
                                         Dim project As EnvDTE.Project = CodeExtractor.HostInstance.ActiveDocument.ProjectItem.ContainingProject
                                         Dim builder As PageBuilder = New PageBuilder()
-                                        _state.ProjectDocument = New S1PrintDocument(CodeExtractor.ConnectContext.DocumentSettings)
-                                        ApplyPrintSettings(_state.ProjectDocument)
-                                        builder.BuildPage(project, _state.ProjectDocument)
+                                        _state.PreviewDocument = New S1PrintDocument(CodeExtractor.ConnectContext.DocumentSettings)
+                                        ApplyPrintSettings(_state.PreviewDocument)
+                                        builder.BuildPage(project, _state.PreviewDocument)
                                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(0, 1926742477, ChrW(22)))
-                                        PreviewForm.AddDocument2(GetMultiDocument(), _state.ProjectDocument, ChrW(170), 138)
+                                        PreviewForm.AddDocument2(GetMultiDocument(), _state.PreviewDocument, ChrW(170), 138)
                                         GetSessionState().SetStatus(ResourceLookup.GetText(Nothing, Nothing, 1348464060, 8))
                                         builder = Nothing
                                     Catch ex As Exception
@@ -225,7 +225,7 @@ Namespace PrintPreview
                                     If CodeExtractor.ConnectContext.CommandRouter.Kind <> CodeExtractor.ProjectKind.None Then
                                         Dim indexDocument As S1PrintDocument = New S1PrintDocument(CodeExtractor.ConnectContext.DocumentSettings)
                                         ApplyPrintSettings(indexDocument)
-                                        indexDocument.Body.Children.Add(_state.IndexBuilder.BuildRenderArea(indexDocument))
+                                        indexDocument.Body.Children.Add(_state.Context.BuildRenderArea(indexDocument))
                                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(2, 1926742479, "m"c))
                                         PreviewForm.AddDocument2(GetMultiDocument(), indexDocument, ChrW(1011), 979)
                                         GetSessionState().SetStatus(ResourceLookup.GetText(Nothing, Nothing, 1348464060, 8))
@@ -528,7 +528,7 @@ Namespace PrintPreview
 
                             Dim indexDocument As S1PrintDocument = New S1PrintDocument(CodeExtractor.ConnectContext.DocumentSettings)
                             ApplyPrintSettings(indexDocument)
-                            indexDocument.Body.Children.Add(_state.IndexBuilder.BuildRenderArea(indexDocument))
+                            indexDocument.Body.Children.Add(_state.Context.BuildRenderArea(indexDocument))
                             GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(2, 1926742479, "<"c))
                             PreviewForm.AddDocument2(GetMultiDocument(), indexDocument, "u"c, 85)
                             GetSessionState().SetStatus(ResourceLookup.GetText(Nothing, Nothing, 1348464050, 6))
@@ -553,7 +553,7 @@ Namespace PrintPreview
                         GetSessionState().BeginProgress(CodeExtractor.LogLevel.Normal, 0L, Tokenizer.ReadTableString(27, 8850207, Nothing, 2))
                         CodeExtractor.State = CodeExtractor.ItemState.Rendering
                         Dim builder As OutlineBuilder = New OutlineBuilder()
-                        builder.BuildOutline(_state.SolutionTree, _mainRenderArea, GetDocumentSource())
+                        builder.BuildOutline(_state.Counters, _mainRenderArea, GetDocumentSource())
                         _state.TreeDocument.Body.Children.Add(_mainRenderArea)
                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(8, 1926742469, "P"c))
                         OptionHelpers.AddDocumentToPreview(GetMultiDocument(), _state.TreeDocument, 0, 224, ChrW(234))

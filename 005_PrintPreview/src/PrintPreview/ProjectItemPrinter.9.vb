@@ -43,7 +43,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
         CodeExtractor.State = CodeExtractor.ItemState.Started
         _renderArea = Nothing
         _renderSource = Nothing
-        _state.Tree = objSender
+        _state.Counters = objSender
 
         ' An empty selection only shows a message. It returns before OpenSolutionItems, and no
         ' document is added.
@@ -73,7 +73,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                         objSourceCodeDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
                         ApplyPrintSettings(objSourceCodeDocument)
                         GetOutputWindow(objSourceCodeDocument, _previewControl, _renderArea, _renderSource)
-                        objSourceCodeDocument.Body.Children.Add(_state.IndexBuilder.BuildRenderArea(objSourceCodeDocument))
+                        objSourceCodeDocument.Body.Children.Add(_state.Context.BuildRenderArea(objSourceCodeDocument))
                         AddWatermark(objSourceCodeDocument)
                         BuildStyledTable(objSourceCodeDocument)
                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(2, 1926742479, ChrW(140)))
@@ -92,8 +92,8 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                     objSourceCodeDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
                     ApplyPrintSettings(objSourceCodeDocument)
                     GetOutputWindow(objSourceCodeDocument, _previewControl, _renderArea, _renderSource)
-                    _state.RenderArea = New S1PrintPreviewControl.S1RenderArea(objSourceCodeDocument)
-                    objSourceCodeDocument.Body.Children.Add(_state.IndexBuilder.BuildRenderArea(objSourceCodeDocument))
+                    _state.FooterArea = New S1PrintPreviewControl.S1RenderArea(objSourceCodeDocument)
+                    objSourceCodeDocument.Body.Children.Add(_state.Context.BuildRenderArea(objSourceCodeDocument))
                     GetMultiDocument().AddDocument(objSourceCodeDocument)
                 End If
 
@@ -142,14 +142,14 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 PrintProjectItem2(CodeExtractor.ActiveItem)
 
                 'init print stuff
-                _state.Document = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
-                _renderArea = New S1PrintPreviewControl.S1RenderArea(_state.Document)
-                ApplyPrintSettings(_state.Document)
-                _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.Document)
+                _state.PreviewDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
+                _renderArea = New S1PrintPreviewControl.S1RenderArea(_state.PreviewDocument)
+                ApplyPrintSettings(_state.PreviewDocument)
+                _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                 ' Markup-language processing is off for every render source built in this method.
                 _renderSource.ProcessingMarkupLanguage = False
                 _renderSource.Trace = CodeExtractor.Provider._showHeader
-                GetOutputWindow(_state.Document, _previewControl, _renderArea, _renderSource)
+                GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 ' A project matching none of these tests leaves IndentSize as the render source
                 ' has it. Setup projects are not listed, so they fall into that case.
@@ -182,16 +182,16 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 For codesnippetline = 0 To codesnippetlines.Length - 1
                     If CodeExtractor.IsTestProject(CodeExtractor.ActiveProject) Then
                         codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.SelectionStart(), TokenParser.KeyBeta.None) & OutlinePrinter.DecodeString(4, Nothing, 2027932068)
-                        _state.Renderer.EmitRow(codeline, codCurrentProjectItem.Kind, codeline, documentnamehidden, True, False, False, False, False, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                        _state.Owner.EmitRow(codeline, codCurrentProjectItem.Kind, codeline, documentnamehidden, True, False, False, False, False, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                     ElseIf CodeExtractor.IsWebProject(CodeExtractor.ActiveProject) Then
                         codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.CaretColumn(), TokenParser.KeyBeta.None) & OutlinePrinter.DecodeString(3, Nothing, 2027932067)
-                        _state.ElementRenderer.RenderLine(TokenParser.KeyBeta.Web, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                        _state.Cache.RenderLine(TokenParser.KeyBeta.Web, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                     ElseIf CodeExtractor.IsModelProject(CodeExtractor.ActiveProject) Then
                         codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.MaxLength(), TokenParser.KeyBeta.None) & OutlinePrinter.DecodeString(4, Nothing, 2027932068)
-                        _state.ElementRenderer.RenderLine(TokenParser.KeyBeta.Model, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                        _state.Cache.RenderLine(TokenParser.KeyBeta.Model, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                     ElseIf CodeExtractor.IsSetupProject(CodeExtractor.ActiveProject) Then
                         codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.MaxLength(), TokenParser.KeyBeta.None) & OutlinePrinter.DecodeString(0, Nothing, 2027932064)
-                        _state.ElementRenderer.RenderLine(TokenParser.KeyBeta.Setup, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464053, 1), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                        _state.Cache.RenderLine(TokenParser.KeyBeta.Setup, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464053, 1), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                     End If
                 Next
 
@@ -201,19 +201,19 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 ' Buffered source output is flushed before the render area joins the document
                 ' body, and the document is finished before it is added to the combined preview.
                 _renderSource.Flush()
-                _state.Document.Body.Children.Add(_renderArea)
-                AddWatermark(_state.Document)
-                BuildStyledTable(_state.Document)
-                GetMultiDocument().AddDocument(_state.Document)
+                _state.PreviewDocument.Body.Children.Add(_renderArea)
+                AddWatermark(_state.PreviewDocument)
+                BuildStyledTable(_state.PreviewDocument)
+                GetMultiDocument().AddDocument(_state.PreviewDocument)
 
             ElseIf node.ImageIndex = 9 Then
-                _state.Document = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
-                _renderArea = New S1PrintPreviewControl.S1RenderArea(_state.Document)
-                ApplyPrintSettings(_state.Document)
-                _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.Document)
+                _state.PreviewDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
+                _renderArea = New S1PrintPreviewControl.S1RenderArea(_state.PreviewDocument)
+                ApplyPrintSettings(_state.PreviewDocument)
+                _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                 _renderSource.ProcessingMarkupLanguage = False
                 _renderSource.Trace = CodeExtractor.Provider._showHeader
-                GetOutputWindow(_state.Document, _previewControl, _renderArea, _renderSource)
+                GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 If CodeExtractor.IsTestProject(CodeExtractor.ActiveProject) Then
                     _renderSource.IndentSize = CodeExtractor.Provider.LineCount()
@@ -289,35 +289,35 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             CodeExtractor.PageCount = firstprocline + 1
                             If CodeExtractor.IsTestProject(CodeExtractor.ActiveProject) Then
                                 codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.SelectionStart(), TokenParser.KeyBeta.None)
-                                _state.Renderer.EmitRow(codeline, codCurrentProjectItem.Kind, codeline, documentnamehidden, True, False, False, False, False, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                                _state.Owner.EmitRow(codeline, codCurrentProjectItem.Kind, codeline, documentnamehidden, True, False, False, False, False, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                             ElseIf CodeExtractor.IsWebProject(CodeExtractor.ActiveProject) Then
                                 codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.CaretColumn(), TokenParser.KeyBeta.None)
-                                _state.ElementRenderer.RenderLine(TokenParser.KeyBeta.Web, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                                _state.Cache.RenderLine(TokenParser.KeyBeta.Web, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                             ElseIf CodeExtractor.IsModelProject(CodeExtractor.ActiveProject) Then
                                 codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.MaxLength(), TokenParser.KeyBeta.None)
-                                _state.ElementRenderer.RenderLine(TokenParser.KeyBeta.Model, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                                _state.Cache.RenderLine(TokenParser.KeyBeta.Model, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                             ElseIf CodeExtractor.IsSetupProject(CodeExtractor.ActiveProject) Then
                                 codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.MaxLength(), TokenParser.KeyBeta.None)
-                                _state.ElementRenderer.RenderLine(TokenParser.KeyBeta.Setup, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464051, 7), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                                _state.Cache.RenderLine(TokenParser.KeyBeta.Setup, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464051, 7), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                             End If
                         Next
                     End If
 
                     _renderSource.Flush()
-                    _state.Document.Body.Children.Add(_renderArea)
-                    AddWatermark(_state.Document)
-                    BuildStyledTable(_state.Document)
-                    GetMultiDocument().AddDocument(_state.Document)
+                    _state.PreviewDocument.Body.Children.Add(_renderArea)
+                    AddWatermark(_state.PreviewDocument)
+                    BuildStyledTable(_state.PreviewDocument)
+                    GetMultiDocument().AddDocument(_state.PreviewDocument)
                 End If
 
             Else
-                _state.Document = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
-                _renderArea = New S1PrintPreviewControl.S1RenderArea(_state.Document)
-                ApplyPrintSettings(_state.Document)
-                _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.Document)
+                _state.PreviewDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
+                _renderArea = New S1PrintPreviewControl.S1RenderArea(_state.PreviewDocument)
+                ApplyPrintSettings(_state.PreviewDocument)
+                _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                 _renderSource.ProcessingMarkupLanguage = False
                 _renderSource.Trace = CodeExtractor.Provider._showHeader
-                GetOutputWindow(_state.Document, _previewControl, _renderArea, _renderSource)
+                GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 codCurrentProjectItem = CType(nodeTag.Value, EnvDTE.CodeElement)
                 If codCurrentProjectItem.Kind = EnvDTE.vsCMElement.vsCMElementNamespace Or codCurrentProjectItem.Kind = EnvDTE.vsCMElement.vsCMElementModule Or codCurrentProjectItem.Kind = EnvDTE.vsCMElement.vsCMElementClass Then
@@ -346,10 +346,10 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             GetSessionState().BeginProgress(CodeExtractor.LogLevel.Info, lineCount, CodeExtractor.ActiveItem.Name)
                             PrintElement(codCurrentProjectItem, firstprocline, False)
                             _renderSource.Flush()
-                            AddWatermark(_state.Document)
-                            BuildStyledTable(_state.Document)
-                            _state.Document.Body.Children.Add(_renderArea)
-                            GetMultiDocument().AddDocument(_state.Document)
+                            AddWatermark(_state.PreviewDocument)
+                            BuildStyledTable(_state.PreviewDocument)
+                            _state.PreviewDocument.Body.Children.Add(_renderArea)
+                            GetMultiDocument().AddDocument(_state.PreviewDocument)
                             GetSessionState().EndProgress(CodeExtractor.LogLevel.Info)
 
                         Case EnvDTE.vsCMElement.vsCMElementNamespace
@@ -362,21 +362,21 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             ' The document created for this node before the Select is replaced
                             ' here, after PrintProjectItem2. Unlike the class and module case, no
                             ' indent size or header and footer is applied to this one.
-                            _state.Document = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
-                            _renderArea = New S1PrintPreviewControl.S1RenderArea(_state.Document)
-                            ApplyPrintSettings(_state.Document)
-                            _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.Document)
+                            _state.PreviewDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
+                            _renderArea = New S1PrintPreviewControl.S1RenderArea(_state.PreviewDocument)
+                            ApplyPrintSettings(_state.PreviewDocument)
+                            _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                             _renderSource.ProcessingMarkupLanguage = False
                             _renderSource.Trace = CodeExtractor.Provider._showHeader
-                            GetOutputWindow(_state.Document, _previewControl, _renderArea, _renderSource)
+                            GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
                             namespaceLineCount = codCurrentProjectItem.EndPoint.Line - codCurrentProjectItem.StartPoint.Line
                             GetSessionState().BeginProgress(CodeExtractor.LogLevel.Info, namespaceLineCount, CodeExtractor.ActiveItem.Name)
                             PrintElement(codCurrentProjectItem, firstprocline, False)
                             _renderSource.Flush()
-                            AddWatermark(_state.Document)
-                            BuildStyledTable(_state.Document)
-                            _state.Document.Body.Children.Add(_renderArea)
-                            GetMultiDocument().AddDocument(_state.Document)
+                            AddWatermark(_state.PreviewDocument)
+                            BuildStyledTable(_state.PreviewDocument)
+                            _state.PreviewDocument.Body.Children.Add(_renderArea)
+                            GetMultiDocument().AddDocument(_state.PreviewDocument)
                             GetSessionState().EndProgress(CodeExtractor.LogLevel.Info)
                     End Select
                 End If

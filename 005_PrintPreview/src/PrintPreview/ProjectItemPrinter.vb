@@ -145,6 +145,46 @@ Partial Friend NotInheritable Class ProjectItemPrinter
         End Get
     End Property
 
+    Private Function GetPagesPerDocument() As Integer
+        Return PagesPerDocument
+    End Function
+
+    Private Function GetDocument() As EventHub
+        Return Document
+    End Function
+
+    Private Sub SetDocument(ByVal value As EventHub)
+        Document = value
+    End Sub
+
+    Private Function GetSessionState() As ResourceLookup
+        Return SessionState
+    End Function
+
+    Private Sub SetSessionState(ByVal value As ResourceLookup)
+        SessionState = value
+    End Sub
+
+    Private Function GetDocumentSource() As PreviewForm
+        Return DocumentSource
+    End Function
+
+    Private Sub SetDocumentSource(ByVal value As PreviewForm)
+        DocumentSource = value
+    End Sub
+
+    Private Function GetMultiDocument() As S1PrintPreviewControl.S1MultiDocument
+        Return MultiDocument
+    End Function
+
+    Private Sub SetMultiDocument(ByVal value As S1PrintPreviewControl.S1MultiDocument)
+        MultiDocument = value
+    End Sub
+
+    Friend Shared Function GetDirectoryFullName(ByVal directory As System.IO.DirectoryInfo, ByVal keyA As Char, ByVal keyB As Integer) As String
+        Return directory.FullName
+    End Function
+
     Private Function CreateRenderObject(ByVal text As String) As C1.C1Preview.RenderObject
         Dim errorSource As String = ""
         Dim result As C1.C1Preview.RenderObject = New C1.C1Preview.RenderEmpty()
@@ -220,7 +260,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                     activeProject = CType(projects.GetValue(0), Project)
                 End If
             Else
-                Dim hierarchy As UIHierarchy = CType(CodeExtractor.HostInstance.Windows.Item("").Object, UIHierarchy)
+                Dim hierarchy As UIHierarchy = CType(CodeExtractor.HostInstance.Windows.Item(PreviewPresenter.LookupString(1270822153, 7, ChrW(8))).Object, UIHierarchy)
                 Dim selectedItems As Array = CType(hierarchy.SelectedItems, Array)
                 ' With several items selected, the last project found wins.
                 For Each item As UIHierarchyItem In selectedItems
