@@ -185,13 +185,13 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                         _state.Owner.EmitRow(codeline, codCurrentProjectItem.Kind, codeline, documentnamehidden, True, False, False, False, False, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                     ElseIf CodeExtractor.IsWebProject(CodeExtractor.ActiveProject) Then
                         codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.CaretColumn(), TokenParser.KeyBeta.None) & OutlinePrinter.DecodeString(3, Nothing, 2027932067)
-                        _state.Cache.RenderLine(TokenParser.KeyBeta.Web, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                        _state.Cache.RenderItem(TokenParser.KeyBeta.Web, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                     ElseIf CodeExtractor.IsModelProject(CodeExtractor.ActiveProject) Then
                         codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.MaxLength(), TokenParser.KeyBeta.None) & OutlinePrinter.DecodeString(4, Nothing, 2027932068)
-                        _state.Cache.RenderLine(TokenParser.KeyBeta.Model, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                        _state.Cache.RenderItem(TokenParser.KeyBeta.Model, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                     ElseIf CodeExtractor.IsSetupProject(CodeExtractor.ActiveProject) Then
                         codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.MaxLength(), TokenParser.KeyBeta.None) & OutlinePrinter.DecodeString(0, Nothing, 2027932064)
-                        _state.Cache.RenderLine(TokenParser.KeyBeta.Setup, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464053, 1), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                        _state.Cache.RenderItem(TokenParser.KeyBeta.Setup, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464053, 1), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                     End If
                 Next
 
@@ -292,13 +292,13 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                                 _state.Owner.EmitRow(codeline, codCurrentProjectItem.Kind, codeline, documentnamehidden, True, False, False, False, False, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                             ElseIf CodeExtractor.IsWebProject(CodeExtractor.ActiveProject) Then
                                 codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.CaretColumn(), TokenParser.KeyBeta.None)
-                                _state.Cache.RenderLine(TokenParser.KeyBeta.Web, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                                _state.Cache.RenderItem(TokenParser.KeyBeta.Web, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                             ElseIf CodeExtractor.IsModelProject(CodeExtractor.ActiveProject) Then
                                 codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.MaxLength(), TokenParser.KeyBeta.None)
-                                _state.Cache.RenderLine(TokenParser.KeyBeta.Model, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                                _state.Cache.RenderItem(TokenParser.KeyBeta.Model, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                             ElseIf CodeExtractor.IsSetupProject(CodeExtractor.ActiveProject) Then
                                 codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.MaxLength(), TokenParser.KeyBeta.None)
-                                _state.Cache.RenderLine(TokenParser.KeyBeta.Setup, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464051, 7), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
+                                _state.Cache.RenderItem(TokenParser.KeyBeta.Setup, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464051, 7), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                             End If
                         Next
                     End If
