@@ -28,12 +28,6 @@ Friend NotInheritable Class CheckableTreeView
 		Friend ItemHandle As IntPtr
 	End Structure
 	
-	Private Declare Function SendMessage Lib "user32"  Alias "SendMessageA"(ByVal p0 As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer, ByVal p3 As IntPtr) As Integer
-	
-	Private Declare Function SendMessageItem Lib "user32"  Alias "SendMessageA"(ByVal p0 As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer, ByRef p3 As TvItem) As Integer
-	
-	Private Declare Function SendMessageHitTest Lib "user32"  Alias "SendMessageA"(ByVal p0 As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer, ByRef p3 As HitTestInfo) As Integer
-	
 	Friend Sub New()
 		MyBase.New()
 	End Sub
@@ -41,10 +35,9 @@ Friend NotInheritable Class CheckableTreeView
 	Friend Sub New(ByVal imageList As System.Windows.Forms.ImageList)
 		MyBase.New()
 		
-		' &H1109 with 2 sets the state image list. Index 1 is shown as unchecked, 2 as checked and
-		' 3 as partly checked, and index 0 shows no box. Reading Handle creates the native control
-		' here.
-		Dim result As Integer = SendMessage(MyBase.Handle, &H1109, 2, imageList.Handle)
+		' The state image list: index 1 is shown as unchecked, 2 as checked and 3 as partly
+		' checked, and a node without a state image shows no box.
+		MyBase.StateImageList = imageList
 	End Sub
 	
 	Private Sub SetStateRecursive(ByVal node As System.Windows.Forms.TreeNode, ByVal state As TreeLoadMode)
@@ -112,25 +105,10 @@ Friend NotInheritable Class CheckableTreeView
 
     Friend Function GetCheckState(ByVal node As System.Windows.Forms.TreeNode) As TreeLoadMode
         Dim state As TreeLoadMode
-        Dim item As TvItem = Nothing
-        Dim lRet As Integer
 
-        ' &H18 asks for the state by item handle, and &HF000 limits the get or set to the state
-        ' image bits.
-        item.Mask = &H18
-        item.HItem = node.Handle
-        item.StateMask = &HF000%
-        item.State = 0
-        lRet = SendMessageItem(MyBase.Handle, &H110C, 0, item)
-        ' If the get fails, the default value of TreeLoadMode is returned.
-        If lRet = 0 Then
-            Exit Function
-        End If
-
-        ' State image index n is stored as n * &H1000 in bits 12 to 15; dividing by &HFFF still
-        ' gives n for 1 to 3, e.g. 8192 \ 4095 = 2.
-        Select Case item.State \ &HFFF
-            Case 0
+        ' The state image index is the check state; a node without one (-1) has no box.
+        Select Case node.StateImageIndex
+            Case -1, 0
                 state = TreeLoadMode.[Error]
             Case 1
                 state = TreeLoadMode.Unselected
@@ -145,8 +123,6 @@ Friend NotInheritable Class CheckableTreeView
     End Function
 
     Friend Sub SetCheckState(ByVal node As System.Windows.Forms.TreeNode, ByVal state As TreeLoadMode)
-        Dim item As TvItem = Nothing
-        Dim lRet As Integer
         Dim lParam As Integer
 
         If node Is Nothing Then
@@ -166,12 +142,7 @@ Friend NotInheritable Class CheckableTreeView
             Case Else
         End Select
 
-        item.Mask = &H18
-        item.HItem = node.Handle
-        item.StateMask = &HF000%
-        item.State = lParam * &H1000%
-
-        lRet = SendMessageItem(MyBase.Handle, &H110D, 0, item)
+        node.StateImageIndex = If(lParam = 0, -1, lParam)
     End Sub
 
     Private Sub ToggleNode(ByVal node As System.Windows.Forms.TreeNode)
@@ -202,19 +173,14 @@ Friend NotInheritable Class CheckableTreeView
     End Function
 
     Private Function GetStateIconNodeAt(ByVal x As Integer, ByVal y As Integer) As System.Windows.Forms.TreeNode
-        Dim itemHandle As Integer
-        Dim info As HitTestInfo = Nothing
+        Dim info As System.Windows.Forms.TreeViewHitTestInfo = MyBase.HitTest(x, y)
         Dim result As System.Windows.Forms.TreeNode = Nothing
 
-        info.Location.X = x
-        info.Location.Y = y
-
-        itemHandle = SendMessageHitTest(MyBase.Handle, &H1111, 0, info)
-        If itemHandle <> 0 Then
-            ' &H40 means the point is on the state icon, so clicks on the label or the expand
-            ' button do not toggle.
-            If (info.Flags And &H40%) <> 0 Then
-                result = System.Windows.Forms.TreeNode.FromHandle(Me, New IntPtr(itemHandle))
+        If info.Node IsNot Nothing Then
+            ' Only a point on the state icon counts, so clicks on the label or the expand button
+            ' do not toggle.
+            If info.Location = System.Windows.Forms.TreeViewHitTestLocations.StateImage Then
+                result = info.Node
             End If
         End If
 

@@ -104,11 +104,11 @@ Partial Friend Class CodeTreeForm
                 rootTag.Name = solutionName
                 rootTag.Kind = vsCMElement.vsCMElementOther
                 rootTag.KindName = ResourceLookup.GetString(Nothing, Nothing, 1348468097, 2)
-                rootTag.Item = solution
+                rootTag.Value = solution
                 rootTag.Key = CodeExtractor.GetSolutionPath(solution)
                 ' Only the solution node is marked as root, and it has no owner.
-                rootTag.IsRoot = True
-                rootTag.Owner = Nothing
+                rootTag.IsSelected = True
+                rootTag.Tag = Nothing
                 rootNode.Tag = rootTag
 
                 ' Load the code elements for the project and expand it
@@ -137,6 +137,12 @@ Partial Friend Class CodeTreeForm
         Return treeView
 
     End Function
+	''' <summary>
+	''' The tree of the host's open solution down to its code elements, as the print commands use it.
+	''' </summary>
+	Friend Function BuildTree() As CheckableTreeView
+		Return BuildTree(CodeExtractor.HostInstance.Solution, True)
+	End Function
 	Private Sub DisposeTree(ByVal sender As Object, ByVal e As EventArgs)
 		' Calling this twice does nothing the second time.
 		If treeView Is Nothing Then Return
@@ -221,16 +227,16 @@ Partial Friend Class CodeTreeForm
                 If firstLine = startLine Then Exit Sub
             End If
 
-            If TypeOf parentNode.Tag Is CodeClass Or TypeOf parentNode.Tag Is CodeNamespace Then
+            If TypeOf CType(parentNode.Tag, CodeExtractor.NodeTag).Value Is CodeClass Or TypeOf CType(parentNode.Tag, CodeExtractor.NodeTag).Value Is CodeNamespace Then
 
                 Dim declarationsNode As TreeNode = treeView.AddNode(parentNode.Nodes, TokenParser.DecodeCachedString(4, 667820277, Nothing), 0, TreeLoadMode.Checked)
                 declarationsNode.Tag = element
                 elementTag.Name = element.Name
                 elementTag.Kind = element.Kind
                 elementTag.KindName = element.Kind.ToString()
-                elementTag.Item = element
+                elementTag.Value = element
                 elementTag.Key = CodeExtractor.BuildElementSignature(project, element)
-                elementTag.Owner = Nothing
+                elementTag.Tag = Nothing
 
                 declarationsNode.Tag = elementTag
                 ' Both image indexes are set so the icon stays the same when the node is selected.

@@ -21,18 +21,17 @@ Namespace PrintPreview
 
                 Dim tag As New CodeExtractor.NodeTag()
                 tag.Name = myProject.Name
-                tag.ElementKind = EnvDTE.vsCMElement.vsCMElementOther
-                tag.IsContainer = True
-                tag.UniqueName = CodeExtractor.GetProjectUniqueName(myProject)
+                tag.Kind = EnvDTE.vsCMElement.vsCMElementOther
+                tag.IsSelected = True
+                tag.Key = CodeExtractor.GetProjectUniqueName(myProject)
                 If myProject.Kind = SourceCodeRenderer.LookupString(1345251519, 15L, 3) Then
                     tag.KindName = StringDecryptor.LookupString(7, GetType(GenericHelpers), 272577981)
                 Else
                     tag.KindName = ResourceLoader.LoadString(Nothing, Nothing, 1348468169, 0)
                 End If
-                tag.Project = myProject
-                ' Item stays Nothing because this node stands for the project itself, not one of
-                ' its items.
-                tag.Item = Nothing
+                tag.Value = myProject
+                ' Value holds the project itself; no element list hangs on a project node.
+                tag.Tag = Nothing
                 nodoProject.Tag = tag
 
                 ' Checks run in order and the first match wins, so the Kind test beats the web,

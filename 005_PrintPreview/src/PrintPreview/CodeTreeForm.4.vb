@@ -106,24 +106,24 @@ Namespace PrintPreview
                                 If directoryInfo.Exists Then
                                     CodeExtractor.Logger.Log(String.Format("", directoryInfo.FullName))
                                     tag.Name = item.Name
-                                    tag.ElementKind = vsCMElement.vsCMElementOther
+                                    tag.Kind = vsCMElement.vsCMElementOther
                                     tag.KindName = CodeExtractor.GetKindName(item.Kind)
-                                    tag.Item = item
-                                    tag.IsItem = True
-                                    tag.DisplayName = CodeExtractor.GetItemDisplayName(item)
-                                    tag.Element = Nothing
+                                    tag.Value = item
+                                    tag.IsSelected = True
+                                    tag.Key = CodeExtractor.GetItemDisplayName(item)
+                                    tag.Tag = Nothing
                                     node.Tag = tag
                                     node.SelectedImageIndex = 10
                                     node.ImageIndex = 11
                                 Else
                                     CodeExtractor.Logger.Log(String.Format("", item.Name))
                                     tag.Name = item.Name
-                                    tag.ElementKind = vsCMElement.vsCMElementOther
+                                    tag.Kind = vsCMElement.vsCMElementOther
                                     tag.KindName = CodeExtractor.GetKindName(item.Kind)
-                                    tag.Item = item
-                                    tag.DisplayName = CodeExtractor.GetItemDisplayName(item)
-                                    tag.IsItem = True
-                                    tag.Element = Nothing
+                                    tag.Value = item
+                                    tag.Key = CodeExtractor.GetItemDisplayName(item)
+                                    tag.IsSelected = True
+                                    tag.Tag = Nothing
                                     node.Tag = tag
                                     ' The icon is chosen in a fixed order: file-name suffix first,
                                     ' then Kind, then FileCodeModel.Language. If FileCodeModel is
@@ -180,12 +180,12 @@ Namespace PrintPreview
                                     Dim node As TreeNode = treeView.AddNode(parentNode.Nodes, item.Name, 0, TreeLoadMode.Checked)
                                     node.ForeColor = Color.Gray
                                     tag.Name = item.Name
-                                    tag.ElementKind = vsCMElement.vsCMElementOther
+                                    tag.Kind = vsCMElement.vsCMElementOther
                                     tag.KindName = ""
-                                    tag.Item = item
-                                    tag.IsItem = True
-                                    tag.DisplayName = CodeExtractor.GetItemDisplayName(item)
-                                    tag.Element = Nothing
+                                    tag.Value = item
+                                    tag.IsSelected = True
+                                    tag.Key = CodeExtractor.GetItemDisplayName(item)
+                                    tag.Tag = Nothing
                                     node.Tag = tag
                                     node.ImageIndex = 19
                                     node.SelectedImageIndex = 19
@@ -193,12 +193,12 @@ Namespace PrintPreview
                                     Dim node As TreeNode = treeView.AddNode(parentNode.Nodes, item.Name, 0, TreeLoadMode.Checked)
                                     node.ForeColor = Color.Gray
                                     tag.Name = item.Name
-                                    tag.ElementKind = vsCMElement.vsCMElementOther
+                                    tag.Kind = vsCMElement.vsCMElementOther
                                     tag.KindName = ""
-                                    tag.Item = item
-                                    tag.IsItem = True
-                                    tag.DisplayName = CodeExtractor.GetItemDisplayName(item)
-                                    tag.Element = Nothing
+                                    tag.Value = item
+                                    tag.IsSelected = True
+                                    tag.Key = CodeExtractor.GetItemDisplayName(item)
+                                    tag.Tag = Nothing
                                     node.Tag = tag
                                     node.ImageIndex = 14
                                     node.SelectedImageIndex = 14
@@ -206,12 +206,12 @@ Namespace PrintPreview
                                     Dim node As TreeNode = treeView.AddNode(parentNode.Nodes, item.Name, 0, TreeLoadMode.Checked)
                                     node.ForeColor = Color.Gray
                                     tag.Name = item.Name
-                                    tag.ElementKind = vsCMElement.vsCMElementOther
+                                    tag.Kind = vsCMElement.vsCMElementOther
                                     tag.KindName = ""
-                                    tag.Item = item
-                                    tag.IsItem = True
-                                    tag.DisplayName = CodeExtractor.GetItemDisplayName(item)
-                                    tag.Element = Nothing
+                                    tag.Value = item
+                                    tag.IsSelected = True
+                                    tag.Key = CodeExtractor.GetItemDisplayName(item)
+                                    tag.Tag = Nothing
                                     node.Tag = tag
                                     node.ImageIndex = 20
                                     node.SelectedImageIndex = 20
@@ -232,12 +232,12 @@ Namespace PrintPreview
                                             Dim node As TreeNode = treeView.AddNode(parentNode.Nodes, item.Name, 0, TreeLoadMode.Checked)
                                             node.ForeColor = Color.Blue
                                             tag.Name = item.Name
-                                            tag.ElementKind = vsCMElement.vsCMElementOther
+                                            tag.Kind = vsCMElement.vsCMElementOther
                                             tag.KindName = ""
-                                            tag.Item = item
-                                            tag.IsItem = True
-                                            tag.DisplayName = CodeExtractor.GetItemDisplayName(item)
-                                            tag.Element = Nothing
+                                            tag.Value = item
+                                            tag.IsSelected = True
+                                            tag.Key = CodeExtractor.GetItemDisplayName(item)
+                                            tag.Tag = Nothing
                                             node.Tag = tag
                                             ' The icon here comes from ProjectKindName, not from
                                             ' FileCodeModel.Language as it does for folder-like
@@ -264,12 +264,12 @@ Namespace PrintPreview
                                                 If firstLine <> 0 Then
                                                     Dim childNode As TreeNode = node.Nodes.Add("")
                                                     tag.Name = item.Name
-                                                    tag.ElementKind = vsCMElement.vsCMElementOther
+                                                    tag.Kind = vsCMElement.vsCMElementOther
                                                     tag.KindName = CodeExtractor.GetKindName(item.Kind)
-                                                    tag.Item = item
-                                                    tag.IsItem = True
-                                                    tag.DisplayName = CodeExtractor.GetItemDisplayName(item)
-                                                    tag.Element = Nothing
+                                                    tag.Value = item
+                                                    tag.IsSelected = True
+                                                    tag.Key = CodeExtractor.GetItemDisplayName(item)
+                                                    tag.Tag = Nothing
                                                     childNode.Tag = tag
                                                     childNode.ImageIndex = 9
                                                     childNode.SelectedImageIndex = 9

@@ -95,8 +95,8 @@ Partial Friend NotInheritable Class CodeTreeForm
             CodeExtractor.Logger.Log("CodeTreeForm", "ResetNodeData", "Enter")
             ' An exception here is caught below, so that node's children are not reset.
             Dim tag As CodeExtractor.NodeTag = CType(node.Tag, CodeExtractor.NodeTag)
-            tag.Data = Nothing
-            tag.Processed = False
+            tag.Anchor = Nothing
+            tag.IsPrinted = False
             node.Tag = tag
 
             For Each childNode As System.Windows.Forms.TreeNode In node.Nodes
@@ -115,7 +115,7 @@ Partial Friend NotInheritable Class CodeTreeForm
                 If treeView.Nodes.Count > 0 Then
                     Dim rootNode As System.Windows.Forms.TreeNode = treeView.Nodes.Item(0)
                     Dim tag As CodeExtractor.NodeTag = CType(rootNode.Tag, CodeExtractor.NodeTag)
-                    tag.Data = Nothing
+                    tag.Anchor = Nothing
                     rootNode.Tag = tag
                     ' Clears every node's data and processed flag, from the root down.
                     Me.ResetNodeData(rootNode)

@@ -50,13 +50,13 @@ Namespace PrintPreview
                             InputBox.Text = "Class: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()
-                            MyNewType.strName = CurrentItem.Name
-                            MyNewType.intKind = CurrentItem.Kind
-                            MyNewType.strKind = CurrentItem.Kind.ToString
-                            MyNewType.moClass = CurrentItem
-                            MyNewType.mbFlagged = True
-                            MyNewType.myProjectItem = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
-                            MyNewType.myFunctionList = Nothing
+                            MyNewType.Name = CurrentItem.Name
+                            MyNewType.Kind = CurrentItem.Kind
+                            MyNewType.KindName = CurrentItem.Kind.ToString
+                            MyNewType.Value = CurrentItem
+                            MyNewType.IsSelected = True
+                            MyNewType.Key = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
+                            MyNewType.Tag = Nothing
 
                             NewNode.Tag = MyNewType
                             NewNode.ImageIndex = 3
@@ -109,13 +109,13 @@ Namespace PrintPreview
                             InputBox.Text = "Module: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()
-                            MyNewType.strName = CurrentItem.Name
-                            MyNewType.intKind = CurrentItem.Kind
-                            MyNewType.strKind = CurrentItem.Kind.ToString
-                            MyNewType.moClass = CurrentItem
-                            MyNewType.mbFlagged = True
-                            MyNewType.myProjectItem = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
-                            MyNewType.myFunctionList = Nothing
+                            MyNewType.Name = CurrentItem.Name
+                            MyNewType.Kind = CurrentItem.Kind
+                            MyNewType.KindName = CurrentItem.Kind.ToString
+                            MyNewType.Value = CurrentItem
+                            MyNewType.IsSelected = True
+                            MyNewType.Key = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
+                            MyNewType.Tag = Nothing
 
                             NewNode.Tag = MyNewType
                             ' The module reuses the class image, index 3. The indices point into
@@ -154,13 +154,13 @@ Namespace PrintPreview
                             InputBox.Text = "Structure: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()
-                            MyNewType.strName = CurrentItem.Name
-                            MyNewType.intKind = CurrentItem.Kind
-                            MyNewType.strKind = CurrentItem.Kind.ToString
-                            MyNewType.moClass = CurrentItem
-                            MyNewType.mbFlagged = True
-                            MyNewType.myProjectItem = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
-                            MyNewType.myFunctionList = Nothing
+                            MyNewType.Name = CurrentItem.Name
+                            MyNewType.Kind = CurrentItem.Kind
+                            MyNewType.KindName = CurrentItem.Kind.ToString
+                            MyNewType.Value = CurrentItem
+                            MyNewType.IsSelected = True
+                            MyNewType.Key = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
+                            MyNewType.Tag = Nothing
 
                             NewNode.Tag = MyNewType
                             NewNode.ImageIndex = 8
@@ -199,13 +199,13 @@ Namespace PrintPreview
 
                             ' This branch has no ResetState of its own; it relies on the one at
                             ' the start of this call.
-                            MyNewType.strName = CurrentItem.Name
-                            MyNewType.intKind = CurrentItem.Kind
-                            MyNewType.strKind = CurrentItem.Kind.ToString
-                            MyNewType.moClass = CurrentItem
-                            MyNewType.myProjectItem = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
-                            MyNewType.mbFlagged = True
-                            MyNewType.myFunctionList = Nothing
+                            MyNewType.Name = CurrentItem.Name
+                            MyNewType.Kind = CurrentItem.Kind
+                            MyNewType.KindName = CurrentItem.Kind.ToString
+                            MyNewType.Value = CurrentItem
+                            MyNewType.Key = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
+                            MyNewType.IsSelected = True
+                            MyNewType.Tag = Nothing
 
                             NewNode.Tag = MyNewType
                             NewNode.ImageIndex = 4
@@ -241,13 +241,13 @@ Namespace PrintPreview
                             InputBox.Text = "Interface: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()
-                            MyNewType.strName = CurrentItem.Name
-                            MyNewType.intKind = CurrentItem.Kind
-                            MyNewType.strKind = CurrentItem.Kind.ToString
-                            MyNewType.moClass = CurrentItem
-                            MyNewType.mbFlagged = True
-                            MyNewType.myProjectItem = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
-                            MyNewType.myFunctionList = Nothing
+                            MyNewType.Name = CurrentItem.Name
+                            MyNewType.Kind = CurrentItem.Kind
+                            MyNewType.KindName = CurrentItem.Kind.ToString
+                            MyNewType.Value = CurrentItem
+                            MyNewType.IsSelected = True
+                            MyNewType.Key = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
+                            MyNewType.Tag = Nothing
 
                             NewNode.Tag = MyNewType
                             NewNode.ImageIndex = 0
@@ -292,16 +292,16 @@ Namespace PrintPreview
                             InputBox.Text = "Function: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()
-                            MyNewType.strName = CurrentItem.Name
-                            MyNewType.intKind = CurrentItem.Kind
-                            MyNewType.strKind = CurrentItem.Kind.ToString
+                            MyNewType.Name = CurrentItem.Name
+                            MyNewType.Kind = CurrentItem.Kind
+                            MyNewType.KindName = CurrentItem.Kind.ToString
                             ' Only function tags set strParameters. MyNewType is local to this
                             ' call, so other kinds leave it at its default.
                             MyNewType.strParameters = vbFunction
-                            MyNewType.moClass = CurrentItem
-                            MyNewType.mbFlagged = True
-                            MyNewType.myProjectItem = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
-                            MyNewType.myFunctionList = Nothing
+                            MyNewType.Value = CurrentItem
+                            MyNewType.IsSelected = True
+                            MyNewType.Key = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
+                            MyNewType.Tag = Nothing
 
                             NewNode.Tag = MyNewType
                             NewNode.ImageIndex = 2
@@ -320,13 +320,13 @@ Namespace PrintPreview
                             InputBox.Text = "Property: " & CurrentItem.Name
 
                             CodeExtractor.ResetState()
-                            MyNewType.strName = CurrentItem.Name
-                            MyNewType.intKind = CurrentItem.Kind
-                            MyNewType.strKind = CurrentItem.Kind.ToString
-                            MyNewType.moClass = CurrentItem
-                            MyNewType.mbFlagged = True
-                            MyNewType.myProjectItem = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
-                            MyNewType.myFunctionList = Nothing
+                            MyNewType.Name = CurrentItem.Name
+                            MyNewType.Kind = CurrentItem.Kind
+                            MyNewType.KindName = CurrentItem.Kind.ToString
+                            MyNewType.Value = CurrentItem
+                            MyNewType.IsSelected = True
+                            MyNewType.Key = CodeExtractor.BuildElementSignature(proj, mySelectedCode)
+                            MyNewType.Tag = Nothing
 
                             NewNode.Tag = MyNewType
                             NewNode.ImageIndex = 6

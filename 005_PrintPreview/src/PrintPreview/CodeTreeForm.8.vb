@@ -84,6 +84,11 @@ Partial Friend NotInheritable Class CodeTreeForm
         Return paper.RawKind
     End Function
 
+    Friend Shared Function GetNamedItem(ByVal attributes As System.Xml.XmlNamedNodeMap, ByVal name As String, ByVal key1 As Integer, ByVal key2 As Integer) As System.Xml.XmlNode
+        ' Nothing when there is no attribute of that name.
+        Return attributes.GetNamedItem(name)
+    End Function
+
     Friend NotInheritable Class ResourceTables
         Friend isEnabled As Boolean
         Friend isVisible As Boolean

@@ -143,7 +143,7 @@ Namespace PrintPreview
                 Else
                     ' Paths missing from the file are unchecked, so a load replaces the whole
                     ' check state rather than merging with it.
-                    treeN.Checked = False
+                    myTV.SetCheckState(treeN, TreeLoadMode.Unselected)
                 End If
 
                 treeNC = treeN.Nodes
@@ -171,10 +171,10 @@ Namespace PrintPreview
                     ' Nodes with image 9 are collected without reading their Tag.
                     If TN.ImageIndex = 9 Then
                         colTmp.Add(TN)
-                    ElseIf TypeOf nodeTag.Target Is Solution Or TypeOf nodeTag.Target Is Project Or TypeOf nodeTag.Target Is ProjectItem Then
+                    ElseIf TypeOf nodeTag.Value Is Solution Or TypeOf nodeTag.Value Is Project Or TypeOf nodeTag.Value Is ProjectItem Then
                         colTmp.Add(TN)
                     Else
-                        element = CType(nodeTag.Target, CodeElement)
+                        element = CType(nodeTag.Value, CodeElement)
                         ' Namespaces, modules and classes are collected without their children,
                         ' while other code elements also contribute their checked children.
                         If element.Kind = vsCMElement.vsCMElementNamespace Or element.Kind = vsCMElement.vsCMElementModule Or element.Kind = vsCMElement.vsCMElementClass Then
@@ -235,17 +235,17 @@ Namespace PrintPreview
                         CodeExtractor.Replacer.ShowDialog()
                         Exit Sub
 
-                    Case ""
+                    Case "Export"
                         printKind = CodeExtractor.ContextKind.Export
 
-                    Case ""
+                    Case "Preview"
                         printKind = CodeExtractor.ContextKind.Preview
 
-                    Case ""
+                    Case "Print"
                         printKind = CodeExtractor.ContextKind.Print
                 End Select
 
-                CodeExtractor.ConnectContext.CommandRouter.Mode = CodeExtractor.CommandKind.Detail
+                CodeExtractor.ConnectContext.CommandRouter.Command = CodeExtractor.CommandKind.TreeElements
                 ' With no root node nothing is collected or sent.
                 If Me.myTV.Nodes.Count >= 1 Then
                     previewhelper = New ProjectItemPrinter
@@ -339,6 +339,20 @@ Namespace PrintPreview
         End Sub
 
         Private Sub ExportForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+        End Sub
+
+        Friend Shared Function FindText(Of T0 As System.Windows.Forms.RichTextBox, T1 As Class)(ByVal box As T0, ByVal text As T1, ByVal start As Integer, ByVal options As System.Windows.Forms.RichTextBoxFinds, ByVal key1 As Integer, ByVal key2 As Char) As Integer
+            ' The 0-based position of the text from start on, or -1 when it is not found.
+            Return box.Find(DirectCast(CObj(text), String), start, options)
+        End Function
+
+        Friend Shared Function GetHashValue(ByVal table As Hashtable, ByVal key As Object, ByVal key1 As Integer, ByVal key2 As Char) As Object
+            ' Nothing when the key is missing.
+            Return table(key)
+        End Function
+
+        Friend Shared Sub SetPageHeader(Of T0 As C1.C1Preview.RenderObject, T1 As C1.C1Preview.PageLayout)(ByVal layout As T1, ByVal header As T0, ByVal key1 As Integer, ByVal key2 As Integer)
+            layout.PageHeader = header
         End Sub
 
     End Class

@@ -114,6 +114,34 @@ Partial Friend NotInheritable Class PreviewForm
 
 #End Region
 
+    Friend Shared Function ParseInteger(Of T0 As Class)(ByVal text As T0, ByVal key1 As Char, ByVal key2 As Integer) As Integer
+        ' The text must be a whole number, or Parse throws.
+        Return Integer.Parse(DirectCast(CObj(text), String))
+    End Function
+
+    Friend Shared Function IsBlank(Of T0 As Class)(ByVal text As T0, ByVal key1 As Char, ByVal key2 As Char) As Boolean
+        Return String.IsNullOrEmpty(DirectCast(CObj(text), String))
+    End Function
+
+    Friend Shared Function QueryNodes(Of T0 As Class, T1 As System.Xml.XmlNode)(ByVal node As T1, ByVal xpath As T0, ByVal key1 As Char, ByVal key2 As Char) As System.Xml.XmlNodeList
+        Return node.SelectNodes(DirectCast(CObj(xpath), String))
+    End Function
+
+    Friend Shared Sub SetImageIndex(Of T0 As TreeNode)(ByVal node As T0, ByVal index As Integer, ByVal key1 As Integer, ByVal key2 As Char)
+        node.ImageIndex = index
+    End Sub
+
+    Friend Shared Sub StartNewPage(Of T0 As S1PrintPreviewControl.S1RenderSourceCode)(ByVal source As T0, ByVal key1 As Integer, ByVal key2 As Integer)
+        ' Ends the line in progress and breaks the page after it, so the next line starts a page.
+        source.Flush()
+        Dim last As C1.C1Preview.RenderObject = TryCast(source.LastRenderedObject(), C1.C1Preview.RenderObject)
+        If last IsNot Nothing Then last.BreakAfter = C1.C1Preview.BreakEnum.Page
+    End Sub
+
+    Friend Shared Sub AddDocument2(ByVal documents As S1PrintPreviewControl.S1MultiDocument, ByVal document As S1PrintPreviewControl.S1PrintDocument, ByVal key1 As Char, ByVal key2 As Integer)
+        documents.AddDocument(document)
+    End Sub
+
 End Class
 
 #End Region
