@@ -143,13 +143,13 @@ Partial Friend Class CodeTreeForm
 	Friend Function BuildTree() As CheckableTreeView
 		Return BuildTree(CodeExtractor.HostInstance.Solution, True)
 	End Function
-	Private Sub DisposeTree(ByVal sender As Object, ByVal e As EventArgs)
+	Private Sub DisposeTree(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Disposed
 		' Calling this twice does nothing the second time.
 		If treeView Is Nothing Then Return
 		treeView.Dispose()
 		treeView = Nothing
 	End Sub
-	Private Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs)
+	Private Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         CodeExtractor.Messages.DisplayMessage(CodeExtractor.ActionKind.SelectElements, Me, True)
 	End Sub
 	Private Sub AddCodeElementNodes(ByVal parentNode As TreeNode, ByVal project As Project, ByVal item As ProjectItem, ByVal element As CodeElement)

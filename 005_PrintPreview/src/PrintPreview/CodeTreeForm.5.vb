@@ -85,7 +85,7 @@ Partial Friend NotInheritable Class CodeTreeForm
         End If
     End Sub
 
-    Private Sub HandleMouseEvent(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub HandleMouseEvent(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles LogoBox.MouseDown, ContentPanel.MouseDown, TitleLabel.MouseDown
         ' LogoBox's capture is always the one released, whichever control raised the event.
         HandleNonClientMouseDown(LogoBox, e)
     End Sub
