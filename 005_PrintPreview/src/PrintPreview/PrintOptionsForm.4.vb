@@ -142,7 +142,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             AddHandler ApplyCheck.CheckedChanged, AddressOf OnValidateAndApply
             AddHandler BorderCheck.CheckedChanged, AddressOf OnBorderOptionChanged
             AddHandler ColorCheck.CheckedChanged, AddressOf OnColorOptionChanged
-            AddHandler ShadingCheck.CheckedChanged, AddressOf OnShadingOptionChanged
+            AddHandler ShadingCheck.CheckedChanged, AddressOf OnOrientationChanged
             AddHandler GridCheck.CheckedChanged, AddressOf ApplyGridOption
             AddHandler GetShowPreviewCheck.CheckedChanged, AddressOf ApplyHeaderOption
             AddHandler FooterCheck.CheckedChanged, AddressOf ApplyFooterOption

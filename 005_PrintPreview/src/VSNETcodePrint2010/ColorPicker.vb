@@ -117,7 +117,7 @@ Namespace VSNETcodePrint2010
 
         Private Sub ShowPickerDropDown()
             Try
-                Dim drop As New UITypeEditor
+                Dim drop As New ColorEditor
                 Dim after As Object = drop.EditValue(pickerSvc, Me.Color)
                 If Not after Is Nothing Then
                     ' The value is applied only when IsResultSet is False, meaning the drop-down
@@ -155,6 +155,28 @@ Namespace VSNETcodePrint2010
             End If
             ' This returns the text before the first marker, or "" when the marker is absent.
             Return Mid(source, 1, pos - 1)
+        End Function
+
+        Friend Shared Function IsChecked(Of T0 As CheckBox)(ByVal box As T0, ByVal key As Integer, ByVal check As Integer) As Boolean
+            Return box.Checked
+        End Function
+
+        ''' <summary>
+        ''' Empties the font list so that a reload replaces its fonts.
+        ''' </summary>
+        Friend Shared Sub ClearFonts(Of T0 As S1PrintPreviewControl.clsFonts)(ByVal fonts As T0, ByVal key As Integer, ByVal check As Integer)
+            fonts.Clear()
+        End Sub
+
+        ''' <summary>
+        ''' The text a collapsed outlined region shows in the editor.
+        ''' </summary>
+        Friend Shared Function GetBannerText(Of T0 As OutlinesSupport.Outline)(ByVal outline As T0, ByVal key As Char, ByVal check As Integer) As String
+            Return outline.BannerText
+        End Function
+
+        Friend Shared Function GetSelectedText(Of T0 As RichTextBox)(ByVal box As T0, ByVal key As Char, ByVal check As Char) As String
+            Return box.SelectedText
         End Function
 
         Private WithEvents button As CheckBox
@@ -222,10 +244,6 @@ Namespace VSNETcodePrint2010
             Private dropDown As DropDownForm
             Private dropDownDeactivated As Boolean
 
-            <DllImport("User32", EntryPoint:="MsgWaitForMultipleObjects", SetLastError:=True)> _
-            Private Shared Function MsgWaitForMultipleObjects(ByVal nCount As Integer, ByVal pHandles As IntPtr, ByVal bWaitAll As Short, ByVal dwMilliseconds As Integer, ByVal dwWakeMask As Integer) As Integer
-            End Function
-
             Public Sub New(ByVal c As ColorPicker)
                 picker = c
             End Sub
@@ -282,9 +300,8 @@ Namespace VSNETcodePrint2010
                 ' deactivation or by MarkClosed.
                 While dropDown.Visible
                     Application.DoEvents()
-                    ' This waits up to 5 ms per pass, or until a message matching the wake mask
-                    ' arrives, so the loop does not spin.
-                    MsgWaitForMultipleObjects(1, IntPtr.Zero, 1, 5, 255)
+                    ' This waits 5 ms per pass, so the loop does not spin.
+                    System.Threading.Thread.Sleep(5)
                 End While
             End Sub
 
