@@ -17,17 +17,17 @@ Namespace PrintPreview
                 If Not CodeExtractor.IsFolder Then
                     ' Option Compare Text is in effect, so this late-bound tag match ignores case.
                     If e.Button.Tag = OutlinePrinter.DecodeString(5, Nothing, 2027929728) Then
-                        CodeExtractor.Provider.Header.Mode = CodeExtractor.ValueKind.TextSettings
+                        CodeExtractor.Provider.Header.Kind = CodeExtractor.ValueKind.TextSettings
                         GetToolBar().Buttons(0).Pushed = True
                         GetToolBar().Buttons(1).Pushed = False
                         GetToolBar().Buttons(2).Pushed = False
                     ElseIf e.Button.Tag = SourceCodeRenderer.LookupString(1345250147, 12L, 3) Then
-                        CodeExtractor.Provider.Header.Mode = CodeExtractor.ValueKind.Formatting
+                        CodeExtractor.Provider.Header.Kind = CodeExtractor.ValueKind.Formatting
                         GetToolBar().Buttons(0).Pushed = False
                         GetToolBar().Buttons(1).Pushed = True
                         GetToolBar().Buttons(2).Pushed = False
                     ElseIf e.Button.Tag = Tokenizer.ReadTableString(0, 8847598, Nothing, 0) Then
-                        CodeExtractor.Provider.Header.Mode = CodeExtractor.ValueKind.LinesAndPages
+                        CodeExtractor.Provider.Header.Kind = CodeExtractor.ValueKind.LinesAndPages
                         GetToolBar().Buttons(0).Pushed = False
                         GetToolBar().Buttons(1).Pushed = False
                         GetToolBar().Buttons(2).Pushed = True
@@ -119,7 +119,7 @@ Namespace PrintPreview
         Private Sub LoadTextBoxSetting(ByVal c As Object, ByVal e As EventArgs)
             ' Unlike the other setters, this one also writes in folder mode and does not rebuild
             ' the preview.
-            CodeExtractor.Provider.Header.Caption = GetCaptionTextBox().Text
+            CodeExtractor.Provider.Header.Value = GetCaptionTextBox().Text
         End Sub
 
         Private Sub ApplyDecimalSetting(ByVal c As Object, ByVal e As EventArgs)
@@ -137,7 +137,7 @@ Namespace PrintPreview
 
         Private Sub ApplyTextSetting(ByVal c As Object, ByVal e As EventArgs)
             If Not CodeExtractor.IsFolder Then
-                CodeExtractor.Provider.Margins.HeaderFooterText = GetHeaderFooterTextBox().Text
+                CodeExtractor.Provider.Margins.Text = GetHeaderFooterTextBox().Text
                 BuildPrintPreview(False, TokenParser.KeyBeta.Layout)
             End If
         End Sub
@@ -165,7 +165,7 @@ Namespace PrintPreview
             If Not CodeExtractor.IsFolder Then
                 value = GetSymbolGapUpDown().Value
                 ' This value is written and the preview rebuilt even when it is unchanged.
-                CodeExtractor.Provider.Borders.SymbolGap = value
+                CodeExtractor.Provider.Borders.LineNumberIncrement = value
                 BuildPrintPreview(False, TokenParser.KeyBeta.Layout)
             End If
         End Sub
@@ -194,7 +194,7 @@ Namespace PrintPreview
 
         Private Sub ApplyAndResetTextSetting(ByVal c As Object, ByVal e As EventArgs)
             If Not CodeExtractor.IsFolder Then
-                CodeExtractor.Provider.Paper.Description = GetDescriptionTextBox().Text
+                CodeExtractor.Provider.Paper.Text = GetDescriptionTextBox().Text
                 BuildPrintPreview(False, TokenParser.KeyBeta.Layout)
             End If
         End Sub

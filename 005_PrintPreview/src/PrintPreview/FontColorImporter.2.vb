@@ -50,7 +50,7 @@ Namespace PrintPreview
                         .Detail.ColorValue = Color.FromName(colorText)
                     End If
 
-                    .Detail.Weight = CShort(ParseValue(text, "Print Header Bold", "", -1, -1))
+                    .Detail.Weight = CShort(ParseValue(text, "Print Header Bold", 0, -1, -1))
                 End With
 
             Catch ex As Exception

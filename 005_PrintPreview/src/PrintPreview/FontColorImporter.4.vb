@@ -80,7 +80,7 @@ Partial Friend NotInheritable Class FontColorImporter
             If VarType(attrvalue) = VariantType.Boolean Then
 
                 'save data
-                xmlOptions = DirectCast(CodeExtractor.ConfigDocument.SelectSingleNode(nodename), XmlElement)
+                xmlOptions = DirectCast(CodeExtractor.ConfigDocument.SelectSingleNode("//" & nodename), XmlElement)
                 ' The DirectCast above already throws on a non-element match, so this test only
                 ' tells a found node from a missing one.
                 If TypeOf xmlOptions Is XmlElement Then
@@ -94,14 +94,15 @@ Partial Friend NotInheritable Class FontColorImporter
                     If nodename.Contains("/") Then
                         aryNodeNames = nodename.Split("/"c)
                         ' For a path like "A/B/C" the last segment is dropped, so the parent is
-                        ' looked up as "A/B"; a name without "/" is used whole as the parent path.
+                        ' looked up as "A/B".
                         ReDim Preserve aryNodeNames(UBound(aryNodeNames) - 1)
                         sPath = RemoveSuffix(aryNodeNames, "/")
                     Else
-                        sPath = nodename
+                        ' A name without "/" is a section of the settings' root element.
+                        sPath = CodeExtractor.ConfigDocument.DocumentElement.Name
                     End If
 
-                    xmlParent = DirectCast(CodeExtractor.ConfigDocument.SelectSingleNode(sPath), XmlElement)
+                    xmlParent = DirectCast(CodeExtractor.ConfigDocument.SelectSingleNode("//" & sPath), XmlElement)
 
                     If nodename.Contains("/") Then
                         aryNodeNames = nodename.Split("/"c)
@@ -120,7 +121,7 @@ Partial Friend NotInheritable Class FontColorImporter
 
             Else
 
-                xmlOptions = DirectCast(CodeExtractor.ConfigDocument.SelectSingleNode(nodename), XmlElement)
+                xmlOptions = DirectCast(CodeExtractor.ConfigDocument.SelectSingleNode("//" & nodename), XmlElement)
                 If xmlOptions IsNot Nothing Then
 
                     xmlOptions.SetAttribute(attrname, CStr(attrvalue))
@@ -132,10 +133,10 @@ Partial Friend NotInheritable Class FontColorImporter
                         ReDim Preserve aryParts(UBound(aryParts) - 1)
                         strPath = RemoveSuffix(aryParts, "/")
                     Else
-                        strPath = nodename
+                        strPath = CodeExtractor.ConfigDocument.DocumentElement.Name
                     End If
 
-                    xmlContainer = DirectCast(CodeExtractor.ConfigDocument.SelectSingleNode(strPath), XmlElement)
+                    xmlContainer = DirectCast(CodeExtractor.ConfigDocument.SelectSingleNode("//" & strPath), XmlElement)
 
                     If nodename.Contains("/") Then
                         aryParts = nodename.Split("/"c)

@@ -96,7 +96,8 @@ Namespace PrintPreview
             Try
                 CodeExtractor.Logger.Initialize(ResourceLookup.GetString(Nothing, Nothing, 1348463116, 7), StringDecryptor.LookupString(3, GetType(SourceCodeRenderer), 272578969), ResourceLookup.GetString(Nothing, Nothing, 1348464050, 6))
                 Try
-                    node = CType(TraceLogger.SelectXmlNode(Of String, XmlNode)(CodeExtractor.ConfigDocument, section, 712, ChrW(682)), XmlElement)
+                    ' A section is found wherever it stands under the root, as WriteFontNode adds it.
+                    node = CType(TraceLogger.SelectXmlNode(Of String, XmlNode)(CodeExtractor.ConfigDocument, "//" & section, 712, ChrW(682)), XmlElement)
                 Catch ex As Exception
                     message = PagePreviewRenderer.JoinStrings(Of String, String, String)(TokenParser.DecodeCachedString(8, 667826796, Nothing), section, StringDecryptor.LookupString(3, GetType(CodeExtractor.FontEntry), 272578966), 695, ChrW(692))
                     CodeExtractor.Logger.WriteLogFile(TryCast(message, String))
@@ -151,7 +152,7 @@ Namespace PrintPreview
                     ' Decimal text is parsed with the configured printer culture, not the thread
                     ' culture. So the decimal and group separators must match that culture's
                     ' format.
-                    culture = New CultureInfo(CodeExtractor.Provider.Printer.CultureName)
+                    culture = New CultureInfo(CodeExtractor.Provider.Printer.Culture)
                     Try
                         decimalValue = TokenParser.ParseDecimal(Of IFormatProvider, String)(TryCast(value, String), NumberStyles.Number, culture, ChrW(830), ChrW(842))
                     Catch ex As Exception
@@ -168,7 +169,7 @@ Namespace PrintPreview
                     If Not IsNumericValue(Of Object)(CStr(value), 818, 811) Then
                         Return defaultValue
                     End If
-                    culture = New CultureInfo(CodeExtractor.Provider.Printer.CultureName)
+                    culture = New CultureInfo(CodeExtractor.Provider.Printer.Culture)
                     Try
                         doubleValue = SourceCodeRenderer.ParseDouble(Of String, IFormatProvider)(CStr(value), NumberStyles.Number, culture, 370, ChrW(325))
                     Catch ex As Exception

@@ -11,17 +11,17 @@ Namespace PrintPreview
             With CodeExtractor.Provider.Watermark.Margins
                 ' An out-of-range margin is replaced with a default that depends on the units, not
                 ' clamped to the nearest limit.
-                If .Top < TopMarginInput.Value Or .Top > TopMarginInput.Maximum Then
-                    .Top = CDec(IIf(.Units = "", 2, 0.5))
+                If .TopMargin < TopMarginInput.Value Or .TopMargin > TopMarginInput.Maximum Then
+                    .TopMargin = CDec(IIf(.UnitName = "", 2, 0.5))
                 End If
-                If .Left < LeftMarginInput.Value Or .Left > LeftMarginInput.Maximum Then
-                    .Left = CDec(IIf(.Units = "", 2, 0.5))
+                If .LeftMargin < LeftMarginInput.Value Or .LeftMargin > LeftMarginInput.Maximum Then
+                    .LeftMargin = CDec(IIf(.UnitName = "", 2, 0.5))
                 End If
-                If .Right < RightMarginInput.Value Or .Right > RightMarginInput.Maximum Then
-                    .Right = CDec(IIf(.Units = "", 2, 0.5))
+                If .RightMargin < RightMarginInput.Value Or .RightMargin > RightMarginInput.Maximum Then
+                    .RightMargin = CDec(IIf(.UnitName = "", 2, 0.5))
                 End If
-                If .Bottom < BottomMarginInput.Minimum Or .Bottom > BottomMarginInput.Maximum Then
-                    .Bottom = CDec(IIf(.Units = "", 2, 0.5))
+                If .BottomMargin < BottomMarginInput.Minimum Or .BottomMargin > BottomMarginInput.Maximum Then
+                    .BottomMargin = CDec(IIf(.UnitName = "", 2, 0.5))
                 End If
             End With
         End Sub
@@ -86,7 +86,7 @@ Namespace PrintPreview
                     mode = CType(CInt(CType(o, PaperSizeItem).GetText()), TokenParser.KeyBeta)
                     ' The mode is stored on the provider before the rebuild so the preview uses
                     ' it.
-                    CodeExtractor.Provider.Logo.Mode = mode
+                    CodeExtractor.Provider.Logo.Language = mode
                     BuildPrintPreview(False, mode)
                     CodeExtractor.IsFolder = False
                 Catch ex As Exception
@@ -115,8 +115,8 @@ Namespace PrintPreview
                     ' built once.
                     LineColorPicker.Color = IsolatedSettingsStore.GetColor(187, 170)
                     LineWidthInput.Value = 30
-                    CodeExtractor.Provider.Layout.LineColor = LineColorPicker.Color
-                    CodeExtractor.Provider.Layout.LineWidth = LineWidthInput.Value
+                    CodeExtractor.Provider.Layout.AlternativeColor = LineColorPicker.Color
+                    CodeExtractor.Provider.Layout.AlphaBlend = LineWidthInput.Value
                     BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
                     CodeExtractor.IsFolder = False
                 Catch ex As Exception
@@ -133,8 +133,8 @@ Namespace PrintPreview
                     value = LineWidthInput.Value
                     ' The preview is rebuilt only when the width actually differs, so setting the
                     ' same value again costs nothing.
-                    If CodeExtractor.Provider.Layout.LineWidth <> value Then
-                        CodeExtractor.Provider.Layout.LineWidth = value
+                    If CodeExtractor.Provider.Layout.AlphaBlend <> value Then
+                        CodeExtractor.Provider.Layout.AlphaBlend = value
                         CodeExtractor.IsFolder = True
                         BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
                         CodeExtractor.IsFolder = False
@@ -149,7 +149,7 @@ Namespace PrintPreview
             Dim procName As String = ""
             If Not CodeExtractor.IsFolder Then
                 Try
-                    CodeExtractor.Provider.Layout.LineColor = e.color
+                    CodeExtractor.Provider.Layout.AlternativeColor = e.color
                     CodeExtractor.IsFolder = True
                     BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
                     CodeExtractor.IsFolder = False
@@ -163,14 +163,14 @@ Namespace PrintPreview
             Dim procName As String = ""
             If Not CodeExtractor.IsFolder Then
                 Try
-                    CodeExtractor.Provider.Layout.ShowLines = GetShowHeaderCheck.Checked
+                    CodeExtractor.Provider.Layout.UseAlternativeColor = GetShowHeaderCheck.Checked
                     CodeExtractor.IsFolder = True
                     ' The line color and width controls are usable only while lines are shown.
-                    LineColorPicker.Enabled = CodeExtractor.Provider.Layout.ShowLines
-                    LineWidthInput.Enabled = CodeExtractor.Provider.Layout.ShowLines
-                    LineColorLabel.Enabled = CodeExtractor.Provider.Layout.ShowLines
-                    LineWidthLabel.Enabled = CodeExtractor.Provider.Layout.ShowLines
-                    LineWidthLabel.Enabled = CodeExtractor.Provider.Layout.ShowLines
+                    LineColorPicker.Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
+                    LineWidthInput.Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
+                    LineColorLabel.Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
+                    LineWidthLabel.Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
+                    LineWidthLabel.Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
                     BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
                     CodeExtractor.IsFolder = False
                 Catch ex As Exception

@@ -208,7 +208,7 @@ Namespace PrintPreview
             If Not CodeExtractor.IsFolder Then
                 ' PaperName is stored first, so the size list repopulation and the preview rebuild
                 ' both run after the new name is in place.
-                CodeExtractor.ConnectContext.PageSetup.PaperName = My.MyApplication.ToStringValue(Of Object)(PageBuilder.GetSelectedItem(Of System.Windows.Forms.ComboBox)(GetPaperCombo(), 712, ChrW(679)), 294, 301)
+                CodeExtractor.ConnectContext.Watermark.Margins.PaperName = My.MyApplication.ToStringValue(Of Object)(PageBuilder.GetSelectedItem(Of System.Windows.Forms.ComboBox)(GetPaperCombo(), 712, ChrW(679)), 294, 301)
                 PopulatePaperSizes()
                 BuildPrintPreview(False, TokenParser.KeyBeta.Preview)
             End If

@@ -19,7 +19,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             Dim item As PaperSizeItem = CType(Me.GetPaperSizeCombo().SelectedItem, PaperSizeItem)
             ' The item text holds the paper RawKind as a string, stored by PopulatePaperSizes, so
             ' a RawKind of 5 comes back here as "5" and then PaperKind 5.
-            PrintPreview.CodeExtractor.Provider.PageSettings.PaperKind = CType(CInt(item.GetText()), System.Drawing.Printing.PaperKind)
+            PrintPreview.CodeExtractor.Provider.Watermark.Paper = CType(CInt(item.GetText()), System.Drawing.Printing.PaperKind)
             Me.BuildPrintPreview(False, PrintPreview.TokenParser.KeyBeta.Normal)
         End If
     End Sub
@@ -30,7 +30,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
         fd.Description = "Output folder to save the file."
         fd.ShowNewFolderButton = False
-        fd.SelectedPath = PrintPreview.CodeExtractor.Provider.OutputSettings.FolderPath
+        fd.SelectedPath = PrintPreview.CodeExtractor.Provider.Settings.ImageFolder
         If fd.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             p = fd.SelectedPath()
         End If
@@ -38,7 +38,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
         ' p stays empty when the dialog is cancelled, so the stored folder is kept.
         If p <> "" Then
             Me.GetFolderTextBox().Text() = p
-            PrintPreview.CodeExtractor.Provider.OutputSettings.FolderPath = p
+            PrintPreview.CodeExtractor.Provider.Settings.ImageFolder = p
         End If
     End Sub
 
@@ -98,7 +98,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
         Try
 
             ' Nothing is loaded or previewed unless ValidateSettings(False) returns True.
-            If PrintPreview.CodeExtractor.Provider.ValidateSettings(False) = True Then
+            If PrintPreview.CodeExtractor.Provider.LoadSettings(False) = True Then
 
                 ' IsFolder stays True only while the controls are filled, so the change handlers
                 ' return early. It is cleared before the single preview rebuild below.
@@ -126,7 +126,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
         If f.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
 
-            PrintPreview.CodeExtractor.Provider.OutputFileSettings.FileName = f.FileName()
+            PrintPreview.CodeExtractor.Provider.Settings.HeaderFile = f.FileName()
             Me.GetOutputTextBox().Text() = f.FileName
 
         Else
@@ -198,7 +198,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
                     Case Me.GetStandardRadio() Is c
                         If Me.GetStandardRadio().Checked = True Then
-                            PrintPreview.CodeExtractor.Provider.ItemStyles(ps).StyleFlag = PrintPreview.CodeExtractor.FontStyleFlag.Standard
+                            PrintPreview.CodeExtractor.Provider.FontEntries(ps).Style = PrintPreview.CodeExtractor.FontStyleFlag.Standard
                             Me.GetCustomPanel().Visible() = False
                             If _settings.HasChanges = False Then
                                 Me.BuildPrintPreview(False, PrintPreview.TokenParser.KeyBeta.Normal)
@@ -207,11 +207,11 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
                     Case Me.GetCustomRadio() Is c
                         If Me.GetCustomRadio().Checked = True Then
-                            PrintPreview.CodeExtractor.Provider.ItemStyles(ps).StyleFlag = PrintPreview.CodeExtractor.FontStyleFlag.Custom
+                            PrintPreview.CodeExtractor.Provider.FontEntries(ps).Style = PrintPreview.CodeExtractor.FontStyleFlag.Custom
                             Me.GetCustomPanel().Visible() = True
                             ' Shows the stored size and colour for this item before the preview is
                             ' rebuilt.
-                            Dim entry As PrintPreview.CodeExtractor.FontEntry2 = PrintPreview.CodeExtractor.Provider.ItemStyles(ps)
+                            Dim entry As PrintPreview.CodeExtractor.FontEntry2 = PrintPreview.CodeExtractor.Provider.FontEntries(ps)
                             Me.GetSizeCombo().Text = CStr(entry.Format.Size)
                             Me.GetColorPicker().Color = entry.Format.Color
                             Me.GetSizeCombo().Refresh()
@@ -222,7 +222,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
                     Case Me.GetPlainRadio() Is c
                         If Me.GetPlainRadio().Checked = True Then
-                            PrintPreview.CodeExtractor.Provider.ItemStyles(ps).StyleFlag = PrintPreview.CodeExtractor.FontStyleFlag.Plain
+                            PrintPreview.CodeExtractor.Provider.FontEntries(ps).Style = PrintPreview.CodeExtractor.FontStyleFlag.Plain
                             Me.GetCustomPanel().Visible() = False
                             Me.GetSizeCombo().Refresh()
                             If _settings.HasChanges = False Then

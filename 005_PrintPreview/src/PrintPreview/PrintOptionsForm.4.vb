@@ -308,7 +308,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
                 .Items.Add(New PaperSizeItem("", CStr(7)))
                 .Items.Add(New PaperSizeItem("", CStr(6)))
                 .Items.Add(New PaperSizeItem("", CStr(2)))
-                Select Case CodeExtractor.Provider.PrintSettings.Mode
+                Select Case CodeExtractor.Provider.Logo.Language
                     Case TokenParser.KeyBeta.Mode0
                         .SelectedIndex = 0
                     Case TokenParser.KeyBeta.Mode1

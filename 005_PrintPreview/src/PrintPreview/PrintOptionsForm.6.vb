@@ -13,7 +13,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
             ' Margins are converted each time the unit changes. Option Compare Text makes these
             ' unit-name matches, and the other string comparisons in this file, case-insensitive.
-            Select Case CodeExtractor.Provider.Watermark.Margins.Units
+            Select Case CodeExtractor.Provider.Watermark.Margins.UnitName
                 Case TokenParser.DecodeCachedString(6, 667824341, Nothing)
                     ' Maximum is lowered before converting. NumericUpDown clamps a current value
                     ' above the new maximum, so a 12 cm margin becomes 5 before scaling and ends
@@ -81,10 +81,10 @@ Partial Friend NotInheritable Class PrintOptionsForm
             ' Stores the converted values so the provider's margins match the new unit. With any
             ' other unit the values are copied unchanged.
             With CodeExtractor.Provider
-                .Watermark.Margins.Top = TopMarginUpDown.Value
-                .Watermark.Margins.Bottom = BottomMarginUpDown.Value
-                .Watermark.Margins.Left = LeftMarginUpDown.Value
-                .Watermark.Margins.Right = RightMarginUpDown.Value
+                .Watermark.Margins.TopMargin = TopMarginUpDown.Value
+                .Watermark.Margins.BottomMargin = BottomMarginUpDown.Value
+                .Watermark.Margins.LeftMargin = LeftMarginUpDown.Value
+                .Watermark.Margins.RightMargin = RightMarginUpDown.Value
             End With
 
         Catch ex As Exception

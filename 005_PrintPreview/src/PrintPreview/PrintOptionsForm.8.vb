@@ -57,15 +57,15 @@ Partial Friend NotInheritable Class PrintOptionsForm
 			j = Nothing
 
 			' Any scope not listed falls back to the Solution radio.
-			If CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.Document Then
+			If CodeExtractor.Provider.Orientation.Kind = CodeExtractor.ProjectKind.Document Then
 				GetDocumentRadio().Checked = True
-			ElseIf CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.Project Then
+			ElseIf CodeExtractor.Provider.Orientation.Kind = CodeExtractor.ProjectKind.Project Then
 				GetProjectRadio().Checked = True
-			ElseIf CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.Solution Then
+			ElseIf CodeExtractor.Provider.Orientation.Kind = CodeExtractor.ProjectKind.Solution Then
 				GetSolutionRadio().Checked = True
-			ElseIf CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.OpenDocuments Then
+			ElseIf CodeExtractor.Provider.Orientation.Kind = CodeExtractor.ProjectKind.OpenDocuments Then
 				GetOpenDocumentsRadio().Checked = True
-			ElseIf CodeExtractor.Provider.Orientation.Scope = CodeExtractor.ProjectKind.Selection Then
+			ElseIf CodeExtractor.Provider.Orientation.Kind = CodeExtractor.ProjectKind.Selection Then
 				GetSelectionRadio().Checked = True
 			Else
 				GetSolutionRadio().Checked = True
@@ -84,47 +84,47 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
 			' The paper list is filled before any selection by format, kind or name is made.
 			PopulatePaperSizes()
-			SelectComboItem(PageBuilder.NormalizeText(CodeExtractor.Provider.Date.Format, 290, 294))
-			SelectPaperKind(CodeExtractor.Provider.Watermark.PaperKind)
-			SelectPaperByName(CodeExtractor.Provider.Watermark.Page.PaperName)
+			SelectComboItem(PageBuilder.NormalizeText(CodeExtractor.Provider.Date.Name, 290, 294))
+			SelectPaperKind(CodeExtractor.Provider.Watermark.Paper)
+			SelectPaperByName(CodeExtractor.Provider.Watermark.Margins.PaperName)
 
 			' Assigning a NumericUpDown a Value above Maximum throws ArgumentOutOfRangeException.
 			' A saved margin above Maximum, or below the control's current Value, is replaced in
 			' the settings by that current Value, so setting and control agree. For example, a
 			' saved 12 with Maximum 10.5 is overwritten. Or evaluates both comparisons.
-			If Decimal.Compare(CodeExtractor.Provider.Watermark.Page.LeftMargin, GetLeftMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Page.LeftMargin, GetLeftMarginUpDown().Maximum) > 0 Then
-				CodeExtractor.Provider.Watermark.Page.LeftMargin = GetLeftMarginUpDown().Value
-				GetLeftMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.LeftMargin
+			If Decimal.Compare(CodeExtractor.Provider.Watermark.Margins.LeftMargin, GetLeftMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Margins.LeftMargin, GetLeftMarginUpDown().Maximum) > 0 Then
+				CodeExtractor.Provider.Watermark.Margins.LeftMargin = GetLeftMarginUpDown().Value
+				GetLeftMarginUpDown().Value = CodeExtractor.Provider.Watermark.Margins.LeftMargin
 			Else
-				GetLeftMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.LeftMargin
+				GetLeftMarginUpDown().Value = CodeExtractor.Provider.Watermark.Margins.LeftMargin
 			End If
 
-			If Decimal.Compare(CodeExtractor.Provider.Watermark.Page.RightMargin, GetRightMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Page.RightMargin, GetRightMarginUpDown().Maximum) > 0 Then
-				CodeExtractor.Provider.Watermark.Page.RightMargin = GetRightMarginUpDown().Value
-				GetRightMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.RightMargin
+			If Decimal.Compare(CodeExtractor.Provider.Watermark.Margins.RightMargin, GetRightMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Margins.RightMargin, GetRightMarginUpDown().Maximum) > 0 Then
+				CodeExtractor.Provider.Watermark.Margins.RightMargin = GetRightMarginUpDown().Value
+				GetRightMarginUpDown().Value = CodeExtractor.Provider.Watermark.Margins.RightMargin
 			Else
-				GetRightMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.RightMargin
+				GetRightMarginUpDown().Value = CodeExtractor.Provider.Watermark.Margins.RightMargin
 			End If
 
-			If Decimal.Compare(CodeExtractor.Provider.Watermark.Page.TopMargin, GetTopMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Page.TopMargin, GetTopMarginUpDown().Maximum) > 0 Then
-				CodeExtractor.Provider.Watermark.Page.TopMargin = GetTopMarginUpDown().Value
-				GetTopMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.TopMargin
+			If Decimal.Compare(CodeExtractor.Provider.Watermark.Margins.TopMargin, GetTopMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Margins.TopMargin, GetTopMarginUpDown().Maximum) > 0 Then
+				CodeExtractor.Provider.Watermark.Margins.TopMargin = GetTopMarginUpDown().Value
+				GetTopMarginUpDown().Value = CodeExtractor.Provider.Watermark.Margins.TopMargin
 			Else
-				GetTopMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.TopMargin
+				GetTopMarginUpDown().Value = CodeExtractor.Provider.Watermark.Margins.TopMargin
 			End If
 
-			If Decimal.Compare(CodeExtractor.Provider.Watermark.Page.BottomMargin, GetBottomMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Page.BottomMargin, GetBottomMarginUpDown().Maximum) > 0 Then
-				CodeExtractor.Provider.Watermark.Page.BottomMargin = GetBottomMarginUpDown().Value
-				GetBottomMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.BottomMargin
+			If Decimal.Compare(CodeExtractor.Provider.Watermark.Margins.BottomMargin, GetBottomMarginUpDown().Value) < 0 Or Decimal.Compare(CodeExtractor.Provider.Watermark.Margins.BottomMargin, GetBottomMarginUpDown().Maximum) > 0 Then
+				CodeExtractor.Provider.Watermark.Margins.BottomMargin = GetBottomMarginUpDown().Value
+				GetBottomMarginUpDown().Value = CodeExtractor.Provider.Watermark.Margins.BottomMargin
 			Else
-				GetBottomMarginUpDown().Value = CodeExtractor.Provider.Watermark.Page.BottomMargin
+				GetBottomMarginUpDown().Value = CodeExtractor.Provider.Watermark.Margins.BottomMargin
 			End If
 
-			SelectComboItem(PageBuilder.NormalizeText(CodeExtractor.Provider.Date.Format, 262, 258))
-			SelectPaperKind(CodeExtractor.Provider.Watermark.PaperKind)
+			SelectComboItem(PageBuilder.NormalizeText(CodeExtractor.Provider.Date.Name, 262, 258))
+			SelectPaperKind(CodeExtractor.Provider.Watermark.Paper)
 
 			' Any orientation other than Landscape shows Portrait.
-			Select Case CodeExtractor.Provider.Watermark.PageOrientation
+			Select Case CodeExtractor.Provider.Watermark.Orientation
 				Case CodeExtractor.ResourceMarker.Portrait
 					GetPortraitRadio().Checked = True
 				Case CodeExtractor.ResourceMarker.Landscape
@@ -134,30 +134,30 @@ Partial Friend NotInheritable Class PrintOptionsForm
 			End Select
 
 			' Only 50, 100, 150 and 200 check a radio. Any other zoom leaves all four unchecked.
-			GetZoom100Radio().Checked = (CodeExtractor.Provider.Watermark.Zoom = 100)
-			GetZoom150Radio().Checked = (CodeExtractor.Provider.Watermark.Zoom = 150)
-			GetZoom200Radio().Checked = (CodeExtractor.Provider.Watermark.Zoom = 200)
-			GetZoom50Radio().Checked = (CodeExtractor.Provider.Watermark.Zoom = 50)
+			GetZoom100Radio().Checked = (CodeExtractor.Provider.Options.ZoomPercent = 100)
+			GetZoom150Radio().Checked = (CodeExtractor.Provider.Options.ZoomPercent = 150)
+			GetZoom200Radio().Checked = (CodeExtractor.Provider.Options.ZoomPercent = 200)
+			GetZoom50Radio().Checked = (CodeExtractor.Provider.Options.ZoomPercent = 50)
 
-			GetCopiesCheck().Checked = CodeExtractor.Provider.Borders.UseCopies
+			GetCopiesCheck().Checked = CodeExtractor.Provider.Borders.ShowLineNumbers
 			' A saved count outside the control's range throws here and ends the load through the
 			' Catch.
-			GetCopiesUpDown().Value = CodeExtractor.Provider.Borders.Copies
+			GetCopiesUpDown().Value = CodeExtractor.Provider.Borders.LineNumberIncrement
 			GetCopiesUpDown().Enabled = GetCopiesCheck().Checked
 			GetCopiesLabel().Enabled = GetCopiesCheck().Checked
 			GetCopiesLabel().Enabled = GetCopiesCheck().Checked
 
-			GetFileNameCheck().Checked = CodeExtractor.Provider.Margins.ShowFileName
-			GetPageNumberCheck().Checked = CodeExtractor.Provider.Paper.ShowPageNumber
-			GetPageNumberTextBox().Text = CodeExtractor.Provider.Paper.PageNumberFormat
-			GetFileNameTextBox().Text = CodeExtractor.Provider.Margins.FileNameFormat
+			GetFileNameCheck().Checked = CodeExtractor.Provider.Margins.Enabled
+			GetPageNumberCheck().Checked = CodeExtractor.Provider.Paper.Enabled
+			GetPageNumberTextBox().Text = CodeExtractor.Provider.Paper.Text
+			GetFileNameTextBox().Text = CodeExtractor.Provider.Margins.Text
 
 			' Footer controls are enabled from the saved flag, not from the check box.
-			GetFooterCheck().Checked = CodeExtractor.Provider.Footer.Enabled
-			GetFooterColorPicker().Enabled = CodeExtractor.Provider.Footer.Enabled
-			GetFooterFontLabel().Enabled = CodeExtractor.Provider.Footer.Enabled
-			GetFooterSizeTextBox().Enabled = CodeExtractor.Provider.Footer.Enabled
-			GetFooterFontButton().Enabled = CodeExtractor.Provider.Footer.Enabled
+			GetFooterCheck().Checked = CodeExtractor.Provider.Footer.ShowConnectingLines
+			GetFooterColorPicker().Enabled = CodeExtractor.Provider.Footer.ShowConnectingLines
+			GetFooterFontLabel().Enabled = CodeExtractor.Provider.Footer.ShowConnectingLines
+			GetFooterSizeTextBox().Enabled = CodeExtractor.Provider.Footer.ShowConnectingLines
+			GetFooterFontButton().Enabled = CodeExtractor.Provider.Footer.ShowConnectingLines
 
 			GetIncludeOutlineCheck().Checked = CodeExtractor.Provider.Orientation.IncludeOutline
 			GetIncludeCommentsCheck().Checked = CodeExtractor.Provider.Orientation.IncludeComments
@@ -177,47 +177,47 @@ Partial Friend NotInheritable Class PrintOptionsForm
 			GetTextColorPicker().Enabled = CodeExtractor.Provider._fonts.ColorMode
 
 			With GetBorderColorPicker()
-				.Color = CodeExtractor.Provider.Layout.BorderColor
+				.Color = CodeExtractor.Provider.Layout.AlternativeColor
 			End With
 
 			With GetBorderWidthUpDown()
-				.Value = CodeExtractor.Provider.Layout.BorderWidth
+				.Value = CodeExtractor.Provider.Layout.AlphaBlend
 				.Refresh()
 			End With
 
 			' Border colour and width controls are usable only while ShowBorder is True.
-			GetShowHeaderCheck().Checked = CodeExtractor.Provider.Layout.ShowBorder
-			GetBorderColorPicker().Enabled = CodeExtractor.Provider.Layout.ShowBorder
-			GetBorderWidthUpDown().Enabled = CodeExtractor.Provider.Layout.ShowBorder
-			GetBorderWidthLabel().Enabled = CodeExtractor.Provider.Layout.ShowBorder
-			GetBorderColorLabel().Enabled = CodeExtractor.Provider.Layout.ShowBorder
-			GetBorderColorLabel().Enabled = CodeExtractor.Provider.Layout.ShowBorder
+			GetShowHeaderCheck().Checked = CodeExtractor.Provider.Layout.UseAlternativeColor
+			GetBorderColorPicker().Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
+			GetBorderWidthUpDown().Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
+			GetBorderWidthLabel().Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
+			GetBorderColorLabel().Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
+			GetBorderColorLabel().Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
 
-			Dim titleBlock As CodeExtractor.TitleBlock = CodeExtractor.Provider.Colors.Title
-			GetColumnCombo().Text = titleBlock.ColumnText
-			GetHeaderCombo().Text = titleBlock.HeaderText
-			GetOptionsCombo().Text = titleBlock.OptionsText
+			Dim titleBlock As CodeExtractor.HeaderBlock = CodeExtractor.Provider.Colors.Header
+			GetColumnCombo().Text = titleBlock.LeftText
+			GetHeaderCombo().Text = titleBlock.CenterText
+			GetOptionsCombo().Text = titleBlock.RightText
 
-			Dim bodyBlock = CodeExtractor.Provider.Colors.Body
-			GetLineSpacingCombo().Text = bodyBlock.LineSpacing
-			GetZoomCombo().Text = bodyBlock.Zoom
-			GetFontNameCombo().Text = bodyBlock.FontName
+			Dim bodyBlock As CodeExtractor.TitleBlock = CodeExtractor.Provider.Colors.Footer
+			GetLineSpacingCombo().Text = bodyBlock.LeftText
+			GetZoomCombo().Text = bodyBlock.CenterText
+			GetFontNameCombo().Text = bodyBlock.RightText
 
-			GetCopiesUpDown().Value = CodeExtractor.Provider.Borders.Copies
-			GetHeaderTextBox().Text = CodeExtractor.Provider.Header.Text
+			GetCopiesUpDown().Value = CodeExtractor.Provider.Borders.LineNumberIncrement
+			GetHeaderTextBox().Text = CodeExtractor.Provider.Header.Value
 			' At most one alignment button is pushed. An alignment other than Left, Center or
 			' Right leaves none pushed.
-			GetAlignmentToolBar().Buttons(0).Pushed = (CodeExtractor.Provider.Header.Alignment = CodeExtractor.ValueKind.Left)
-			GetAlignmentToolBar().Buttons(1).Pushed = (CodeExtractor.Provider.Header.Alignment = CodeExtractor.ValueKind.Center)
-			GetAlignmentToolBar().Buttons(2).Pushed = (CodeExtractor.Provider.Header.Alignment = CodeExtractor.ValueKind.Right)
+			GetAlignmentToolBar().Buttons(0).Pushed = (CodeExtractor.Provider.Header.Kind = CodeExtractor.ValueKind.Left)
+			GetAlignmentToolBar().Buttons(1).Pushed = (CodeExtractor.Provider.Header.Kind = CodeExtractor.ValueKind.Center)
+			GetAlignmentToolBar().Buttons(2).Pushed = (CodeExtractor.Provider.Header.Kind = CodeExtractor.ValueKind.Right)
 
 			selectedItem = CType(GetPageOptionList().Items(0), PaperSizeItem)
 			' The first item's text must parse as an integer. Otherwise CInt throws and the load
 			' ends in the Catch.
 			ApplyPageOption(CType(CInt(CType(selectedItem, PaperSizeItem).GetText()), CodeExtractor.ColorItemKind))
 
-			GetFooterColorPicker().Color = CodeExtractor.Provider.Footer.Font.Color
-			GetFooterSizeTextBox().Text = CStr(CodeExtractor.Provider.Footer.Font.Style)
+			GetFooterColorPicker().Color = CodeExtractor.Provider.Footer.LineStyle.Color
+			GetFooterSizeTextBox().Text = CStr(CodeExtractor.Provider.Footer.LineStyle.Thickness)
 
 			Dim currentStyle = CodeExtractor.Provider.CurrentIndentStyle()
 			' The reset button is only disabled here, never enabled.

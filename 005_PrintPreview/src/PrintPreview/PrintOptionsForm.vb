@@ -200,7 +200,7 @@ Namespace PrintPreview
             If Not CodeExtractor.IsFolder Then
                 ' Parsing is not guarded here, so a non-numeric item throws to the caller. The
                 ' preview is rebuilt whether or not settings have changed.
-                CodeExtractor.Provider.Footer.Line.Width = CShort(CDbl(GetFooterWidthCombo().SelectedItem.ToString()))
+                CodeExtractor.Provider.Footer.LineStyle.Thickness = CShort(CDbl(GetFooterWidthCombo().SelectedItem.ToString()))
                 BuildPrintPreview(False, TokenParser.KeyBeta.Refresh)
             End If
 
@@ -213,7 +213,7 @@ Namespace PrintPreview
                 ' DirectCast throws if the selected item is not a PaperSizeItem. With no
                 ' selection, item is Nothing and GetText fails.
                 item = DirectCast(GetTitleCombo().SelectedItem, PaperSizeItem)
-                CodeExtractor.Provider.Watermark.Title.Text = item.GetText()
+                CodeExtractor.Provider.Watermark.Margins.UnitName = item.GetText()
                 ' The title is set before the margins are applied and the preview rebuilt, so the
                 ' rebuild uses the new title.
                 ApplyMarginSettings()
@@ -235,14 +235,14 @@ Namespace PrintPreview
 
         Private Sub ApplyHeaderOption(ByVal c As Object, ByVal e As EventArgs)
             If Not CodeExtractor.IsFolder Then
-                CodeExtractor.Provider.Margins.ShowHeader = GetShowPreviewCheck().Checked
+                CodeExtractor.Provider.Margins.Enabled = GetShowPreviewCheck().Checked
             End If
 
         End Sub
 
         Private Sub ApplyFooterOption(ByVal c As Object, ByVal e As EventArgs)
             If Not CodeExtractor.IsFolder Then
-                CodeExtractor.Provider.Paper.ShowFooter = GetFooterCheck().Checked
+                CodeExtractor.Provider.Footer.ShowConnectingLines = GetFooterCheck().Checked
             End If
 
         End Sub

@@ -189,40 +189,40 @@ Partial Friend NotInheritable Class FontColorImporter
                 If CodeExtractor.ContainsText(sLayoutColor, Tokenizer.ReadTableString(24, 8851121, Nothing, 2)) Then
                     aLayoutColor = Split(sLayoutColor, Tokenizer.ReadTableString(30, 8851122, Nothing, 1), -1, CompareMethod.Text)
                     If UBound(aLayoutColor) = 2 Then
-                        .Layout.Color = Color.FromArgb(CByte(aLayoutColor(0)), CByte(aLayoutColor(1)), CByte(aLayoutColor(2)))
+                        .Layout.AlternativeColor = Color.FromArgb(CByte(aLayoutColor(0)), CByte(aLayoutColor(1)), CByte(aLayoutColor(2)))
                     Else
-                        .Layout.Color = Color.FromArgb(CByte(aLayoutColor(1)), CByte(aLayoutColor(2)), CByte(aLayoutColor(3)))
+                        .Layout.AlternativeColor = Color.FromArgb(CByte(aLayoutColor(1)), CByte(aLayoutColor(2)), CByte(aLayoutColor(3)))
                     End If
                 Else
-                    .Layout.Color = ParseSession.ParseColor(sLayoutColor, ChrW(&H2A0), 747)
+                    .Layout.AlternativeColor = ParseSession.ParseColor(sLayoutColor, ChrW(&H2A0), 747)
                 End If
-                .Layout.Size = CDec(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250048, 8, 6), 30D, -1, -1))
-                .Layout.Enabled = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824532, 6, ChrW(&HFC)), True, -1, -1))
+                .Layout.AlphaBlend = CDec(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250048, 8, 6), 30D, -1, -1))
+                .Layout.UseAlternativeColor = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824532, 6, ChrW(&HFC)), True, -1, -1))
             End With
 
             With CodeExtractor.Provider
                 sSection = StringDecryptor.LookupString(8, GetType(EventHub.StartHandler), 272578633)
                 .Header.Kind = CType(ParseValue(sSection, Tokenizer.ReadTableString(3, 8847505, Nothing, 2), CType(2, CodeExtractor.ValueKind), 0, 4), CodeExtractor.ValueKind)
-                .Header.Text = CStr(ParseValue(sSection, PreviewPresenter.LookupString(1270824568, 7, ChrW(&H88)), ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4), -1, -1))
+                .Header.Value = CStr(ParseValue(sSection, PreviewPresenter.LookupString(1270824568, 7, ChrW(&H88)), ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4), -1, -1))
             End With
 
             With CodeExtractor.Provider
                 sSection = ResourceLookup.GetString(Nothing, Nothing, 1348463196, 1)
-                .Footer.Enabled = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824585, 2, "e"c), True, -1, -1))
+                .Footer.ShowConnectingLines = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824585, 2, "e"c), True, -1, -1))
                 sSection = OutlinePrinter.DecodeString(2, Nothing, 2027929805)
-                .Footer.Line.Style = ControlOps.ConvertValue(ParseValue(sSection, TokenParser.DecodeCachedString(3, 667826766, Nothing), Tokenizer.ReadTableString(19, 8851262, Nothing, 6), -1, -1), 608, 548)
+                .Footer.LineStyle.Thickness = ControlOps.ConvertValue(ParseValue(sSection, TokenParser.DecodeCachedString(3, 667826766, Nothing), Tokenizer.ReadTableString(19, 8851262, Nothing, 6), -1, -1), 608, 548)
                 sLineColor = CStr(ParseValue(sSection, OutlinePrinter.DecodeString(6, Nothing, 2027929649), StringDecryptor.LookupString(4, GetType(CodeExtractor.FooterSettings), 272578643), -1, -1))
                 ' Same rule as the layout colour: three parts are read as RGB, otherwise parts 1
                 ' to 3. A value without the separator goes to ParseColor.
                 If CodeExtractor.ContainsText(sLineColor, Tokenizer.ReadTableString(5, 8851126, Nothing, 5)) Then
                     aLineColor = Split(sLineColor, Tokenizer.ReadTableString(21, 8851124, Nothing, 7), -1, CompareMethod.Text)
                     If UBound(aLineColor) = 2 Then
-                        .Footer.Line.Color = Color.FromArgb(CByte(aLineColor(0)), CByte(aLineColor(1)), CByte(aLineColor(2)))
+                        .Footer.LineStyle.Color = Color.FromArgb(CByte(aLineColor(0)), CByte(aLineColor(1)), CByte(aLineColor(2)))
                     Else
-                        .Footer.Line.Color = Color.FromArgb(CByte(aLineColor(1)), CByte(aLineColor(2)), CByte(aLineColor(3)))
+                        .Footer.LineStyle.Color = Color.FromArgb(CByte(aLineColor(1)), CByte(aLineColor(2)), CByte(aLineColor(3)))
                     End If
                 Else
-                    .Footer.Line.Color = ParseSession.ParseColor(sLineColor, ChrW(&HD5), 158)
+                    .Footer.LineStyle.Color = ParseSession.ParseColor(sLineColor, ChrW(&HD5), 158)
                 End If
             End With
 
@@ -255,16 +255,16 @@ Partial Friend NotInheritable Class FontColorImporter
 
             With CodeExtractor.Provider
                 sSection = PreviewPresenter.LookupString(1270824594, 8, ChrW(&HB0))
-                .Colors.Title.Name = CStr(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250144, 11, 0), PreviewPresenter.LookupString(1270822119, 5, ChrW(&H1F)), -1, -1))
-                .Colors.Title.Size = CStr(ParseValue(sSection, OutlinePrinter.DecodeString(3, Nothing, 2027929734), SourceCodeRenderer.LookupString(1345252295, 4, 8), -1, -1))
-                .Colors.Title.Style = CStr(ParseValue(sSection, Tokenizer.ReadTableString(7, 8847597, Nothing, 3), SourceCodeRenderer.LookupString(1345252318, 11, 0), -1, -1))
+                .Colors.Header.LeftText = CStr(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250144, 11, 0), PreviewPresenter.LookupString(1270822119, 5, ChrW(&H1F)), -1, -1))
+                .Colors.Header.CenterText = CStr(ParseValue(sSection, OutlinePrinter.DecodeString(3, Nothing, 2027929734), SourceCodeRenderer.LookupString(1345252295, 4, 8), -1, -1))
+                .Colors.Header.RightText = CStr(ParseValue(sSection, Tokenizer.ReadTableString(7, 8847597, Nothing, 3), SourceCodeRenderer.LookupString(1345252318, 11, 0), -1, -1))
             End With
 
             With CodeExtractor.Provider
                 sSection = StringDecryptor.LookupString(8, GetType(PreviewPresenter), 272578671)
-                .Colors.Body.Name = CStr(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250150, 6, 6), PreviewPresenter.LookupString(1270822112, 2, "k"c), -1, -1))
-                .Colors.Body.Size = CStr(ParseValue(sSection, OutlinePrinter.DecodeString(3, Nothing, 2027929734), SourceCodeRenderer.LookupString(1345252295, 15, 8), -1, -1))
-                .Colors.Body.Style = CStr(ParseValue(sSection, Tokenizer.ReadTableString(8, 8847590, Nothing, 8), SourceCodeRenderer.LookupString(1345252315, 12, 5), -1, -1))
+                .Colors.Footer.LeftText = CStr(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250150, 6, 6), PreviewPresenter.LookupString(1270822112, 2, "k"c), -1, -1))
+                .Colors.Footer.CenterText = CStr(ParseValue(sSection, OutlinePrinter.DecodeString(3, Nothing, 2027929734), SourceCodeRenderer.LookupString(1345252295, 15, 8), -1, -1))
+                .Colors.Footer.RightText = CStr(ParseValue(sSection, Tokenizer.ReadTableString(8, 8847590, Nothing, 8), SourceCodeRenderer.LookupString(1345252315, 12, 5), -1, -1))
             End With
 
             With CodeExtractor.Provider
@@ -272,15 +272,15 @@ Partial Friend NotInheritable Class FontColorImporter
                 ' Unlike most reads here, the width passes 1 and 100 rather than -1 and -1 as the
                 ' last two arguments. The paper kind (0, 255), opacity (0, 100) and scale (0, 1)
                 ' below do the same.
-                .Borders.Width = CDec(ParseValue(sSection, PreviewPresenter.LookupString(1270824638, 6, ChrW(&HDB)), 1, 1, 100))
-                .Borders.Enabled = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824579, 8, ChrW(&HC9)), True, -1, -1))
+                .Borders.LineNumberIncrement = CDec(ParseValue(sSection, PreviewPresenter.LookupString(1270824638, 6, ChrW(&HDB)), 1, 1, 100))
+                .Borders.ShowLineNumbers = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824579, 8, ChrW(&HC9)), True, -1, -1))
                 .Borders.Rounded = CBool(ParseValue(sSection, ResourceLookup.GetString(Nothing, Nothing, 1348461993, 4), False, -1, -1))
                 .Borders.Mode = CType(ParseValue(sSection, TokenParser.DecodeCachedString(3, 667826771, Nothing), CType(1, CodeExtractor.PreviewMode), 0, 5), CodeExtractor.PreviewMode)
             End With
 
             With CodeExtractor.Provider
                 sSection = CodeTreeForm.ReadCachedText(6, 1926744497, ChrW(7))
-                .Watermark.PaperKind = CType(ParseValue(sSection, ResourceLookup.GetString(Nothing, Nothing, 1348461981, 8), PaperKind.A3, 0, 255), PaperKind)
+                .Watermark.Paper = CType(ParseValue(sSection, ResourceLookup.GetString(Nothing, Nothing, 1348461981, 8), PaperKind.A3, 0, 255), PaperKind)
                 .Watermark.Opacity = CInt(ParseValue(sSection, TokenParser.DecodeCachedString(6, 667826720, Nothing), 0, 0, 100))
                 ' Any stored value other than 0 becomes marker 1, so only two marker values ever
                 ' reach Provider.
@@ -298,26 +298,26 @@ Partial Friend NotInheritable Class FontColorImporter
             ' and 3.
             With CodeExtractor.Provider
                 sSection = ResourceLookup.GetString(Nothing, Nothing, 1348461982, 7)
-                If .Watermark.Margins.Unit = OutlinePrinter.DecodeString(4, Nothing, 2027929754) Then
+                If .Watermark.Margins.UnitName = OutlinePrinter.DecodeString(4, Nothing, 2027929754) Then
                     dDefault = 1D
                     dMin = 5D
                 Else
                     dDefault = 0.5D
                     dMin = 3D
                 End If
-                .Watermark.Margins.Unit = CStr(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250156, 7, 3), TokenParser.DecodeCachedString(1, 667824338, Nothing), -1, -1))
-                .Watermark.Margins.Top = CDec(ParseValue(sSection, OutlinePrinter.DecodeString(1, Nothing, 2027929752), dDefault, CLng(dMin), -1))
-                .Watermark.Margins.Bottom = CDec(ParseValue(sSection, OutlinePrinter.DecodeString(7, Nothing, 2027929730), dDefault, CLng(dMin), -1))
-                .Watermark.Margins.Left = CDec(ParseValue(sSection, PreviewPresenter.LookupString(1270824637, 8, ChrW(&HBF)), dDefault, CLng(dMin), -1))
-                .Watermark.Margins.Right = CDec(ParseValue(sSection, Tokenizer.ReadTableString(7, 8847595, Nothing, 5), dDefault, CLng(dMin), -1))
+                .Watermark.Margins.UnitName = CStr(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250156, 7, 3), TokenParser.DecodeCachedString(1, 667824338, Nothing), -1, -1))
+                .Watermark.Margins.TopMargin = CDec(ParseValue(sSection, OutlinePrinter.DecodeString(1, Nothing, 2027929752), dDefault, CLng(dMin), -1))
+                .Watermark.Margins.BottomMargin = CDec(ParseValue(sSection, OutlinePrinter.DecodeString(7, Nothing, 2027929730), dDefault, CLng(dMin), -1))
+                .Watermark.Margins.LeftMargin = CDec(ParseValue(sSection, PreviewPresenter.LookupString(1270824637, 8, ChrW(&HBF)), dDefault, CLng(dMin), -1))
+                .Watermark.Margins.RightMargin = CDec(ParseValue(sSection, Tokenizer.ReadTableString(7, 8847595, Nothing, 5), dDefault, CLng(dMin), -1))
             End With
 
             With CodeExtractor.Provider
                 sSection = TokenParser.DecodeCachedString(2, 667826746, Nothing)
-                .Logo.FileName = CStr(ParseValue(sSection, StringDecryptor.LookupString(3, GetType(CodeExtractor.PageLayout2), 272578576), PreviewPresenter.LookupString(1270824648, 3, ChrW(&HAD)), -1, -1))
-                .Logo.ZoomMode = CType(ParseValue(sSection, TokenParser.DecodeCachedString(8, 667826702, Nothing), CType(3, C1.Win.C1Preview.ZoomModeEnum), 0, 4), C1.Win.C1Preview.ZoomModeEnum)
-                .Logo.Scale = CDbl(ParseValue(sSection, CodeTreeForm.ReadCachedText(6, 1926744484, ChrW(&HCC)), 1D, 0, 1))
-                .Logo.Key = CType(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250172, 12, 1), CType(0, TokenParser.KeyBeta), -1, -1), TokenParser.KeyBeta)
+                .PreviewSettings.WindowBounds = CStr(ParseValue(sSection, StringDecryptor.LookupString(3, GetType(CodeExtractor.PageLayout2), 272578576), PreviewPresenter.LookupString(1270824648, 3, ChrW(&HAD)), -1, -1))
+                .PreviewSettings.ZoomMode = CType(ParseValue(sSection, TokenParser.DecodeCachedString(8, 667826702, Nothing), CType(3, C1.Win.C1Preview.ZoomModeEnum), 0, 4), C1.Win.C1Preview.ZoomModeEnum)
+                .PreviewSettings.ZoomFactor = CDbl(ParseValue(sSection, CodeTreeForm.ReadCachedText(6, 1926744484, ChrW(&HCC)), 1D, 0, 1))
+                .Logo.Language = CType(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250172, 12, 1), CType(0, TokenParser.KeyBeta), -1, -1), TokenParser.KeyBeta)
             End With
 
             With CodeExtractor.Provider
@@ -380,7 +380,7 @@ Partial Friend NotInheritable Class FontColorImporter
             _columnCount2 = ReadIntProperty(Tokenizer.ReadTableString(6, 8851001, Nothing, 2), StringDecryptor.LookupString(5, GetType(ControlOps), 272579360), CStr(2))
             _columnCount = ReadIntProperty(Tokenizer.ReadTableString(9, 8850995, Nothing, 8), CodeTreeForm.ReadCachedText(3, 1926743969, "u"c), CStr(2))
             Me._defaultSettings.Columns = ReadIntProperty(Tokenizer.ReadTableString(30, 8851004, Nothing, 7), StringDecryptor.LookupString(3, GetType(CodeExtractor.CodeItemKind), 272578621), CStr(2))
-            _tabWidth = ReadIntProperty(TokenParser.DecodeCachedString(8, 667825199, Nothing), StringDecryptor.LookupString(4, GetType(CodeExtractor.StateEntry), 272579361), CStr(2))
+            Me._defaultSettings.Extent = ReadIntProperty(TokenParser.DecodeCachedString(8, 667825199, Nothing), StringDecryptor.LookupString(4, GetType(CodeExtractor.StateEntry), 272579361), CStr(2))
             Me._defaultSettings.Gap = ReadIntProperty(TokenParser.DecodeCachedString(1, 667825190, Nothing), CodeTreeForm.ReadCachedText(4, 1926743974, ChrW(&HCD)), CStr(2))
             Me._defaultSettings.Offset = ReadIntProperty(TokenParser.DecodeCachedString(5, 667825186, Nothing), StringDecryptor.LookupString(2, GetType(PrintPreviewRenderer), 272578620), CStr(2))
             _columnGap = ReadIntProperty(TokenParser.DecodeCachedString(4, 667825203, Nothing), StringDecryptor.LookupString(2, GetType(TokenParser.KeyBeta), 272579367), CStr(2))
