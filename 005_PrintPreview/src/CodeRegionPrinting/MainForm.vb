@@ -234,5 +234,17 @@ Friend NotInheritable Class MainForm
     Friend Structure StopwatchHolder
         Friend Watch As Stopwatch
     End Structure
+    Friend Shared Function ConcatObjects(Of T0, T1)(ByVal first As T0, ByVal second As T1, ByVal key As Integer, ByVal check As Integer) As Object
+        Return CStr(CObj(first)) & CStr(CObj(second))
+    End Function
+
+    Friend Shared Function DirectoryExists(ByVal path As String, ByVal key As Integer, ByVal check As Char) As Boolean
+        Return System.IO.Directory.Exists(path)
+    End Function
+
+    Friend Shared Function GetItems(ByVal combo As ComboBox, ByVal key As Integer, ByVal check As Integer) As ComboBox.ObjectCollection
+        Return combo.Items
+    End Function
+
 End Class
 End Namespace

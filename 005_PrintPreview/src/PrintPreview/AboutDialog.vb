@@ -2,9 +2,12 @@ Namespace PrintPreview
     Friend NotInheritable Class AboutDialog
 
         Private Sub LinkLabel_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel.LinkClicked
-            Dim result As Long
-            ' The link text is also the address opened, so Web_site_name must hold a full address.
-            result = CodeExtractor.ShellExecuteA(0, "", LinkLabel.Text, vbNullString, "", 1)
+            ' The link text is also the address opened, so Web_site_name must hold a full address. As
+            ' with the shell's open, an address that opens nothing is passed over.
+            Try
+                Process.Start(LinkLabel.Text)
+            Catch ex As Exception
+            End Try
         End Sub
 
         Private Sub OkButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
@@ -64,5 +67,41 @@ Namespace PrintPreview
         Private Sub Logo_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Logo.MouseDown
             Me.DragForm(Logo, e)
         End Sub
+        Friend Shared Function FormatText(Of T0 As Class, T1)(ByVal format As T0, ByVal value As T1, ByVal key As Integer, ByVal check As Integer) As String
+            Return String.Format(DirectCast(CObj(format), String), value)
+        End Function
+
+        Friend Shared Function GetChildren(Of T0 As C1.C1Preview.RenderObject)(ByVal parent As T0, ByVal key As Integer, ByVal check As Char) As C1.C1Preview.RenderObjectCollection
+            Dim target As Object = parent
+            Return target.Children
+        End Function
+
+        Friend Shared Function GetFontSize(ByVal font As S1PrintPreviewControl.clsFont, ByVal key As Integer, ByVal check As Integer) As Integer
+            Return font.Size
+        End Function
+
+        Friend Shared Function GetPrintDocument(Of T0 As S1PrintPreviewControl.S1RenderSourceCode)(ByVal source As T0, ByVal key As Integer, ByVal check As Integer) As S1PrintPreviewControl.S1PrintDocument
+            Return source.PrintDocument
+        End Function
+
+        Friend Shared Function ResolveObject(ByVal value As Object, ByVal key As Integer, ByVal check As Integer) As Object
+            Return value
+        End Function
+
+        Friend Shared Function SelectOrDefault(Of T0, T1)(ByVal selectFirst As Boolean, ByVal first As T0, ByVal second As T1, ByVal key As Char, ByVal check As Integer) As Object
+            If selectFirst Then
+                Return first
+            End If
+            Return second
+        End Function
+
+        Friend Shared Sub SetMarginBottom(ByVal document As S1PrintPreviewControl.S1PrintDocument, ByVal margin As C1.C1Preview.Unit, ByVal key As Integer, ByVal check As Integer)
+            document.MarginBottom = margin
+        End Sub
+
+        Friend Shared Function VersionToString(ByVal version As Version, ByVal key As Integer, ByVal check As Integer) As String
+            Return version.ToString()
+        End Function
+
     End Class
 End Namespace

@@ -27,5 +27,33 @@ Namespace PrintPreview
             End If
         End Sub
 
+        Friend Shared Sub DisposeComponent(ByVal component As IDisposable, ByVal key As Integer, ByVal check As Integer)
+            component.Dispose()
+        End Sub
+
+        Friend Shared Function GetCharAt(ByVal text As String, ByVal index As Integer, ByVal key As Integer, ByVal check As Char) As Char
+            Return text.Chars(index)
+        End Function
+
+        Friend Shared Function GetListItem(Of T0 As IList)(ByVal list As T0, ByVal index As Integer, ByVal key As Integer, ByVal check As Char) As Object
+            Return list(index)
+        End Function
+
+        Friend Shared Sub LoadRichTextFile(Of T0 As RichTextBox, T1 As Class)(ByVal box As T0, ByVal fileName As T1, ByVal kind As RichTextBoxStreamType, ByVal key As Integer, ByVal check As Integer)
+            box.LoadFile(DirectCast(CObj(fileName), String), kind)
+        End Sub
+
+        ''' <summary>
+        ''' The two numbers choose what is kept of the name: their Xor less 89 is 0 for the file name
+        ''' of a path, 1 for the name without its surrounding spaces.
+        ''' </summary>
+        Friend Shared Function NormalizeName(Of T0 As Class)(ByVal name As T0, ByVal key As Integer, ByVal check As Integer) As String
+            Dim text As String = DirectCast(CObj(name), String)
+            If (key Xor check) - 89 = 0 Then
+                Return System.IO.Path.GetFileName(text)
+            End If
+            Return Trim(text)
+        End Function
+
     End Class
 End Namespace
