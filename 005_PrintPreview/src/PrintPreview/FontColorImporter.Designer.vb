@@ -93,7 +93,7 @@ Namespace PrintPreview
                 With CodeExtractor.Provider
                     section = ResourceLookup.GetString(Nothing, Nothing, 1348462003, 4)
                     WriteFontNode(section, PreviewPresenter.LookupString(1270824624, 8, ChrW(8)), .Borders.LineNumberIncrement)
-                    WriteFontNode(section, PreviewPresenter.LookupString(1270824590, 5, "H"c), .Borders.ShowLineNumbers)
+                    WriteFontNode(section, PreviewPresenter.LookupString(1270824590, 5, "H"c), .Borders.Enabled)
                     WriteFontNode(section, ResourceLookup.GetString(Nothing, Nothing, 1348461993, 4), .Borders.Rounded)
                     WriteFontNode(section, TokenParser.DecodeCachedString(5, 667826773, Nothing), .Borders.Mode)
                 End With

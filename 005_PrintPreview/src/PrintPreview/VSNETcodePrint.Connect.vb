@@ -273,7 +273,7 @@ Partial Friend NotInheritable Class FontColorImporter
                 ' last two arguments. The paper kind (0, 255), opacity (0, 100) and scale (0, 1)
                 ' below do the same.
                 .Borders.LineNumberIncrement = CDec(ParseValue(sSection, PreviewPresenter.LookupString(1270824638, 6, ChrW(&HDB)), 1, 1, 100))
-                .Borders.ShowLineNumbers = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824579, 8, ChrW(&HC9)), True, -1, -1))
+                .Borders.Enabled = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824579, 8, ChrW(&HC9)), True, -1, -1))
                 .Borders.Rounded = CBool(ParseValue(sSection, ResourceLookup.GetString(Nothing, Nothing, 1348461993, 4), False, -1, -1))
                 .Borders.Mode = CType(ParseValue(sSection, TokenParser.DecodeCachedString(3, 667826771, Nothing), CType(1, CodeExtractor.PreviewMode), 0, 5), CodeExtractor.PreviewMode)
             End With
