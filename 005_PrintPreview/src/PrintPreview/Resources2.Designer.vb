@@ -103,6 +103,9 @@ Namespace PrintPreview
             Friend Gap As Integer
             Friend Indent As Integer
             Friend Extent As Integer
+            Friend Style As Integer
+            Friend Rows As Integer
+            Friend Columns As Integer
         End Class
     End Module
 End Namespace
