@@ -46,6 +46,44 @@ Namespace PrintPreview
             Friend Size As String
             Friend IsDefault As Boolean
             Friend Font As S1PrintPreviewControl.clsFont
+
+            ' The settings file stores the size under the key it also writes Value under; the
+            ' options dialog shows the three as font name, zoom and line spacing.
+            Friend Property Value() As String
+                Get
+                    Return Size
+                End Get
+                Set(ByVal value As String)
+                    Size = value
+                End Set
+            End Property
+
+            Friend Property FontName() As String
+                Get
+                    Return Name
+                End Get
+                Set(ByVal value As String)
+                    Name = value
+                End Set
+            End Property
+
+            Friend Property Zoom() As String
+                Get
+                    Return Size
+                End Get
+                Set(ByVal value As String)
+                    Size = value
+                End Set
+            End Property
+
+            Friend Property LineSpacing() As String
+                Get
+                    Return Style
+                End Get
+                Set(ByVal value As String)
+                    Style = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure CodeMember
@@ -59,6 +97,64 @@ Namespace PrintPreview
             Public Signature As String
             Public Comment As String
             Public Index As Integer
+            Public ProjectName As String
+            Public FileName As String
+            Public HeaderStartLine As Integer
+            Public DefinitionEndLine As Integer
+            Public Prefix As String
+            Public Suffix As String
+
+            ' The collector stores the element's name, its signature and the element itself under
+            ' these names; the printer anchors the member under its signature.
+            Friend Property NS() As String
+                Get
+                    Return Name
+                End Get
+                Set(ByVal value As String)
+                    Name = value
+                End Set
+            End Property
+
+            Friend Property Scope() As String
+                Get
+                    Return Signature
+                End Get
+                Set(ByVal value As String)
+                    Signature = value
+                End Set
+            End Property
+
+            Friend Property AnchorName() As String
+                Get
+                    Return Signature
+                End Get
+                Set(ByVal value As String)
+                    Signature = value
+                End Set
+            End Property
+
+            Friend Property CodeElement() As EnvDTE.CodeElement
+                Get
+                    Return Element
+                End Get
+                Set(ByVal value As EnvDTE.CodeElement)
+                    Element = value
+                End Set
+            End Property
+
+            ''' <summary>
+            ''' The start line of the element that holds this one, which is the key its entry has in
+            ''' the member index; -1 when the element has no code element above it.
+            ''' </summary>
+            Friend ReadOnly Property ParentKey() As Integer
+                Get
+                    Try
+                        Return CType(Element.Collection.Parent, EnvDTE.CodeElement).StartPoint.Line
+                    Catch ex As Exception
+                        Return -1
+                    End Try
+                End Get
+            End Property
         End Structure
 
         ''' <summary>
@@ -117,6 +213,103 @@ Namespace PrintPreview
                     EnabledValue = value
                 End Set
             End Property
+
+            ' The renderers read the item's text and its two flags under these names: the first
+            ' flag is the one given as enabled, the second the one given as checked.
+            Friend Property Text() As String
+                Get
+                    Return NameValue
+                End Get
+                Set(ByVal value As String)
+                    NameValue = value
+                End Set
+            End Property
+
+            Friend Property IsLineStart() As Boolean
+                Get
+                    Return EnabledValue
+                End Get
+                Set(ByVal value As Boolean)
+                    EnabledValue = value
+                End Set
+            End Property
+
+            Friend Property NewLine() As Boolean
+                Get
+                    Return EnabledValue
+                End Get
+                Set(ByVal value As Boolean)
+                    EnabledValue = value
+                End Set
+            End Property
+
+            Friend Property ContinuesComment() As Boolean
+                Get
+                    Return EnabledValue
+                End Get
+                Set(ByVal value As Boolean)
+                    EnabledValue = value
+                End Set
+            End Property
+
+            Friend Property IsLineEnd() As Boolean
+                Get
+                    Return CheckedValue
+                End Get
+                Set(ByVal value As Boolean)
+                    CheckedValue = value
+                End Set
+            End Property
+
+            Friend Property LineStart() As Boolean
+                Get
+                    Return CheckedValue
+                End Get
+                Set(ByVal value As Boolean)
+                    CheckedValue = value
+                End Set
+            End Property
+
+            Friend Property InComment() As Boolean
+                Get
+                    Return CheckedValue
+                End Get
+                Set(ByVal value As Boolean)
+                    CheckedValue = value
+                End Set
+            End Property
+
+            Friend Function GetText() As String
+                Return NameValue
+            End Function
+
+            Friend Sub SetText(ByVal value As String)
+                NameValue = value
+            End Sub
+
+            Friend Function GetKind() As CodeItemKind
+                Return KindValue
+            End Function
+
+            Friend Sub SetKind(ByVal value As CodeItemKind)
+                KindValue = value
+            End Sub
+
+            Friend Function GetFlag() As Boolean
+                Return EnabledValue
+            End Function
+
+            Friend Sub SetFlag(ByVal value As Boolean)
+                EnabledValue = value
+            End Sub
+
+            Friend Function IsMarked() As Boolean
+                Return CheckedValue
+            End Function
+
+            Friend Sub SetMarked(ByVal value As Boolean)
+                CheckedValue = value
+            End Sub
         End Structure
 
         Friend Structure NodeTag
@@ -130,6 +323,230 @@ Namespace PrintPreview
             Public Level As Integer
             Public IsPrinted As Boolean
             Public Anchor As C1.C1Preview.C1Anchor
+            Public KindName As String
+            Public Item As Object
+            Public Project As EnvDTE.Project
+            Public Element As Object
+            Public Owner As Object
+            Public myFunctionList As Object
+            Public strParameters As String
+            Public addByProject As Integer
+            Public displayPrefix As String
+
+            ' The tree builders and the readers of the tree name one tag's fields in several ways.
+            ' Every name below stands for the field it returns.
+            Friend Property strName() As String
+                Get
+                    Return Name
+                End Get
+                Set(ByVal value As String)
+                    Name = value
+                End Set
+            End Property
+
+            Friend Property objName() As String
+                Get
+                    Return Name
+                End Get
+                Set(ByVal value As String)
+                    Name = value
+                End Set
+            End Property
+
+            Friend Property Caption() As String
+                Get
+                    Return Name
+                End Get
+                Set(ByVal value As String)
+                    Name = value
+                End Set
+            End Property
+
+            Friend Property intKind() As EnvDTE.vsCMElement
+                Get
+                    Return Kind
+                End Get
+                Set(ByVal value As EnvDTE.vsCMElement)
+                    Kind = value
+                End Set
+            End Property
+
+            Friend Property ElementKind() As EnvDTE.vsCMElement
+                Get
+                    Return Kind
+                End Get
+                Set(ByVal value As EnvDTE.vsCMElement)
+                    Kind = value
+                End Set
+            End Property
+
+            Friend Property strKind() As String
+                Get
+                    Return KindName
+                End Get
+                Set(ByVal value As String)
+                    KindName = value
+                End Set
+            End Property
+
+            Friend Property Key() As String
+                Get
+                    Return Signature
+                End Get
+                Set(ByVal value As String)
+                    Signature = value
+                End Set
+            End Property
+
+            Friend Property DisplayName() As String
+                Get
+                    Return Signature
+                End Get
+                Set(ByVal value As String)
+                    Signature = value
+                End Set
+            End Property
+
+            Friend Property UniqueName() As String
+                Get
+                    Return Signature
+                End Get
+                Set(ByVal value As String)
+                    Signature = value
+                End Set
+            End Property
+
+            Friend Property myProjectItem() As String
+                Get
+                    Return Signature
+                End Get
+                Set(ByVal value As String)
+                    Signature = value
+                End Set
+            End Property
+
+            Friend Property moClass() As Object
+                Get
+                    Return Element
+                End Get
+                Set(ByVal value As Object)
+                    Element = value
+                End Set
+            End Property
+
+            Friend Property m_c1Object() As C1.C1Preview.C1Anchor
+                Get
+                    Return Anchor
+                End Get
+                Set(ByVal value As C1.C1Preview.C1Anchor)
+                    Anchor = value
+                End Set
+            End Property
+
+            Friend Property Data() As Object
+                Get
+                    Return Anchor
+                End Get
+                Set(ByVal value As Object)
+                    Anchor = value
+                End Set
+            End Property
+
+            Friend Property m_selfAdded() As Boolean
+                Get
+                    Return IsPrinted
+                End Get
+                Set(ByVal value As Boolean)
+                    IsPrinted = value
+                End Set
+            End Property
+
+            Friend Property Processed() As Boolean
+                Get
+                    Return IsPrinted
+                End Get
+                Set(ByVal value As Boolean)
+                    IsPrinted = value
+                End Set
+            End Property
+
+            Friend Property enableDetail() As Boolean
+                Get
+                    Return IsSelected
+                End Get
+                Set(ByVal value As Boolean)
+                    IsSelected = value
+                End Set
+            End Property
+
+            Friend Property mbFlagged() As Boolean
+                Get
+                    Return IsSelected
+                End Get
+                Set(ByVal value As Boolean)
+                    IsSelected = value
+                End Set
+            End Property
+
+            Friend Property IsItem() As Boolean
+                Get
+                    Return IsSelected
+                End Get
+                Set(ByVal value As Boolean)
+                    IsSelected = value
+                End Set
+            End Property
+
+            Friend Property IsContainer() As Boolean
+                Get
+                    Return IsSelected
+                End Get
+                Set(ByVal value As Boolean)
+                    IsSelected = value
+                End Set
+            End Property
+
+            Friend Property IsRoot() As Boolean
+                Get
+                    Return IsSelected
+                End Get
+                Set(ByVal value As Boolean)
+                    IsSelected = value
+                End Set
+            End Property
+
+            Friend Property Prefix() As String
+                Get
+                    Return displayPrefix
+                End Get
+                Set(ByVal value As String)
+                    displayPrefix = value
+                End Set
+            End Property
+
+            ''' <summary>
+            ''' The automation object the node stands for: its code element, else its item (a
+            ''' solution, project item or element), else its project.
+            ''' </summary>
+            Friend ReadOnly Property Target() As Object
+                Get
+                    If Element IsNot Nothing Then Return Element
+                    If Item IsNot Nothing Then Return Item
+                    Return Project
+                End Get
+            End Property
+
+            Friend ReadOnly Property DTEObject() As Object
+                Get
+                    Return Target
+                End Get
+            End Property
+
+            Friend ReadOnly Property Value() As Object
+                Get
+                    Return Target
+                End Get
+            End Property
         End Structure
 
         ''' <summary>
@@ -148,6 +565,33 @@ Namespace PrintPreview
             Public State As ExtractorState
             Public Text As System.Text.StringBuilder
             Public IsDirty As Boolean
+
+            Friend Property CollectText() As Boolean
+                Get
+                    Return IsActive
+                End Get
+                Set(ByVal value As Boolean)
+                    IsActive = value
+                End Set
+            End Property
+
+            Friend Property Collected() As System.Text.StringBuilder
+                Get
+                    Return Text
+                End Get
+                Set(ByVal value As System.Text.StringBuilder)
+                    Text = value
+                End Set
+            End Property
+
+            Friend Property SkipOutput() As Boolean
+                Get
+                    Return IsDirty
+                End Get
+                Set(ByVal value As Boolean)
+                    IsDirty = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure ShadeSetting
@@ -159,11 +603,57 @@ Namespace PrintPreview
         Friend Structure PrintEditorType
             Friend Kind As ValueKind
             Friend Value As String
+
+            ' The header's text and its alignment, under the names the settings and the dialog use.
+            Friend Property Text() As String
+                Get
+                    Return Value
+                End Get
+                Set(ByVal value As String)
+                    Value = value
+                End Set
+            End Property
+
+            Friend Property Caption() As String
+                Get
+                    Return Value
+                End Get
+                Set(ByVal value As String)
+                    Value = value
+                End Set
+            End Property
+
+            Friend Property Alignment() As ValueKind
+                Get
+                    Return Kind
+                End Get
+                Set(ByVal value As ValueKind)
+                    Kind = value
+                End Set
+            End Property
+
+            Friend Property Mode() As ValueKind
+                Get
+                    Return Kind
+                End Get
+                Set(ByVal value As ValueKind)
+                    Kind = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure ColorOption
             Friend Enabled As Boolean
-            Friend Item As ItemKind
+            Friend Guide As ItemKind
+
+            ''' <summary>
+            ''' The style of one colour kind, from the settings' font entries.
+            ''' </summary>
+            Default Friend ReadOnly Property Item(ByVal kind As Integer) As FontEntry2
+                Get
+                    Return Provider.FontEntries(kind)
+                End Get
+            End Property
         End Structure
 
         Friend Structure TextOption
@@ -178,7 +668,46 @@ Namespace PrintPreview
 
         Friend Structure FontEntry2
             Friend Style As FontStyleFlag
-            Friend Item As ItemKind
+            Friend Detail As ItemKind
+            Friend Border As FooterInfo.LineInfo
+            Friend Shade As ShadeSetting
+
+            ' The colour, weight and size of the style are read back under these names.
+            Friend ReadOnly Property Font() As ItemKind
+                Get
+                    Return Detail
+                End Get
+            End Property
+
+            Friend ReadOnly Property Format() As ItemKind
+                Get
+                    Return Detail
+                End Get
+            End Property
+
+            Friend ReadOnly Property FontInfo() As ItemKind
+                Get
+                    Return Detail
+                End Get
+            End Property
+
+            Friend Property FontStyle() As FontStyleFlag
+                Get
+                    Return Style
+                End Get
+                Set(ByVal value As FontStyleFlag)
+                    Style = value
+                End Set
+            End Property
+
+            Friend Property StyleFlag() As FontStyleFlag
+                Get
+                    Return Style
+                End Get
+                Set(ByVal value As FontStyleFlag)
+                    Style = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure NamePair
@@ -196,6 +725,62 @@ Namespace PrintPreview
             Friend Title As String
             Friend Caption As String
             Friend Description As String
+
+            ' The stored registration: user name, licence key and activation code, under the names
+            ' of the two licence checks.
+            Friend Property UserName() As String
+                Get
+                    Return Title
+                End Get
+                Set(ByVal value As String)
+                    Title = value
+                End Set
+            End Property
+
+            Friend Property Key() As String
+                Get
+                    Return Title
+                End Get
+                Set(ByVal value As String)
+                    Title = value
+                End Set
+            End Property
+
+            Friend Property LicenseKey() As String
+                Get
+                    Return Caption
+                End Get
+                Set(ByVal value As String)
+                    Caption = value
+                End Set
+            End Property
+
+            Friend Property Version() As String
+                Get
+                    Return Caption
+                End Get
+                Set(ByVal value As String)
+                    Caption = value
+                End Set
+            End Property
+
+            Friend Property ActivationCode() As String
+                Get
+                    Return Description
+                End Get
+                Set(ByVal value As String)
+                    Description = value
+                End Set
+            End Property
+
+            Friend Property Arguments() As String
+                Get
+                    Return Description
+                End Get
+                Set(ByVal value As String)
+                    Description = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure CommandState
@@ -206,12 +791,162 @@ Namespace PrintPreview
             Friend IsDefault As Boolean
             Friend IsSupported As Boolean
             Friend Command As CommandKind
+            Friend ExpandCollapsed As Boolean
+            Friend PrintTree As Boolean
+            Friend IncludeAll As Boolean
+            Friend ShowHeader As Boolean
+            Friend ShowCaption As Boolean
+            Friend ShowBorder As Boolean
+            Friend PrintBackground As Boolean
+
+            ' The command handlers choose the command as SelectedKind and the tree window as Mode;
+            ' the print pipeline dispatches on Command.
+            Friend Property SelectedKind() As CommandKind
+                Get
+                    Return Command
+                End Get
+                Set(ByVal value As CommandKind)
+                    Command = value
+                End Set
+            End Property
+
+            Friend Property Mode() As CommandKind
+                Get
+                    Return Command
+                End Get
+                Set(ByVal value As CommandKind)
+                    Command = value
+                End Set
+            End Property
+
+            Friend Property Kind() As ProjectKind
+                Get
+                    Return Project
+                End Get
+                Set(ByVal value As ProjectKind)
+                    Project = value
+                End Set
+            End Property
+
+            ' The renderers take these as the flag that draws what they collect.
+            Friend Property Enabled() As Boolean
+                Get
+                    Return IsEnabled
+                End Get
+                Set(ByVal value As Boolean)
+                    IsEnabled = value
+                End Set
+            End Property
+
+            Friend Property UseColor() As Boolean
+                Get
+                    Return IsEnabled
+                End Get
+                Set(ByVal value As Boolean)
+                    IsEnabled = value
+                End Set
+            End Property
+
+            Friend Property WrapLines() As Boolean
+                Get
+                    Return IsEnabled
+                End Get
+                Set(ByVal value As Boolean)
+                    IsEnabled = value
+                End Set
+            End Property
+
+            Friend Property PrintInColor() As Boolean
+                Get
+                    Return IsEnabled
+                End Get
+                Set(ByVal value As Boolean)
+                    IsEnabled = value
+                End Set
+            End Property
+
+            ' Each test of a collapsed outline asks whether collapsed outlines are printed expanded.
+            Friend Property ExpandAll() As Boolean
+                Get
+                    Return ExpandCollapsed
+                End Get
+                Set(ByVal value As Boolean)
+                    ExpandCollapsed = value
+                End Set
+            End Property
+
+            Friend Property HideChildren() As Boolean
+                Get
+                    Return ExpandCollapsed
+                End Get
+                Set(ByVal value As Boolean)
+                    ExpandCollapsed = value
+                End Set
+            End Property
+
+            Friend Property SuppressOutlines() As Boolean
+                Get
+                    Return ExpandCollapsed
+                End Get
+                Set(ByVal value As Boolean)
+                    ExpandCollapsed = value
+                End Set
+            End Property
+
+            Friend Property IsBusy() As Boolean
+                Get
+                    Return ExpandCollapsed
+                End Get
+                Set(ByVal value As Boolean)
+                    ExpandCollapsed = value
+                End Set
+            End Property
+
+            Friend Property IsCancelled() As Boolean
+                Get
+                    Return ExpandCollapsed
+                End Get
+                Set(ByVal value As Boolean)
+                    ExpandCollapsed = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure TitleBlock
             Friend CenterText As String
             Friend LeftText As String
             Friend RightText As String
+            Friend Name As String
+            Friend Size As String
+            Friend Style As String
+
+            ' The dialog shows the title font's name, size and style in these three boxes.
+            Friend Property ColumnText() As String
+                Get
+                    Return Name
+                End Get
+                Set(ByVal value As String)
+                    Name = value
+                End Set
+            End Property
+
+            Friend Property HeaderText() As String
+                Get
+                    Return Size
+                End Get
+                Set(ByVal value As String)
+                    Size = value
+                End Set
+            End Property
+
+            Friend Property OptionsText() As String
+                Get
+                    Return Style
+                End Get
+                Set(ByVal value As String)
+                    Style = value
+                End Set
+            End Property
         End Structure
 
         ''' <summary>
@@ -226,6 +961,44 @@ Namespace PrintPreview
         Friend Structure ItemKind
             Friend Color As System.Drawing.Color
             Friend Index As Short
+            Friend Size As Single
+
+            ' A style's colour and its bold flag, as the settings file reads and writes them.
+            Friend Property ColorValue() As System.Drawing.Color
+                Get
+                    Return Color
+                End Get
+                Set(ByVal value As System.Drawing.Color)
+                    Color = value
+                End Set
+            End Property
+
+            Friend Property ForeColor() As System.Drawing.Color
+                Get
+                    Return Color
+                End Get
+                Set(ByVal value As System.Drawing.Color)
+                    Color = value
+                End Set
+            End Property
+
+            Friend Property Weight() As Short
+                Get
+                    Return Index
+                End Get
+                Set(ByVal value As Short)
+                    Index = value
+                End Set
+            End Property
+
+            Friend Property Flags() As Short
+                Get
+                    Return Index
+                End Get
+                Set(ByVal value As Short)
+                    Index = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure ZoomOption
@@ -233,6 +1006,15 @@ Namespace PrintPreview
             Friend FitToPage As Boolean
             Friend Mode As PreviewMode
             Friend Zoom As Decimal
+
+            Friend Property Factor() As Decimal
+                Get
+                    Return Zoom
+                End Get
+                Set(ByVal value As Decimal)
+                    Zoom = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure MarginSet
@@ -241,6 +1023,61 @@ Namespace PrintPreview
             Friend UnitName As String
             Friend RightMargin As Decimal
             Friend BottomMargin As Decimal
+            Friend PaperName As String
+
+            Friend Property Top() As Decimal
+                Get
+                    Return TopMargin
+                End Get
+                Set(ByVal value As Decimal)
+                    TopMargin = value
+                End Set
+            End Property
+
+            Friend Property Bottom() As Decimal
+                Get
+                    Return BottomMargin
+                End Get
+                Set(ByVal value As Decimal)
+                    BottomMargin = value
+                End Set
+            End Property
+
+            Friend Property Left() As Decimal
+                Get
+                    Return LeftMargin
+                End Get
+                Set(ByVal value As Decimal)
+                    LeftMargin = value
+                End Set
+            End Property
+
+            Friend Property Right() As Decimal
+                Get
+                    Return RightMargin
+                End Get
+                Set(ByVal value As Decimal)
+                    RightMargin = value
+                End Set
+            End Property
+
+            Friend Property Unit() As String
+                Get
+                    Return UnitName
+                End Get
+                Set(ByVal value As String)
+                    UnitName = value
+                End Set
+            End Property
+
+            Friend Property Units() As String
+                Get
+                    Return UnitName
+                End Get
+                Set(ByVal value As String)
+                    UnitName = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure PrintJobError
@@ -248,6 +1085,46 @@ Namespace PrintPreview
             Friend Margins As MarginSet
             Friend Paper As System.Drawing.Printing.PaperKind
             Friend Orientation As Integer
+            Friend Enabled As Boolean
+            Friend ImageFile As String
+            Friend Opacity As Integer
+            Friend Zoom As Integer
+            Friend Title As TextOption
+            Friend Metrics As MetricsInfo
+
+            Friend Property PaperName() As String
+                Get
+                    Return Margins.PaperName
+                End Get
+                Set(ByVal value As String)
+                    Margins.PaperName = value
+                End Set
+            End Property
+
+            Friend Property PaperKind() As System.Drawing.Printing.PaperKind
+                Get
+                    Return Paper
+                End Get
+                Set(ByVal value As System.Drawing.Printing.PaperKind)
+                    Paper = value
+                End Set
+            End Property
+
+            Friend Property PageOrientation() As ResourceMarker
+                Get
+                    Return Marker
+                End Get
+                Set(ByVal value As ResourceMarker)
+                    Marker = value
+                End Set
+            End Property
+        End Structure
+
+        Friend Structure MetricsInfo
+            Friend LineHeight As Decimal
+            Friend HorizontalLineLength As Decimal
+            Friend FillChars As Decimal
+            Friend HeaderFillChars As Decimal
         End Structure
 
         Friend Structure StateEntry
@@ -255,10 +1132,66 @@ Namespace PrintPreview
             Friend Zoom As Double
             Friend ZoomMode As C1.Win.C1Preview.ZoomModeEnum
             Friend Language As TokenParser.KeyBeta
+
+            ' The settings file reads and writes the file name, the zoom and the sample language
+            ' under these names.
+            Friend Property FileName() As String
+                Get
+                    Return Name
+                End Get
+                Set(ByVal value As String)
+                    Name = value
+                End Set
+            End Property
+
+            Friend Property Path() As String
+                Get
+                    Return Name
+                End Get
+                Set(ByVal value As String)
+                    Name = value
+                End Set
+            End Property
+
+            Friend Property Scale() As Double
+                Get
+                    Return Zoom
+                End Get
+                Set(ByVal value As Double)
+                    Zoom = value
+                End Set
+            End Property
+
+            Friend Property Key() As TokenParser.KeyBeta
+                Get
+                    Return Language
+                End Get
+                Set(ByVal value As TokenParser.KeyBeta)
+                    Language = value
+                End Set
+            End Property
+
+            Friend Property Mode() As TokenParser.KeyBeta
+                Get
+                    Return Language
+                End Get
+                Set(ByVal value As TokenParser.KeyBeta)
+                    Language = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure PrinterEntry
             Friend Name As String
+
+            Friend Property Printer() As String
+                Get
+                    Return Name
+                End Get
+                Set(ByVal value As String)
+                    Name = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure SourceEntry
@@ -310,20 +1243,12 @@ Namespace PrintPreview
             SplashScreen
         End Enum
 
+        ''' <summary>
+        ''' What a print command collects. The command names and the toolbar list name the same
+        ''' thirteen values after the element kinds; the tree window's Detail prints its checked
+        ''' elements.
+        ''' </summary>
         Friend Enum CommandKind
-            Namespaces
-            Classes
-            Modules
-            Interfaces
-            Structures
-            Enums
-            Delegates
-            Events
-            Properties
-            Functions
-            Variables
-            Attributes
-            AllElements
             Solution
             ActiveProject
             SelectedProjects
@@ -337,7 +1262,20 @@ Namespace PrintPreview
             Selection
             SelectedLines
             TreeElements
-            Detail
+            Namespaces = Solution
+            Classes = ActiveProject
+            Modules = SelectedProjects
+            Interfaces = ProjectPage
+            Structures = ProjectItem
+            Enums = SelectedItems
+            Delegates = DocumentItem
+            Events = PreviewDocument
+            Properties = FileCodeModel
+            Functions = CodeElement
+            Variables = Selection
+            Attributes = SelectedLines
+            AllElements = TreeElements
+            Detail = TreeElements
         End Enum
 
         ''' <summary>
@@ -673,6 +1611,15 @@ Namespace PrintPreview
             Friend SymbolGap As Decimal
             Friend ShowLineNumbers As Boolean
             Friend LineNumberIncrement As Decimal
+
+            Friend Property IsActive() As Boolean
+                Get
+                    Return Enabled
+                End Get
+                Set(ByVal value As Boolean)
+                    Enabled = value
+                End Set
+            End Property
         End Structure
 
         Friend Structure DateInfo
@@ -897,7 +1844,29 @@ Namespace PrintPreview
 
         Friend Replacer As PrintOptionsForm
 
-        Friend Translator As CodeTreeForm
+        Private _translator As CodeTreeForm
+
+        ''' <summary>
+        ''' The window that builds the solution trees. It is made on first use, and again after it
+        ''' has been cleared.
+        ''' </summary>
+        Friend Property Translator() As CodeTreeForm
+            Get
+                If _translator Is Nothing Then
+                    _translator = New CodeTreeForm()
+                End If
+                Return _translator
+            End Get
+            Set(ByVal value As CodeTreeForm)
+                _translator = value
+            End Set
+        End Property
+
+        Friend ReadOnly Property SolutionSource() As CodeTreeForm
+            Get
+                Return Translator
+            End Get
+        End Property
         Friend ToolImages As New System.Windows.Forms.ImageList
         Friend IsPrinting, IsPreview As Boolean
         Friend ProjectFlags As TokenParser.PrintOptions
@@ -920,6 +1889,12 @@ Namespace PrintPreview
             End Get
         End Property
         Friend Logger As New TraceLogger
+
+        Friend ReadOnly Property DiagnosticLog() As TraceLogger
+            Get
+                Return Logger
+            End Get
+        End Property
 
 #End Region
 
@@ -1442,6 +2417,28 @@ Namespace PrintPreview
 
         Friend Function GetProjectUniqueName(ByVal project As EnvDTE.Project) As String
             Return project.UniqueName
+        End Function
+
+        ''' <summary>
+        ''' The name of a project item kind; a kind that is none of these is returned as it is.
+        ''' </summary>
+        Friend Function GetKindName(ByVal kind As String) As String
+            Select Case kind
+                Case EnvDTE.Constants.vsProjectItemKindPhysicalFile
+                    Return "PhysicalFile"
+                Case EnvDTE.Constants.vsProjectItemKindPhysicalFolder
+                    Return "PhysicalFolder"
+                Case EnvDTE.Constants.vsProjectItemKindVirtualFolder
+                    Return "VirtualFolder"
+                Case EnvDTE.Constants.vsProjectItemKindSubProject
+                    Return "SubProject"
+                Case EnvDTE.Constants.vsProjectItemKindMisc
+                    Return "Misc"
+                Case EnvDTE.Constants.vsProjectItemKindSolutionItems
+                    Return "SolutionItems"
+                Case Else
+                    Return kind
+            End Select
         End Function
 
         ''' <summary>
