@@ -104,44 +104,6 @@ Namespace PrintPreview
             Public Prefix As String
             Public Suffix As String
 
-            ' The collector stores the element's name, its signature and the element itself under
-            ' these names; the printer anchors the member under its signature.
-            Friend Property NS() As String
-                Get
-                    Return Name
-                End Get
-                Set(ByVal value As String)
-                    Name = value
-                End Set
-            End Property
-
-            Friend Property Scope() As String
-                Get
-                    Return Signature
-                End Get
-                Set(ByVal value As String)
-                    Signature = value
-                End Set
-            End Property
-
-            Friend Property AnchorName() As String
-                Get
-                    Return Signature
-                End Get
-                Set(ByVal value As String)
-                    Signature = value
-                End Set
-            End Property
-
-            Friend Property CodeElement() As EnvDTE.CodeElement
-                Get
-                    Return Element
-                End Get
-                Set(ByVal value As EnvDTE.CodeElement)
-                    Element = value
-                End Set
-            End Property
-
             ''' <summary>
             ''' The start line of the element that holds this one, which is the key its entry has in
             ''' the member index; -1 when the element has no code element above it.
@@ -324,26 +286,23 @@ Namespace PrintPreview
             Public IsPrinted As Boolean
             Public Anchor As C1.C1Preview.C1Anchor
             Public KindName As String
-            Public Item As Object
-            Public Project As EnvDTE.Project
-            Public Element As Object
-            Public Owner As Object
-            Public myFunctionList As Object
+            Public Value As Object
             Public strParameters As String
             Public addByProject As Integer
             Public displayPrefix As String
 
-            ' The tree builders and the readers of the tree name one tag's fields in several ways.
-            ' Every name below stands for the field it returns.
-            Friend Property strName() As String
+            ' The key a node is found by: the element's signature, the item's display name or the
+            ' project's unique name.
+            Friend Property Key() As String
                 Get
-                    Return Name
+                    Return Signature
                 End Get
                 Set(ByVal value As String)
-                    Name = value
+                    Signature = value
                 End Set
             End Property
 
+            ' The readers of the tree name the same fields in their own way.
             Friend Property objName() As String
                 Get
                     Return Name
@@ -362,75 +321,30 @@ Namespace PrintPreview
                 End Set
             End Property
 
-            Friend Property intKind() As EnvDTE.vsCMElement
+            Friend Property Target() As Object
                 Get
-                    Return Kind
-                End Get
-                Set(ByVal value As EnvDTE.vsCMElement)
-                    Kind = value
-                End Set
-            End Property
-
-            Friend Property ElementKind() As EnvDTE.vsCMElement
-                Get
-                    Return Kind
-                End Get
-                Set(ByVal value As EnvDTE.vsCMElement)
-                    Kind = value
-                End Set
-            End Property
-
-            Friend Property strKind() As String
-                Get
-                    Return KindName
-                End Get
-                Set(ByVal value As String)
-                    KindName = value
-                End Set
-            End Property
-
-            Friend Property Key() As String
-                Get
-                    Return Signature
-                End Get
-                Set(ByVal value As String)
-                    Signature = value
-                End Set
-            End Property
-
-            Friend Property DisplayName() As String
-                Get
-                    Return Signature
-                End Get
-                Set(ByVal value As String)
-                    Signature = value
-                End Set
-            End Property
-
-            Friend Property UniqueName() As String
-                Get
-                    Return Signature
-                End Get
-                Set(ByVal value As String)
-                    Signature = value
-                End Set
-            End Property
-
-            Friend Property myProjectItem() As String
-                Get
-                    Return Signature
-                End Get
-                Set(ByVal value As String)
-                    Signature = value
-                End Set
-            End Property
-
-            Friend Property moClass() As Object
-                Get
-                    Return Element
+                    Return Value
                 End Get
                 Set(ByVal value As Object)
-                    Element = value
+                    Value = value
+                End Set
+            End Property
+
+            Friend Property DTEObject() As Object
+                Get
+                    Return Value
+                End Get
+                Set(ByVal value As Object)
+                    Value = value
+                End Set
+            End Property
+
+            Friend Property enableDetail() As Boolean
+                Get
+                    Return IsSelected
+                End Get
+                Set(ByVal value As Boolean)
+                    IsSelected = value
                 End Set
             End Property
 
@@ -439,15 +353,6 @@ Namespace PrintPreview
                     Return Anchor
                 End Get
                 Set(ByVal value As C1.C1Preview.C1Anchor)
-                    Anchor = value
-                End Set
-            End Property
-
-            Friend Property Data() As Object
-                Get
-                    Return Anchor
-                End Get
-                Set(ByVal value As Object)
                     Anchor = value
                 End Set
             End Property
@@ -461,60 +366,6 @@ Namespace PrintPreview
                 End Set
             End Property
 
-            Friend Property Processed() As Boolean
-                Get
-                    Return IsPrinted
-                End Get
-                Set(ByVal value As Boolean)
-                    IsPrinted = value
-                End Set
-            End Property
-
-            Friend Property enableDetail() As Boolean
-                Get
-                    Return IsSelected
-                End Get
-                Set(ByVal value As Boolean)
-                    IsSelected = value
-                End Set
-            End Property
-
-            Friend Property mbFlagged() As Boolean
-                Get
-                    Return IsSelected
-                End Get
-                Set(ByVal value As Boolean)
-                    IsSelected = value
-                End Set
-            End Property
-
-            Friend Property IsItem() As Boolean
-                Get
-                    Return IsSelected
-                End Get
-                Set(ByVal value As Boolean)
-                    IsSelected = value
-                End Set
-            End Property
-
-            Friend Property IsContainer() As Boolean
-                Get
-                    Return IsSelected
-                End Get
-                Set(ByVal value As Boolean)
-                    IsSelected = value
-                End Set
-            End Property
-
-            Friend Property IsRoot() As Boolean
-                Get
-                    Return IsSelected
-                End Get
-                Set(ByVal value As Boolean)
-                    IsSelected = value
-                End Set
-            End Property
-
             Friend Property Prefix() As String
                 Get
                     Return displayPrefix
@@ -522,30 +373,6 @@ Namespace PrintPreview
                 Set(ByVal value As String)
                     displayPrefix = value
                 End Set
-            End Property
-
-            ''' <summary>
-            ''' The automation object the node stands for: its code element, else its item (a
-            ''' solution, project item or element), else its project.
-            ''' </summary>
-            Friend ReadOnly Property Target() As Object
-                Get
-                    If Element IsNot Nothing Then Return Element
-                    If Item IsNot Nothing Then Return Item
-                    Return Project
-                End Get
-            End Property
-
-            Friend ReadOnly Property DTEObject() As Object
-                Get
-                    Return Target
-                End Get
-            End Property
-
-            Friend ReadOnly Property Value() As Object
-                Get
-                    Return Target
-                End Get
             End Property
         End Structure
 
@@ -1844,29 +1671,15 @@ Namespace PrintPreview
 
         Friend Replacer As PrintOptionsForm
 
-        Private _translator As CodeTreeForm
+        Friend Translator As CodeTreeForm
 
-        ''' <summary>
-        ''' The window that builds the solution trees. It is made on first use, and again after it
-        ''' has been cleared.
-        ''' </summary>
-        Friend Property Translator() As CodeTreeForm
-            Get
-                If _translator Is Nothing Then
-                    _translator = New CodeTreeForm()
-                End If
-                Return _translator
-            End Get
-            Set(ByVal value As CodeTreeForm)
-                _translator = value
-            End Set
-        End Property
-
+        ' The print pipeline builds its solution trees on the add-in's tree window.
         Friend ReadOnly Property SolutionSource() As CodeTreeForm
             Get
                 Return Translator
             End Get
         End Property
+
         Friend ToolImages As New System.Windows.Forms.ImageList
         Friend IsPrinting, IsPreview As Boolean
         Friend ProjectFlags As TokenParser.PrintOptions
