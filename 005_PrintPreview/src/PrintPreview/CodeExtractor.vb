@@ -46,44 +46,6 @@ Namespace PrintPreview
             Friend Size As String
             Friend IsDefault As Boolean
             Friend Font As S1PrintPreviewControl.clsFont
-
-            ' The settings file stores the size under the key it also writes Value under; the
-            ' options dialog shows the three as font name, zoom and line spacing.
-            Friend Property Value() As String
-                Get
-                    Return Size
-                End Get
-                Set(ByVal value As String)
-                    Size = value
-                End Set
-            End Property
-
-            Friend Property FontName() As String
-                Get
-                    Return Name
-                End Get
-                Set(ByVal value As String)
-                    Name = value
-                End Set
-            End Property
-
-            Friend Property Zoom() As String
-                Get
-                    Return Size
-                End Get
-                Set(ByVal value As String)
-                    Size = value
-                End Set
-            End Property
-
-            Friend Property LineSpacing() As String
-                Get
-                    Return Style
-                End Get
-                Set(ByVal value As String)
-                    Style = value
-                End Set
-            End Property
         End Structure
 
         Friend Structure CodeMember
@@ -430,43 +392,6 @@ Namespace PrintPreview
         Friend Structure PrintEditorType
             Friend Kind As ValueKind
             Friend Value As String
-
-            ' The header's text and its alignment, under the names the settings and the dialog use.
-            Friend Property Text() As String
-                Get
-                    Return Value
-                End Get
-                Set(ByVal value As String)
-                    Value = value
-                End Set
-            End Property
-
-            Friend Property Caption() As String
-                Get
-                    Return Value
-                End Get
-                Set(ByVal value As String)
-                    Value = value
-                End Set
-            End Property
-
-            Friend Property Alignment() As ValueKind
-                Get
-                    Return Kind
-                End Get
-                Set(ByVal value As ValueKind)
-                    Kind = value
-                End Set
-            End Property
-
-            Friend Property Mode() As ValueKind
-                Get
-                    Return Kind
-                End Get
-                Set(ByVal value As ValueKind)
-                    Kind = value
-                End Set
-            End Property
         End Structure
 
         Friend Structure ColorOption
@@ -743,37 +668,6 @@ Namespace PrintPreview
             Friend CenterText As String
             Friend LeftText As String
             Friend RightText As String
-            Friend Name As String
-            Friend Size As String
-            Friend Style As String
-
-            ' The dialog shows the title font's name, size and style in these three boxes.
-            Friend Property ColumnText() As String
-                Get
-                    Return Name
-                End Get
-                Set(ByVal value As String)
-                    Name = value
-                End Set
-            End Property
-
-            Friend Property HeaderText() As String
-                Get
-                    Return Size
-                End Get
-                Set(ByVal value As String)
-                    Size = value
-                End Set
-            End Property
-
-            Friend Property OptionsText() As String
-                Get
-                    Return Style
-                End Get
-                Set(ByVal value As String)
-                    Style = value
-                End Set
-            End Property
         End Structure
 
         ''' <summary>
@@ -896,15 +790,6 @@ Namespace PrintPreview
                     UnitName = value
                 End Set
             End Property
-
-            Friend Property Units() As String
-                Get
-                    Return UnitName
-                End Get
-                Set(ByVal value As String)
-                    UnitName = value
-                End Set
-            End Property
         End Structure
 
         Friend Structure PrintJobError
@@ -915,18 +800,7 @@ Namespace PrintPreview
             Friend Enabled As Boolean
             Friend ImageFile As String
             Friend Opacity As Integer
-            Friend Zoom As Integer
-            Friend Title As TextOption
             Friend Metrics As MetricsInfo
-
-            Friend Property PaperName() As String
-                Get
-                    Return Margins.PaperName
-                End Get
-                Set(ByVal value As String)
-                    Margins.PaperName = value
-                End Set
-            End Property
 
             Friend Property PaperKind() As System.Drawing.Printing.PaperKind
                 Get
@@ -934,15 +808,6 @@ Namespace PrintPreview
                 End Get
                 Set(ByVal value As System.Drawing.Printing.PaperKind)
                     Paper = value
-                End Set
-            End Property
-
-            Friend Property PageOrientation() As ResourceMarker
-                Get
-                    Return Marker
-                End Get
-                Set(ByVal value As ResourceMarker)
-                    Marker = value
                 End Set
             End Property
         End Structure
@@ -959,53 +824,6 @@ Namespace PrintPreview
             Friend Zoom As Double
             Friend ZoomMode As C1.Win.C1Preview.ZoomModeEnum
             Friend Language As TokenParser.KeyBeta
-
-            ' The settings file reads and writes the file name, the zoom and the sample language
-            ' under these names.
-            Friend Property FileName() As String
-                Get
-                    Return Name
-                End Get
-                Set(ByVal value As String)
-                    Name = value
-                End Set
-            End Property
-
-            Friend Property Path() As String
-                Get
-                    Return Name
-                End Get
-                Set(ByVal value As String)
-                    Name = value
-                End Set
-            End Property
-
-            Friend Property Scale() As Double
-                Get
-                    Return Zoom
-                End Get
-                Set(ByVal value As Double)
-                    Zoom = value
-                End Set
-            End Property
-
-            Friend Property Key() As TokenParser.KeyBeta
-                Get
-                    Return Language
-                End Get
-                Set(ByVal value As TokenParser.KeyBeta)
-                    Language = value
-                End Set
-            End Property
-
-            Friend Property Mode() As TokenParser.KeyBeta
-                Get
-                    Return Language
-                End Get
-                Set(ByVal value As TokenParser.KeyBeta)
-                    Language = value
-                End Set
-            End Property
         End Structure
 
         Friend Structure PrinterEntry
