@@ -12,7 +12,7 @@ Namespace My
         ''' The value as text; Nothing gives an empty string.
         ''' </summary>
         Friend Shared Function ToStringValue(Of T0)(ByVal value As T0, ByVal key1 As Integer, ByVal key2 As Integer) As String
-            Return CStr(CObj(value))
+            Return Convert.ToString(CObj(value))
         End Function
 
         Friend Shared Function GetStyleOffsets(Of T0 As Style)(ByVal style As T0, ByVal key1 As Integer, ByVal key2 As Integer) As Offsets

@@ -73,6 +73,9 @@ Namespace PrintPreview
             Friend ReadOnly Property ParentKey() As Integer
                 Get
                     Try
+                        If Kind = EnvDTE.vsCMElement.vsCMElementFunction Then
+                            Return CType(CType(Element, EnvDTE.CodeFunction).Parent, EnvDTE.CodeElement).StartPoint.Line
+                        End If
                         Return CType(Element.Collection.Parent, EnvDTE.CodeElement).StartPoint.Line
                     Catch ex As Exception
                         Return -1

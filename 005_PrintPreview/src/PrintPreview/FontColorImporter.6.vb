@@ -99,14 +99,14 @@ Namespace PrintPreview
         End Property
 
         ''' <summary>
-        ''' The stored zoom of the preview: its mode and its factor.
+        ''' The stored zoom of the preview window: its mode and its factor.
         ''' </summary>
         Friend ReadOnly Property Zoom() As CodeExtractor.ZoomOption
             Get
                 Dim value As CodeExtractor.ZoomOption
                 value.Enabled = True
-                value.Mode = CType(Logo.ZoomMode, CodeExtractor.PreviewMode)
-                value.Zoom = CDec(Logo.Zoom)
+                value.Mode = CType(PreviewSettings.ZoomMode, CodeExtractor.PreviewMode)
+                value.Zoom = CDec(PreviewSettings.ZoomFactor)
                 Return value
             End Get
         End Property
