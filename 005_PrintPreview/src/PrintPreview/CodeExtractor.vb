@@ -893,8 +893,7 @@ Namespace PrintPreview
 
         ''' <summary>
         ''' What a print command collects. The command names and the toolbar list name the same
-        ''' thirteen values after the element kinds; the tree window's Detail prints its checked
-        ''' elements.
+        ''' thirteen values after the element kinds.
         ''' </summary>
         Friend Enum CommandKind
             Solution
@@ -923,7 +922,6 @@ Namespace PrintPreview
             Variables = Selection
             Attributes = SelectedLines
             AllElements = TreeElements
-            Detail = TreeElements
         End Enum
 
         ''' <summary>
