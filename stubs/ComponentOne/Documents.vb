@@ -69,6 +69,8 @@ Namespace C1.C1Preview
     ''' <summary>A layout change that starts a new page.</summary>
     Public Class LayoutChangeNewPage
         Inherits LayoutChangeBase
+        ''' <summary>Kept as the caller sets it; the new page starts the same way either way.</summary>
+        Public Property Nested As Boolean
 
         Public Sub New(ByVal layout As PageLayout)
             MyBase.New(layout)

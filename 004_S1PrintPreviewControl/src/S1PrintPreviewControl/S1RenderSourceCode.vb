@@ -99,6 +99,14 @@ Public Class S1RenderSourceCode
     End Sub
 
     ''' <summary>
+    ''' Ends the current line; the lines that follow start on a new page.
+    ''' </summary>
+    Public Sub NewPage()
+        Flush()
+        If mArea.Children.Count > 0 Then mArea.Children(mArea.Children.Count - 1).BreakAfter = BreakEnum.Page
+    End Sub
+
+    ''' <summary>
     ''' Ends the current line and draws a line across the area in the colour, Size points thick.
     ''' </summary>
     Public Sub DrawDividerLine(ByVal LineColor As Color, ByVal Size As Short)

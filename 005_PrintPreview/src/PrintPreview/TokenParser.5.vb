@@ -3,7 +3,7 @@ Namespace PrintPreview
         Implements IDisposable
 
         ''' <summary>
-        ''' A value type, so a New PrintOptions starts with all ten flags False. Assigning it copies
+        ''' A value type, so a New PrintOptions starts with all its flags False. Assigning it copies
         ''' every flag, so changes to the copy leave the original unchanged.
         ''' </summary>
         Friend Structure PrintOptions
@@ -17,6 +17,10 @@ Namespace PrintPreview
             Public FlagEight As Boolean
             Public FlagNine As Boolean
             Public FlagTen As Boolean
+            ' Whether the options tree lists the pages of these numbers.
+            Public ShowPage2 As Boolean
+            Public ShowPage7 As Boolean
+            Public ShowPage15 As Boolean
         End Structure
 
         ''' <summary>
