@@ -73,6 +73,8 @@ Public Class AddInModel
     ''' Loads the add-in's class and calls its OnConnection.
     ''' </summary>
     Public Sub Connect(dte As Dte, mode As ext_ConnectMode)
+        RemoveHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf FromAddInFolder
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf FromAddInFolder
         Dim instance = TryCast(Reflection.Assembly.LoadFrom(AssemblyPath).CreateInstance(ProgID), IDTExtensibility2)
         If instance Is Nothing Then Throw New TypeLoadException(ProgID & " in " & AssemblyPath & " is no add-in class.")
         [Object] = instance
@@ -85,6 +87,15 @@ Public Class AddInModel
             Throw
         End Try
     End Sub
+
+    ''' <summary>
+    ''' An assembly that the add-in's code names by identity (its resource reader, say) is looked
+    ''' for beside the add-in, as Visual Studio probes an add-in's folder.
+    ''' </summary>
+    Private Function FromAddInFolder(sender As Object, e As ResolveEventArgs) As Reflection.Assembly
+        Dim file = IO.Path.Combine(IO.Path.GetDirectoryName(AssemblyPath), New Reflection.AssemblyName(e.Name).Name & ".dll")
+        Return If(IO.File.Exists(file), Reflection.Assembly.LoadFrom(file), Nothing)
+    End Function
 
     Public Sub Disconnect(mode As ext_DisconnectMode)
         If Not Connected Then Return

@@ -1482,10 +1482,17 @@ Namespace PrintPreview
         Friend ActiveSolution As EnvDTE.Solution
 
         ''' <summary>
-        ''' The CultureInfo constructor throws CultureNotFoundException if the looked-up name is not
-        ''' a known culture.
+        ''' The culture keys are compared in; a name that is not a known culture gives the invariant one.
         ''' </summary>
-        Friend ComparisonCulture As New System.Globalization.CultureInfo(SourceCodeRenderer.LookupString(1345251761, 3L, 7))
+        Friend ComparisonCulture As System.Globalization.CultureInfo = FindCulture(SourceCodeRenderer.LookupString(1345251761, 3L, 7))
+
+        Private Function FindCulture(ByVal name As String) As System.Globalization.CultureInfo
+            Try
+                Return New System.Globalization.CultureInfo(name)
+            Catch ex As System.Globalization.CultureNotFoundException
+                Return System.Globalization.CultureInfo.InvariantCulture
+            End Try
+        End Function
         Friend BaseFolder As String
 
         Friend Replacer As PrintOptionsForm

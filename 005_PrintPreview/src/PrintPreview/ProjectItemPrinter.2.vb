@@ -139,7 +139,12 @@ Partial NotInheritable Class ProjectItemPrinter
         inputChars = c.ToCharArray()
 
         For keyIndex As Integer = 0 To revokedKeys.Length - 1
-            keyChars = StringDecryptor.DecryptAes(revokedKeys(keyIndex), keyBytes, CodeExtractor.FooterText, CodeExtractor.HeaderText).ToCharArray()
+            ' A listed key that does not decrypt lists no one.
+            Try
+                keyChars = StringDecryptor.DecryptAes(revokedKeys(keyIndex), keyBytes, CodeExtractor.FooterText, CodeExtractor.HeaderText).ToCharArray()
+            Catch ex As Exception
+                Continue For
+            End Try
             ' Only keys with the same length as the input are compared, one character at a time.
             If keyChars.Length = c.Length Then
                 isRevoked = True
