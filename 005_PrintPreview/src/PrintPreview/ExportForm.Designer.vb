@@ -80,7 +80,7 @@ Namespace PrintPreview
             '
             Me.RefreshButton.ImageIndex = 1
             Me.RefreshButton.Name = ""
-            Me.RefreshButton.Tag = "Export"
+            Me.RefreshButton.Tag = ""
             Me.RefreshButton.Text = ""
             Me.RefreshButton.ToolTipText = ""
             '
@@ -110,7 +110,7 @@ Namespace PrintPreview
             '
             Me.PrintButton.ImageIndex = 5
             Me.PrintButton.Name = ""
-            Me.PrintButton.Tag = "Print"
+            Me.PrintButton.Tag = ""
             Me.PrintButton.Text = ""
             Me.PrintButton.ToolTipText = ""
             '
@@ -131,7 +131,7 @@ Namespace PrintPreview
             '
             Me.CloseButton.ImageIndex = 0
             Me.CloseButton.Name = ""
-            Me.CloseButton.Tag = "Preview"
+            Me.CloseButton.Tag = ""
             Me.CloseButton.Text = ""
             Me.CloseButton.ToolTipText = ""
             '

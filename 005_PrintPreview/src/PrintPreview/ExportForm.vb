@@ -230,19 +230,20 @@ Namespace PrintPreview
                 CodeExtractor.Logger.Initialize("", "", "")
                 strg = CStr(e.Button.Tag)
 
-                Select Case strg
-                    Case ""
-                        CodeExtractor.Replacer.ShowDialog()
-                        Exit Sub
-
-                    Case "Export"
+                ' The buttons' tags are hidden strings, so each button is matched by itself.
+                Select Case True
+                    Case e.Button Is Me.RefreshButton
                         printKind = CodeExtractor.ContextKind.Export
 
-                    Case "Preview"
+                    Case e.Button Is Me.CloseButton
                         printKind = CodeExtractor.ContextKind.Preview
 
-                    Case "Print"
+                    Case e.Button Is Me.PrintButton
                         printKind = CodeExtractor.ContextKind.Print
+
+                    Case Else
+                        CodeExtractor.Replacer.ShowDialog()
+                        Exit Sub
                 End Select
 
                 CodeExtractor.ConnectContext.CommandRouter.Command = CodeExtractor.CommandKind.TreeElements
