@@ -1,0 +1,55 @@
+Imports Extensibility
+
+''' <summary>
+''' The add-in's start, as the host stand-in runs it: the installer action writes the registration
+''' that the host reads, and OnConnection registers the commands that Exec then routes.
+''' </summary>
+Public Class AddInTests
+    Private Shared ReadOnly AddInPath As String = GetType(VSNETcodePrint2010.Connect).Assembly.Location
+
+    Private Shared Function Registered() As IEnumerable(Of VisualStudio.AddInModel)
+        Return VisualStudio.AddInModel.Installed().Where(Function(a) a.AssemblyPath = AddInPath)
+    End Function
+
+    <Fact>
+    Public Sub InstallWritesTheRegistrationAndUninstallRemovesIt()
+        Dim state As New Hashtable()
+        Dim installer As New VSNETcodePrint2010.clsCustomInstallAction() With {.Context = New System.Configuration.Install.InstallContext()}
+        installer.Install(state)
+        Try
+            Dim addIn = Registered().Single()
+            Assert.Equal("VSNETcodePrint2010.Connect", addIn.ProgID)
+            Assert.True(addIn.LoadAtStartup)
+        Finally
+            installer.Uninstall(state)
+        End Try
+        Assert.Empty(Registered())
+    End Sub
+
+    <Fact>
+    Public Sub OnConnectionRegistersTheCommandsThatExecRoutes()
+        Dim folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        File.WriteAllLines(Path.Combine(folder, "Sample.vb"), {"Public Class Sample", "    Public Sub Run()", "    End Sub", "End Class"})
+        Dim dte As New VisualStudio.Dte(folder)
+        Dim addIn As New VisualStudio.AddInModel("VSNETcodePrint2010.Connect", "", "", AddInPath, True, True)
+        addIn.Connect(dte, ext_ConnectMode.ext_cm_UISetup)
+        addIn.Disconnect(ext_DisconnectMode.ext_dm_UISetupComplete)
+        addIn.Connect(dte, ext_ConnectMode.ext_cm_Startup)
+        Try
+            Dim commands = dte.Commands.List.Cast(Of VisualStudio.CommandModel)().ToList()
+            ' 3 scopes x 13 element kinds, the 3 toolbar scopes and the 5 windows.
+            Assert.Equal(47, commands.Count)
+            Assert.All(commands, Sub(c) Assert.Same(addIn, c.AddIn))
+
+            ' The code-tree window's command: two segments, the second a hidden string's placeholder
+            ' (the three-segment commands for all elements end in the same text).
+            Assert.True(dte.Commands.Run(commands.Where(Function(c) c.Name.EndsWith("s272578005")).OrderBy(Function(c) c.Name.Length).First()))
+            Dim tree = System.Windows.Forms.Application.OpenForms.OfType(Of PrintPreview.ExportForm)().Single()
+            Assert.True(tree.Visible)
+        Finally
+            addIn.Disconnect(ext_DisconnectMode.ext_dm_HostShutdown)
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+End Class
