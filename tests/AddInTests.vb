@@ -41,15 +41,26 @@ Public Class AddInTests
             ' 3 scopes x 13 element kinds, the 3 toolbar scopes and the 5 windows.
             Assert.Equal(47, commands.Count)
             Assert.All(commands, Sub(c) Assert.Same(addIn, c.AddIn))
+            ' The toolbar's element-kind combo box, with the 13 kinds.
+            Dim combo = ComboBoxes(dte).Single()
+            Assert.Equal(13, combo.Entries.Count)
 
             ' The code-tree window's command: two segments, the second a hidden string's placeholder
             ' (the three-segment commands for all elements end in the same text).
             Assert.True(dte.Commands.Run(commands.Where(Function(c) c.Name.EndsWith("s272578005")).OrderBy(Function(c) c.Name.Length).First()))
             Dim tree = System.Windows.Forms.Application.OpenForms.OfType(Of PrintPreview.ExportForm)().Single()
             Assert.True(tree.Visible)
+            addIn.Disconnect(ext_DisconnectMode.ext_dm_HostShutdown)
+            Assert.Empty(ComboBoxes(dte))
         Finally
             addIn.Disconnect(ext_DisconnectMode.ext_dm_HostShutdown)
             Directory.Delete(folder, True)
         End Try
     End Sub
+
+    Private Shared Function ComboBoxes(ByVal dte As VisualStudio.Dte) As IEnumerable(Of VisualStudio.CommandBarControlModel)
+        Return dte.CommandBars.List.Cast(Of VisualStudio.CommandBarModel)().
+            SelectMany(Function(bar) bar.Controls.List.Cast(Of VisualStudio.CommandBarControlModel)()).
+            Where(Function(c) c.Type = Microsoft.VisualStudio.CommandBars.MsoControlType.msoControlComboBox)
+    End Function
 End Class

@@ -118,7 +118,12 @@ Partial Public Class Connect
         ' Each stored entry is decrypted and compared with the user name character by character.
         ' Only entries of the same length are compared at all.
         For i As Integer = 0 To keys.Length - 1
-            listedChars = StringDecryptor.DecryptAes(keys(i), CodeExtractor.KeyBytes, CodeExtractor.FooterText, CodeExtractor.HeaderText).ToCharArray()
+            ' A listed entry that does not decrypt lists no one.
+            Try
+                listedChars = StringDecryptor.DecryptAes(keys(i), CodeExtractor.KeyBytes, CodeExtractor.FooterText, CodeExtractor.HeaderText).ToCharArray()
+            Catch ex As Exception
+                Continue For
+            End Try
             If listedChars.Length = userName.Length Then
                 isListed = True
                 For j As Integer = 0 To listedChars.Length - 1
