@@ -39,7 +39,7 @@ Public Class S1MultiDocument
     ''' <summary>
     ''' Returns a list of installed printers.
     ''' </summary>
-    Public ReadOnly Property Printers() As Collection
+    Public Shared ReadOnly Property Printers() As Collection
         Get
             Using doc As New S1PrintDocument()
                 Return doc.Printers
@@ -50,7 +50,7 @@ Public Class S1MultiDocument
     ''' <summary>
     ''' Get the list of papersizes supported by the given printer.
     ''' </summary>
-    Public Function GetPaperSizes(ByVal PrinterName As String) As Collection
+    Public Shared Function GetPaperSizes(ByVal PrinterName As String) As Collection
         Using doc As New S1PrintDocument()
             Return doc.PaperSizes(PrinterName)
         End Using

@@ -203,8 +203,8 @@ Namespace PrintPreview
             Dim scaleLabel As Label
             scaleLabel = GetScaleLabel()
             scaleLabel.BorderStyle = BorderStyle.FixedSingle
-            ' CSng throws when the combo text is not a number.
-            scaleLabel.Font = New Font(GetFontCombo().Text, CSng(GetOrientationCombo().Text))
+            ' The size list's entries are blank here: a blank size keeps the label's own.
+            scaleLabel.Font = New Font(GetFontCombo().Text, CSng(IIf(GetOrientationCombo().Text = "", scaleLabel.Font.Size, GetOrientationCombo().Text)))
             If GetBoldCheck().Checked Then
                 ' The font was just built with the regular style, so Xor here turns bold on.
                 scaleLabel.Font = New Font(GetScaleLabel().Font.FontFamily, GetScaleLabel().Font.Size, GetScaleLabel().Font.Style Xor FontStyle.Bold)

@@ -210,7 +210,9 @@ Partial Friend NotInheritable Class FontColorImporter
                 sSection = ResourceLookup.GetString(Nothing, Nothing, 1348463196, 1)
                 .Footer.ShowConnectingLines = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824585, 2, "e"c), True, -1, -1))
                 sSection = OutlinePrinter.DecodeString(2, Nothing, 2027929805)
-                .Footer.LineStyle.Thickness = ControlOps.ConvertValue(ParseValue(sSection, TokenParser.DecodeCachedString(3, 667826766, Nothing), Tokenizer.ReadTableString(19, 8851262, Nothing, 6), -1, -1), 608, 548)
+                Dim oThickness As Object = ParseValue(sSection, TokenParser.DecodeCachedString(3, 667826766, Nothing), Tokenizer.ReadTableString(19, 8851262, Nothing, 6), -1, -1)
+                ' A hidden default that is no number leaves the thickness already held.
+                If IsNumericValue(Of Object)(oThickness, 370, 363) Then .Footer.LineStyle.Thickness = ControlOps.ConvertValue(oThickness, 608, 548)
                 sLineColor = CStr(ParseValue(sSection, OutlinePrinter.DecodeString(6, Nothing, 2027929649), StringDecryptor.LookupString(4, GetType(CodeExtractor.FooterSettings), 272578643), -1, -1))
                 ' Same rule as the layout colour: three parts are read as RGB, otherwise parts 1
                 ' to 3. A value without the separator goes to ParseColor.
