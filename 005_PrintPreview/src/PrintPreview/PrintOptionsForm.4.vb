@@ -187,8 +187,8 @@ Partial Friend NotInheritable Class PrintOptionsForm
             AddHandler GetPlainRadio.CheckedChanged, AddressOf ApplySettings2
             AddHandler ColorModeRadio2.CheckedChanged, AddressOf ApplySettings2
             AddHandler OptionsToolBar.ButtonClick, AddressOf OnToolBarButtonClick
-            AddHandler OptionsTree.AfterSelect, AddressOf SelectMatchingNode
-            AddHandler OptionsTree.AfterExpand, AddressOf UpdateNodeImages
+            AddHandler OptionsTree.AfterSelect, AddressOf UpdateNodeImages
+            AddHandler OptionsTree.AfterExpand, AddressOf SelectMatchingNode
             AddHandler MarginUpDown.ValueChanged, AddressOf OnMarginChanged
             AddHandler MarginUpDown.ValueChanged, AddressOf OnMarginChanged
             AddHandler TitleTextBox.TextChanged, AddressOf ApplyTextSetting

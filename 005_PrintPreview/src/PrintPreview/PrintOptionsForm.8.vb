@@ -165,9 +165,12 @@ Partial Friend NotInheritable Class PrintOptionsForm
 			GetPrintBackgroundCheck().Checked = CodeExtractor.Provider.Orientation.PrintBackground
 			GetPrinterTextBox().Text = CodeExtractor.Provider._printerName
 
-			' Items(0) throws on an empty list, and the rest of the load is skipped.
-			Dim selectedItem As Object = CType(GetStyleList().Items(0), PaperSizeItem)
-			ApplyPrintState(CType(selectedItem, PaperSizeItem).GetText(), True)
+			' The fonts are read under a hidden path: with none listed, no font is shown.
+			Dim selectedItem As Object = Nothing
+			If GetStyleList().Items.Count > 0 Then
+				selectedItem = CType(GetStyleList().Items(0), PaperSizeItem)
+				ApplyPrintState(CType(selectedItem, PaperSizeItem).GetText(), True)
+			End If
 
 			' The italic box shows the inverse of ColorMode. The two colour pickers are usable
 			' only when ColorMode is True.
