@@ -108,6 +108,8 @@ Namespace PrintPreview
                 If node Is Nothing Then
                     Return defaultValue
                 End If
+                ' A key its section lacks takes the default too (the empty text compared below is hidden).
+                If Not node.HasAttribute(key) Then Return defaultValue
                 value = StyleRegistry.GetAttributeValue(Of String, XmlElement)(node, key, ChrW(251), 169)
                 parts = New String(5) {}
                 parts(0) = ResourceLookup.GetString(Nothing, Nothing, 1348463226, 2)
