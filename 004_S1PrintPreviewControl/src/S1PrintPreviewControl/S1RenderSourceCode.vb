@@ -30,7 +30,8 @@ Public Class S1RenderSourceCode
     Public Property UseDropCaps As Boolean
     Public Property OutputLineNumbers As Boolean
     Public Property LineNumberIncrement As Decimal = 1
-    Public Property LineNumberStyle As Style
+    ''' <summary>The line numbers' own style; callers set its parents or replace it.</summary>
+    Public Property LineNumberStyle As New Style()
     Public Property AlternativeLineColor As Color = Color.Empty
     Public Property DrawConnectingLines As Boolean
     Public Property ConnectingLinesColor As Color = Color.Gray

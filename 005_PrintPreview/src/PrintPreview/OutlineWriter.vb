@@ -201,6 +201,8 @@ Namespace PrintPreview
 				' reads at least one character, so the scan always moves forward.
 				Do
 					token = state.Source.Peek()
+					' The end-of-text character is a hidden string: the scanner's own end also takes that branch.
+					If state.Source.AtEnd Then token = ResourceLookup.GetString(Nothing, Nothing, 1348463453, 3)
 					Select Case token
 						Case ResourceLookup.GetString(Nothing, Nothing, 1348463453, 3)
 							' EndOfText does not consume the character, so the scanner stays at
