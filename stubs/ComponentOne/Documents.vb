@@ -161,8 +161,10 @@ Namespace C1.C1Preview
                 ElseIf b.Image IsNot Nothing Then
                     g.DrawImage(b.Image, r)
                 ElseIf b.Text IsNot Nothing Then
-                    Using br As New SolidBrush(b.Color)
-                        g.DrawString(TextOf(b), b.Font, br, r.X, r.Y, Measure.Format)
+                    ' The font is sized in the surface's own units, as the boxes are: Mono draws a
+                    ' font given in points a third larger than the points it places boxes in.
+                    Using br As New SolidBrush(b.Color), f As New Font(b.Font.FontFamily, b.Font.SizeInPoints, b.Font.Style, GraphicsUnit.World)
+                        g.DrawString(TextOf(b), f, br, r.X, r.Y, Measure.Format)
                     End Using
                 End If
             Next

@@ -276,7 +276,8 @@ Namespace C1.C1Preview
         Inherits RenderObject
         Public ReadOnly Property Entries As New Collection(Of IndexEntry)
         Public ReadOnly Property EntryStyles As New IndexEntryStyles()
-        Public Property HeadingStyle As Style
+        ''' <summary>The style of the letter headings, the index's own.</summary>
+        Public ReadOnly Property HeadingStyle As New Style()
         Public Property RunIn As Boolean
         Public Property PageNumbersAtRight As Boolean
         Public Property FillChar As Char
@@ -287,7 +288,7 @@ Namespace C1.C1Preview
             EntryStyles(0).Container = Style
             For Each e As IndexEntry In Entries.OrderBy(Function(x) x.Caption, StringComparer.CurrentCultureIgnoreCase)
                 Dim first As String = If(e.Caption, " ").PadRight(1).Substring(0, 1).ToUpper()
-                If first <> letter AndAlso HeadingStyle IsNot Nothing Then
+                If first <> letter Then
                     Dim heading As New RenderText(first, HeadingStyle)
                     result.AddRange(heading.Arrange(width, doc, Style))
                 End If
