@@ -149,6 +149,8 @@ Namespace PrintPreview
 
                 Do
                     current = CStr(scanner.Peek())
+                    ' The end-of-text character is a hidden string: the scanner's own end also takes that branch.
+                    If scanner.AtEnd Then current = ResourceLookup.GetString(Nothing, Nothing, 1348463453, 3)
                     Select Case current
                         ' The end-of-text marker ends the main loop. This is the only exit that
                         ' adds an EndOfText item.

@@ -176,6 +176,8 @@ Namespace PrintPreview
                     ' or at the end of the text, which goes to Finish.
                     Do
                         text = CStr(data.Scanner.Peek())
+                        ' The end-of-text character is a hidden string: the scanner's own end also takes that branch.
+                        If data.Scanner.AtEnd Then text = ResourceLookup.GetString(Nothing, Nothing, 1348463451, 5)
                         Select Case text
                             Case ResourceLookup.GetString(Nothing, Nothing, 1348463451, 5)
                                 ' A call that reaches the end of the text normally finishes its

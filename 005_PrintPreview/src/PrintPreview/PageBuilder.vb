@@ -51,7 +51,8 @@ Namespace PrintPreview
             colWidth = CLng(m_Context.Area.MeasureText("", m_Table.Style))
             ' Integer division, so MeasureText must give a nonzero width. For example, 8640
             ' available and 360 per column gives 24, with 0 left over.
-            colCount = CInt(available \ colWidth)
+            ' The measured text is blank here, so its width can be 0: then there are no indent columns.
+            colCount = If(colWidth = 0, 0, CInt(available \ colWidth))
             rest = CInt(available - colWidth * colCount)
             m_Table.ColumnSizingMode = TableSizingModeEnum.Auto
             ' The loop runs to colCount inclusive, so there are colCount + 1 indent columns. After

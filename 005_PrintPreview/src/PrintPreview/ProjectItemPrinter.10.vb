@@ -45,7 +45,8 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 Try
                     ' A failed lookup or cast is swallowed on purpose. oClass then stays Nothing,
                     ' and the check below turns that into a message instead of an error.
-                    oClass = CType(colCode(PreviewPresenter.LookupString(1270822445, 6, "ù"c)), CodeElement)
+                    ' The elements are keyed by their kind's name (GetSelectedCodeElements), not by the hidden key.
+                    oClass = CType(colCode(vsCMElement.vsCMElementClass.ToString()), CodeElement)
                 Catch ex As Exception
                 End Try
 
@@ -171,8 +172,8 @@ Partial Friend NotInheritable Class ProjectItemPrinter
 
                 Try
                     ' As in the class print, a failed lookup leaves oClass as Nothing for the
-                    ' check that follows.
-                    oClass = CType(colCode(TokenParser.DecodeCachedString(1, 667824607, Nothing)), CodeElement)
+                    ' check that follows; the key is the kind's name, as in the class print.
+                    oClass = CType(colCode(vsCMElement.vsCMElementClass.ToString()), CodeElement)
                 Catch ex As Exception
                 End Try
 

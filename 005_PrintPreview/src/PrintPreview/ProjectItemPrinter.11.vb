@@ -52,14 +52,15 @@ Namespace PrintPreview
 
                         ' Collection.Item throws when the key is absent. The empty Catch lets the
                         ' lookup fall through to the second key below.
+                        ' The elements are keyed by their kind's name (GetSelectedCodeElements), not by the hidden keys.
                         Try
-                            oVBComp = CType(colElements.Item(ResourceLookup.GetString(Nothing, Nothing, 1348464494, 0)), CodeElement)
+                            oVBComp = CType(colElements.Item(vsCMElement.vsCMElementFunction.ToString()), CodeElement)
                         Catch ex As Exception
                         End Try
 
                         If Not (TypeOf oVBComp Is CodeElement) Then
                             Try
-                                oVBComp = CType(colElements.Item(OutlinePrinter.DecodeString(5, Nothing, 2027932210)), CodeElement)
+                                oVBComp = CType(colElements.Item(vsCMElement.vsCMElementProperty.ToString()), CodeElement)
                             Catch ex As Exception
                             End Try
                         End If

@@ -21,6 +21,9 @@ Partial Friend NotInheritable Class ProjectItemPrinter
             CodeExtractor.ActiveProject = project
             CodeExtractor.ActiveSolution = project.DTE.Solution
             strProjType = CodeExtractor.ResolveLocalizedName(project.Kind)
+            ' The kind names are hidden strings: the host's own VB and C# project kinds give the two names below.
+            If project.Kind = VSLangProj.PrjKind.prjKindVBProject Then strProjType = "Visual Basic"
+            If project.Kind = VSLangProj.PrjKind.prjKindCSharpProject Then strProjType = "Visual C#"
 
             ' Option Compare Text makes these name matches case-insensitive. Only the matched
             ' names set FirstTime; any other project kind leaves it False and the whole print step

@@ -214,6 +214,8 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 _renderSource.ProcessingMarkupLanguage = False
                 _renderSource.Trace = CodeExtractor.Provider._showHeader
                 GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                ' The project kind is read below, so the node's project is made active first, as the other branches do.
+                CodeExtractor.ActiveProject = If(TypeOf nodeTag.Value Is EnvDTE.ProjectItem, CType(nodeTag.Value, EnvDTE.ProjectItem), CType(nodeTag.Value, EnvDTE.CodeElement).ProjectItem).ContainingProject
 
                 If CodeExtractor.IsTestProject(CodeExtractor.ActiveProject) Then
                     _renderSource.IndentSize = CodeExtractor.Provider.LineCount()
