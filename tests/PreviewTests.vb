@@ -31,7 +31,10 @@ Public Class PreviewTests
             ' Each printed line is an area of text runs, laid out on the generated pages.
             Dim printed = document.Body.Children.OfType(Of S1PrintPreviewControl.S1RenderArea)().Single().Children.OfType(Of C1.C1Preview.RenderArea)().ToList()
             For i = 0 To lines.Length - 1
-                Assert.Contains(lines(i), String.Concat(printed(i).Children.OfType(Of C1.C1Preview.RenderText)().Select(Function(t) t.Text)))
+                Dim runs = printed(i).Children.OfType(Of C1.C1Preview.RenderText)().ToList()
+                Assert.Contains(lines(i), String.Concat(runs.Select(Function(t) t.Text)))
+                ' Line numbers are on by default, in their own run.
+                Assert.Equal(CStr(i + 1), runs(0).Text)
                 Assert.NotEmpty(printed(i).Fragments)
             Next
             Assert.NotEmpty(preview.PreviewControl.Document.Pages)

@@ -1255,8 +1255,17 @@ Namespace PrintPreview
             Friend UseCopies As Boolean
             Friend Copies As Decimal
             Friend SymbolGap As Decimal
-            Friend ShowLineNumbers As Boolean
             Friend LineNumberIncrement As Decimal
+
+            ' Line numbers are shown under the flag the settings load and save.
+            Friend Property ShowLineNumbers() As Boolean
+                Get
+                    Return Enabled
+                End Get
+                Set(ByVal value As Boolean)
+                    Enabled = value
+                End Set
+            End Property
 
             Friend Property IsActive() As Boolean
                 Get
