@@ -1,5 +1,3 @@
-Imports Extensibility
-
 ''' <summary>
 ''' The document preview, as the host runs it: with the active document and caret set, the
 ''' preview scope's command for the active document's item opens the preview window on its pages.
@@ -7,27 +5,16 @@ Imports Extensibility
 Public Class PreviewTests
     <Fact>
     Public Sub DocumentPreviewShowsTheFileLinesUnderTheDraftOverlay()
-        Dim folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
         Dim lines = {"' Counts.", "Public Class Sample", "    Public Sub Run()", "        Dim n As Integer = 1", "    End Sub", "End Class"}
-        File.WriteAllLines(Path.Combine(folder, "Sample.vb"), lines)
-        Dim dte As New VisualStudio.Dte(folder)
-        Dim item = dte.FindItem(Path.Combine(folder, "Sample.vb"))
-        item.Open(EnvDTE.Constants.vsViewKindTextView)
-        item.Text.Selection.Place(4)
-        Dim addIn As New VisualStudio.AddInModel("VSNETcodePrint2010.Connect", "", "", GetType(VSNETcodePrint2010.Connect).Assembly.Location, True, True)
-        addIn.Connect(dte, ext_ConnectMode.ext_cm_UISetup)
-        addIn.Disconnect(ext_DisconnectMode.ext_dm_UISetupComplete)
-        addIn.Connect(dte, ext_ConnectMode.ext_cm_Startup)
-        Try
+        Using session As New AddInSession(("Sample.vb", lines))
+            session.Open("Sample.vb", 4)
             ' Preview scope, separator, then the ProjectItem command's element name (Structures):
             ' the branch that prints the active document's item.
-            Dim command = dte.Commands.List.Cast(Of VisualStudio.CommandModel)().Single(Function(c) c.Name.EndsWith("s1926743221s1348462694s1345252642"))
-            Assert.True(dte.Commands.Run(command))
+            Assert.True(session.Run("s1926743221s1348462694s1345252642"))
 
-            Dim preview = System.Windows.Forms.Application.OpenForms.OfType(Of PrintPreview.PreviewForm)().Single()
+            Dim preview = AddInSession.Preview()
             Assert.True(preview.Visible)
-            Dim document = CType(preview.PreviewControl.Document.Items(0), S1PrintPreviewControl.S1PrintDocument)
+            Dim document = AddInSession.Documents()(0)
             ' Each printed line is an area of text runs, laid out on the generated pages.
             Dim printed = document.Body.Children.OfType(Of S1PrintPreviewControl.S1RenderArea)().Single().Children.OfType(Of C1.C1Preview.RenderArea)().ToList()
             For i = 0 To lines.Length - 1
@@ -43,10 +30,6 @@ Public Class PreviewTests
             Assert.True(document.Reserved)
             Dim overlay = CType(CType(document.PageLayout.Overlay, C1.C1Preview.RenderArea).Children(0), C1.C1Preview.RenderTable)
             Assert.Equal("Print Preview Document (Draft)", CType(overlay.Cells(0, 0).RenderObject, C1.C1Preview.RenderText).Text)
-            preview.Close()
-        Finally
-            addIn.Disconnect(ext_DisconnectMode.ext_dm_HostShutdown)
-            Directory.Delete(folder, True)
-        End Try
+        End Using
     End Sub
 End Class
