@@ -12,6 +12,9 @@ Friend NotInheritable Class AddInSession
     Friend ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Friend ReadOnly Dte As VisualStudio.Dte
     Friend ReadOnly AddIn As New VisualStudio.AddInModel("VSNETcodePrint2010.Connect", "", "", GetType(VSNETcodePrint2010.Connect).Assembly.Location, True, True)
+    ''' <summary>The modal dialogs the commands showed (message boxes, the about box), each closed as it showed.</summary>
+    Friend ReadOnly Dialogs As New List(Of System.Windows.Forms.Form)
+    Private WithEvents _closer As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
 
     ''' <summary>Writes each file (its path relative to the folder, then its lines) and opens the folder.</summary>
     Friend Sub New(ParamArray files As (Name As String, Lines As String())())
@@ -66,7 +69,15 @@ Friend NotInheritable Class AddInSession
         Return result
     End Function
 
+    Private Sub CloseDialogs(sender As Object, e As EventArgs) Handles _closer.Tick
+        For Each dialog In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().Where(Function(f) f.Modal).ToList()
+            Dialogs.Add(dialog)
+            dialog.Close()
+        Next
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        _closer.Dispose()
         Preview()?.Close()
         AddIn.Disconnect(ext_DisconnectMode.ext_dm_HostShutdown)
         Directory.Delete(Folder, True)

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' The document preview, as the host runs it: with the active document and caret set, the
-''' preview scope's command for the active document's item opens the preview window on its pages.
+''' preview scope's command for the active document's item opens the preview window on its pages,
+''' then the unlicensed notice.
 ''' </summary>
 Public Class PreviewTests
     <Fact>
@@ -30,6 +31,8 @@ Public Class PreviewTests
             Assert.True(document.Reserved)
             Dim overlay = CType(CType(document.PageLayout.Overlay, C1.C1Preview.RenderArea).Children(0), C1.C1Preview.RenderTable)
             Assert.Equal("Print Preview Document (Draft)", CType(overlay.Cells(0, 0).RenderObject, C1.C1Preview.RenderText).Text)
+            ' After a VB project's print, the unlicensed notice.
+            Assert.IsType(Of PrintPreview.AboutDialog)(session.Dialogs.Single())
         End Using
     End Sub
 End Class

@@ -2332,9 +2332,10 @@ Namespace PrintPreview
         End Function
 
         Friend Function IsWebProject(ByVal project As EnvDTE.Project) As Boolean
-            ' Or evaluates both comparisons, so project.Kind is read twice.
+            ' Or evaluates each comparison, so project.Kind is read each time. The kinds are hidden
+            ' strings: the host's own C# kind stands for the project the C# branches print.
             Return project.Kind = SharedKindId Or _
-                   project.Kind = TokenParser.DecodeCachedString(6, 667825123, Nothing)
+                   project.Kind = TokenParser.DecodeCachedString(6, 667825123, Nothing) Or project.Kind = VSLangProj.PrjKind.prjKindCSharpProject
         End Function
 
         Friend Function IsVbItem(ByVal item As EnvDTE.ProjectItem) As Boolean
@@ -2511,8 +2512,9 @@ Namespace PrintPreview
         End Function
 
         Friend Function IsTestProject(ByVal project As EnvDTE.Project) As Boolean
+            ' The kinds are hidden strings: the host's own VB kind stands for the project the VB writer prints.
             Return project.Kind = TestKindId Or _
-                   project.Kind = SourceCodeRenderer.LookupString(1345251458, 4L, 2)
+                   project.Kind = SourceCodeRenderer.LookupString(1345251458, 4L, 2) Or project.Kind = VSLangProj.PrjKind.prjKindVBProject
         End Function
 
         ''' <summary>

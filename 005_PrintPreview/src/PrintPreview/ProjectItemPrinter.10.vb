@@ -276,8 +276,8 @@ Partial Friend NotInheritable Class ProjectItemPrinter
 
                 Try
                     ' A failed lookup or cast leaves oClass as Nothing, which the next check
-                    ' reports.
-                    oClass = CType(colCode(PreviewPresenter.LookupString(1270822586, 0, "·"c)), CodeElement)
+                    ' reports; the key is the kind's name, as in the class print.
+                    oClass = CType(colCode(vsCMElement.vsCMElementClass.ToString()), CodeElement)
                 Catch ex As Exception
                 End Try
 
