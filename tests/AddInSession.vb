@@ -16,11 +16,14 @@ Friend NotInheritable Class AddInSession
     Friend ReadOnly Dialogs As New List(Of System.Windows.Forms.Form)
     Private WithEvents _closer As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
 
-    ''' <summary>Writes each file (its path relative to the folder, then its lines) and opens the folder.</summary>
+    ''' <summary>
+    ''' Writes each file (its path relative to the folder, then its lines) with Windows line breaks, as
+    ''' Visual Studio saves them, and opens the folder.
+    ''' </summary>
     Friend Sub New(ParamArray files As (Name As String, Lines As String())())
         For Each file In files
             Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(Folder, file.Name)))
-            IO.File.WriteAllLines(Path.Combine(Folder, file.Name), file.Lines)
+            IO.File.WriteAllText(Path.Combine(Folder, file.Name), String.Join(vbCrLf, file.Lines) & vbCrLf)
         Next
         Dte = New VisualStudio.Dte(Folder)
         AddIn.Connect(Dte, ext_ConnectMode.ext_cm_UISetup)
