@@ -101,24 +101,38 @@ Public Class CommandTests
             Concat(children.OfType(Of C1.C1Preview.RenderArea)().SelectMany(Function(a) CellTexts(a.Children)))
     End Function
 
-    <Fact>
-    Public Sub TreeWindowPreviewLeavesOutAnUncheckedFile()
+    ''' <summary>Opens the tree window, toggles nodes with the space bar as the user does, then clicks preview.</summary>
+    Private Shared Function TreePreview(ByVal ParamArray toggled As Func(Of TreeNode, Boolean)()) As List(Of String)
         Using session = Opened()
             Assert.True(session.Run("s272578005"))
             Dim window = Application.OpenForms.OfType(Of PrintPreview.ExportForm)().Last()
             Try
                 Dim tree = window.ContentPanel.Controls.OfType(Of PrintPreview.CheckableTreeView)().Single()
-                ' The user selects the file's node and unchecks it with the space bar, then clicks preview.
-                tree.SelectedNode = Flat(tree.Nodes).First(Function(n) n.Text = "Customer.vb")
-                Raise(tree, GetType(Control), "OnKeyUp", New KeyEventArgs(Keys.Space))
+                For Each match In toggled
+                    tree.SelectedNode = Flat(tree.Nodes).First(match)
+                    Raise(tree, GetType(Control), "OnKeyUp", New KeyEventArgs(Keys.Space))
+                Next
                 Raise(window.CommandToolBar, GetType(ToolBar), "OnButtonClick", New ToolBarButtonClickEventArgs(window.CloseButton))
-                Dim lines = AddInSession.Lines()
-                AssertPrinted(lines, Invoice, Item)
-                AssertNotPrinted(lines, Customer(0))
+                Return AddInSession.Lines()
             Finally
                 window.Dispose()
             End Try
         End Using
+    End Function
+
+    <Fact>
+    Public Sub TreeWindowPreviewLeavesOutAnUncheckedFile()
+        Dim lines = TreePreview(Function(n) n.Text = "Customer.vb")
+        AssertPrinted(lines, Invoice, Item)
+        AssertNotPrinted(lines, Customer(0))
+    End Sub
+
+    <Fact>
+    Public Sub TreeWindowPreviewOfACheckedMethodHoldsItsLines()
+        ' The solution's node toggles every node off, then the VB method's node on.
+        Dim lines = TreePreview(Function(n) n.Level = 0, Function(n) n.Text.StartsWith("Run") AndAlso n.Parent.Text = "Invoice")
+        AssertPrinted(lines, Invoice.Skip(1).Take(3).ToArray())
+        AssertNotPrinted(lines, Invoice(0), Item(2), Customer(0))
     End Sub
 
     Private Shared Function Flat(ByVal nodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
