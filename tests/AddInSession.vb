@@ -14,7 +14,11 @@ Friend NotInheritable Class AddInSession
     Friend ReadOnly AddIn As New VisualStudio.AddInModel("VSNETcodePrint2010.Connect", "", "", GetType(VSNETcodePrint2010.Connect).Assembly.Location, True, True)
     ''' <summary>The modal dialogs the commands showed (message boxes, the about box), each closed as it showed.</summary>
     Friend ReadOnly Dialogs As New List(Of System.Windows.Forms.Form)
-    Private WithEvents _closer As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+    ''' <summary>What the test does in each modal dialog as it shows, before it is closed.</summary>
+    Friend InDialog As Action(Of System.Windows.Forms.Form) = Sub(dialog)
+                                                                End Sub
+    ''' <summary>Its ticks keep messages coming, so that the idle handler closing the dialogs runs.</summary>
+    Private ReadOnly _closer As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
 
     ''' <summary>
     ''' Writes each file (its path relative to the folder, then its lines) with Windows line breaks, as
@@ -25,6 +29,7 @@ Friend NotInheritable Class AddInSession
             Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(Folder, file.Name)))
             IO.File.WriteAllText(Path.Combine(Folder, file.Name), String.Join(vbCrLf, file.Lines) & vbCrLf)
         Next
+        AddHandler System.Windows.Forms.Application.Idle, AddressOf CloseDialogs
         Dte = New VisualStudio.Dte(Folder)
         AddIn.Connect(Dte, ext_ConnectMode.ext_cm_UISetup)
         AddIn.Disconnect(ext_DisconnectMode.ext_dm_UISetupComplete)
@@ -72,14 +77,20 @@ Friend NotInheritable Class AddInSession
         Return result
     End Function
 
-    Private Sub CloseDialogs(sender As Object, e As EventArgs) Handles _closer.Tick
+    ''' <summary>
+    ''' On idle, not on the timer's tick: a dialog whose load pumps messages (DoEvents) would tick
+    ''' too, while only its own loop idles, once it has loaded and shown.
+    ''' </summary>
+    Private Sub CloseDialogs(sender As Object, e As EventArgs)
         For Each dialog In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().Where(Function(f) f.Modal).ToList()
             Dialogs.Add(dialog)
+            InDialog(dialog)
             dialog.Close()
         Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        RemoveHandler System.Windows.Forms.Application.Idle, AddressOf CloseDialogs
         _closer.Dispose()
         Preview()?.Close()
         AddIn.Disconnect(ext_DisconnectMode.ext_dm_HostShutdown)

@@ -58,6 +58,15 @@ Public Class AddInTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheHelpCommandShowsTheAboutDialog()
+        Using session As New AddInSession(("Sample.vb", {"Public Class Sample", "End Class"}))
+            session.InDialog = Sub(dialog) TryCast(dialog, PrintPreview.AboutDialog)?.OkButton.PerformClick()
+            Assert.True(session.Run("s1345253359"))
+            Assert.Equal(System.Windows.Forms.DialogResult.OK, Assert.IsType(Of PrintPreview.AboutDialog)(session.Dialogs.Single()).DialogResult)
+        End Using
+    End Sub
+
     Private Shared Function ComboBoxes(ByVal dte As VisualStudio.Dte) As IEnumerable(Of VisualStudio.CommandBarControlModel)
         Return dte.CommandBars.List.Cast(Of VisualStudio.CommandBarModel)().
             SelectMany(Function(bar) bar.Controls.List.Cast(Of VisualStudio.CommandBarControlModel)()).

@@ -1,29 +1,26 @@
-Imports Extensibility
-
 ''' <summary>
 ''' The options' settings, as the dialog's OK saves them and its next opening loads them.
 ''' </summary>
 Public Class SettingsTests
     <Fact>
-    Public Sub ASettingSavedIsLoadedAgain()
-        Dim folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
-        Dim addIn As New VisualStudio.AddInModel("VSNETcodePrint2010.Connect", "", "", GetType(VSNETcodePrint2010.Connect).Assembly.Location, True, True)
-        addIn.Connect(New VisualStudio.Dte(folder), ext_ConnectMode.ext_cm_Startup)
-        Try
+    Public Sub TheOptionsOkSavesTheChangedControlsAndTheNextLoadReadsThem()
+        Using session As New AddInSession(("Sample.vb", {"Public Class Sample", "End Class"}))
             Dim settings = PrintPreview.CodeExtractor.Provider
-            settings.Colors.Footer.LeftText = "Footer"
-            settings.Footer.ShowConnectingLines = False
-            settings.SaveSettings()
-            settings.Colors.Footer.LeftText = ""
-            settings.Footer.ShowConnectingLines = True
+            Dim caption = Not settings.CommandRouter.ShowCaption
+            Dim lines = Not settings.Footer.ShowConnectingLines
+            session.InDialog = Sub(dialog)
+                                   CType(dialog.Controls.Find("CaptionCheck", True).Single(), System.Windows.Forms.CheckBox).Checked = caption
+                                   CType(dialog.Controls.Find("FooterCheck", True).Single(), System.Windows.Forms.CheckBox).Checked = lines
+                                   CType(dialog.Controls.Find("PreviewButton", True).Single(), System.Windows.Forms.Button).PerformClick()
+                               End Sub
+            ' The options command; the dialog's OK (its preview button) saves the settings.
+            Assert.True(session.Run("s2027933473"))
+            Assert.IsType(Of PrintPreview.PrintOptionsForm)(session.Dialogs.Single())
+            Assert.Equal(caption, settings.CommandRouter.ShowCaption)
 
+            settings.Footer.ShowConnectingLines = Not lines
             Assert.True(settings.LoadSettings(False))
-            Assert.Equal("Footer", settings.Colors.Footer.LeftText)
-            Assert.False(settings.Footer.ShowConnectingLines)
-        Finally
-            addIn.Disconnect(ext_DisconnectMode.ext_dm_HostShutdown)
-            Directory.Delete(folder, True)
-        End Try
+            Assert.Equal(lines, settings.Footer.ShowConnectingLines)
+        End Using
     End Sub
 End Class

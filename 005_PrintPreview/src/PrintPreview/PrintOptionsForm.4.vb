@@ -141,6 +141,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             AddHandler GetHighlightCheck.CheckedChanged, AddressOf OnBreakOptionChanged
             AddHandler ApplyCheck.CheckedChanged, AddressOf OnValidateAndApply
             AddHandler BorderCheck.CheckedChanged, AddressOf OnBorderOptionChanged
+            AddHandler CaptionCheck.CheckedChanged, AddressOf OnCaptionOptionChanged
             AddHandler ColorCheck.CheckedChanged, AddressOf OnColorOptionChanged
             AddHandler ShadingCheck.CheckedChanged, AddressOf OnOrientationChanged
             AddHandler GridCheck.CheckedChanged, AddressOf ApplyGridOption

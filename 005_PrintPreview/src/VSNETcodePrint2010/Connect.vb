@@ -310,7 +310,7 @@ Partial Public Class Connect
     End Sub
 
     Private Sub ShowHelp()
-        Dim frmHelp As System.Windows.Forms.Form = New ControlOps()
+        Dim frmHelp As System.Windows.Forms.Form = New AboutDialog()
         frmHelp.ShowDialog()
     End Sub
 

@@ -1,10 +1,8 @@
 Namespace VSNETcodePrint2010
     ''' <summary>
-    ''' The help window that the add-in's help command shows.
+    ''' Shared members that other files call.
     ''' </summary>
     Friend NotInheritable Class ControlOps
-        Inherits System.Windows.Forms.Form
-
         ''' <summary>
         ''' What OutlineWriter2 keeps between the lines it reads.
         ''' </summary>
