@@ -32,9 +32,11 @@ Public Class MainForm
         _explorer.Nodes.Add(ExplorerNode(_dte.Solution, "Solution '" & _dte.Solution.Name & "'", _dte.Solution.Projects.List))
         _explorer.ExpandAll()
         _explorer.SelectedNode = AllNodes(_explorer.Nodes).FirstOrDefault(Function(n) _dte.ExplorerSelection.Contains(DirectCast(n.Tag, Played)))
+        ShowExplorerSelection()
         _explorer.ContextMenuStrip = New ContextMenuStrip()
         AddHandler _explorer.ContextMenuStrip.Opening, AddressOf ExplorerMenuOpening
-        AddHandler _explorer.NodeMouseClick, Sub(sender, e) _explorer.SelectedNode = e.Node
+        ' A right-click on a node outside the selection selects that node; on a selected node it keeps the selection.
+        AddHandler _explorer.NodeMouseClick, Sub(sender, e) If Not _dte.ExplorerSelection.Contains(DirectCast(e.Node.Tag, Played)) Then _explorer.SelectedNode = e.Node
         AddHandler _explorer.AfterSelect, AddressOf ExplorerSelected
         AddHandler _explorer.NodeMouseDoubleClick, AddressOf ExplorerOpened
         AddHandler _documents.SelectedIndexChanged, AddressOf DocumentTabChosen
@@ -62,10 +64,23 @@ Public Class MainForm
         Return nodes.Cast(Of TreeNode).SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
     End Function
 
+    ''' <summary>
+    ''' A click or key selects just its node, a Ctrl+click adds the node to the selection. The node
+    ''' the window selects before it has the focus (the first of those given at start) keeps the selection.
+    ''' </summary>
     Private Sub ExplorerSelected(sender As Object, e As TreeViewEventArgs)
-        _dte.ExplorerSelection.Clear()
-        _dte.ExplorerSelection.Add(DirectCast(e.Node.Tag, Played))
+        If Not _explorer.Focused Then Return
+        If (ModifierKeys And Keys.Control) = 0 Then _dte.ExplorerSelection.Clear()
+        If Not _dte.ExplorerSelection.Contains(DirectCast(e.Node.Tag, Played)) Then _dte.ExplorerSelection.Add(DirectCast(e.Node.Tag, Played))
         _dte.ExplorerActive = True
+        ShowExplorerSelection()
+    End Sub
+
+    ''' <summary>The selected nodes stand out by their back colour.</summary>
+    Private Sub ShowExplorerSelection()
+        For Each node In AllNodes(_explorer.Nodes)
+            node.BackColor = If(_dte.ExplorerSelection.Contains(DirectCast(node.Tag, Played)), Color.LightSkyBlue, Color.Empty)
+        Next
     End Sub
 
     Private Sub ExplorerOpened(sender As Object, e As TreeNodeMouseClickEventArgs)
