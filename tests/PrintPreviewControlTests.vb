@@ -97,4 +97,25 @@ Public Class PrintPreviewControlTests
         Assert.Equal(595.0, page.Height, 0)
         Assert.Equal(72.0, page.Texts().Single().X, 3)
     End Sub
+
+    <Fact>
+    Public Sub PrintButtonAsksAboutAPrinterThatIsNotInstalledThenOpensThePrintDialog()
+        Dim doc As New S1PrintDocument(Fonts(True))
+        doc.Body.Children.Add(New RenderText("text"))
+        Dim multi As New S1MultiDocument()
+        multi.AddDocument(doc)
+        Dim control As New S1PrintPreviewControl.S1PrintPreviewControl() With {.Document = multi}
+        ' The user answers Yes to the question, then cancels the print dialog.
+        Dim shown As New List(Of Windows.Forms.Form)
+        Using answer As New Windows.Forms.Timer() With {.Interval = 100, .Enabled = True}
+            AddHandler answer.Tick, Sub()
+                                        For Each dialog In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(f) f.Modal AndAlso Not shown.Contains(f)).ToList()
+                                            shown.Add(dialog)
+                                            dialog.DialogResult = If(shown.Count = 1, Windows.Forms.DialogResult.Yes, Windows.Forms.DialogResult.Cancel)
+                                        Next
+                                    End Sub
+            control.Print(True, "NoSuchPrinter")
+        End Using
+        Assert.Equal({"MessageBoxForm", "DialogForm"}, shown.Select(Function(f) f.GetType().Name))
+    End Sub
 End Class

@@ -70,7 +70,11 @@ Namespace S1PrintPreviewControl
                 ' print is abandoned.
                 Dim PrintDocument As S1MultiDocument = CType(PrintPreviewTool2.Document, S1MultiDocument)
                 Dim printerSettings As New System.Drawing.Printing.PrinterSettings()
-                printerSettings.PrinterName = PrinterName
+                ' Mono throws here for a printer that is not installed, where .NET leaves IsValid False.
+                Try
+                    printerSettings.PrinterName = PrinterName
+                Catch ex As NullReferenceException
+                End Try
                 ' IsValid is False when the name does not match an installed printer. In that case
                 ' the user is asked, and Yes opens the print dialog with no preset settings.
                 If printerSettings.IsValid Then
