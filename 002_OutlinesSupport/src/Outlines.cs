@@ -254,9 +254,10 @@ namespace OutlinesSupport
                     // Every entry comes from a collapsed region, so none is marked expanded.
                     OL.IsExpanded = false;
 
-                    // SortedList.Add throws on a duplicate key, so two collapsed regions starting
-                    // on the same line make this method throw instead of returning the list.
-                    SL.Add(OL.StartLine, OL);
+                    // SortedList.Add throws on a duplicate key, so only the first collapsed region
+                    // starting on a given line is kept.
+                    if (!SL.ContainsKey(OL.StartLine))
+                        SL.Add(OL.StartLine, OL);
                 }
             }
 
