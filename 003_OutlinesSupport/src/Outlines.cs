@@ -324,9 +324,10 @@ namespace OutlinesSupport {
                             outline.SpanText = lineText;
 
                             // The list is keyed by the one-based start line, and SortedList.Add
-                            // throws if two regions start on the same line, so each start line may
-                            // appear only once.
-                            outlines.Add(outline.StartLine, outline);
+                            // throws on a duplicate key, so only the first region starting on a
+                            // given line is kept.
+                            if (!outlines.ContainsKey(outline.StartLine))
+                                outlines.Add(outline.StartLine, outline);
                         }
                 }
             }
