@@ -115,7 +115,7 @@ Namespace PrintPreview
                     _renderSource = New S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                     PreviewPresenter.SetMarkupProcessing(_renderSource, False, "<"c, 47)
                     OutlineRenderer.SetTrace(_renderSource, CodeExtractor.ConnectContext.ShowTrace, "ǵ"c, 396)
-                    GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                    PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
                     CodeExtractor.DiagnosticLog.Write(String.Format(ResourceLookup.GetString(Nothing, Nothing, 1348464266, 6), c.Name))
 
                     ' The header and footer go on the render area before any content is added.
@@ -174,10 +174,10 @@ Namespace PrintPreview
                         CodeExtractor.ActiveSolution = CodeExtractor.ActiveProject.DTE.Solution
                         CodeExtractor.State = CodeExtractor.ItemState.Item
                         ' Flushing first keeps text already buffered ahead of what
-                        ' PrintProjectItem4 renders.
+                        ' PrintFormItem renders.
                         _renderSource.Flush()
                         CodeExtractor.DiagnosticLog.Write(String.Format(CodeTreeForm.ReadCachedText(5, 1926742889, "Ø"c), c.Name))
-                        PrintProjectItem4(c)
+                        PrintFormItem(c)
                         _renderSource.Flush()
                         _state.PreviewDocument.Body.Children.Add(_renderArea)
                         AddWatermark(_state.PreviewDocument)
@@ -192,9 +192,9 @@ Namespace PrintPreview
                         CodeExtractor.ActiveSolution = CodeExtractor.ActiveProject.DTE.Solution
                         CodeExtractor.State = CodeExtractor.ItemState.Item
                         _renderSource.Flush()
-                        PrintProjectItem2(c)
+                        ScanProjectItem(c)
                         CodeExtractor.DiagnosticLog.Write(String.Format(StringDecryptor.LookupString(3, GetType(CodeExtractor.CommandNames), 272578421), c.Name))
-                        PrintProjectItemLegacy(c)
+                        PrintCppItem(c)
                         _renderSource.Flush()
                         _state.PreviewDocument.Body.Children.Add(_renderArea)
                         AddWatermark(_state.PreviewDocument)
@@ -208,10 +208,10 @@ Namespace PrintPreview
                         CodeExtractor.ActiveProject = CodeExtractor.ActiveItem.ContainingProject
                         CodeExtractor.ActiveSolution = CodeExtractor.ActiveProject.DTE.Solution
                         CodeExtractor.State = CodeExtractor.ItemState.Item
-                        PrintProjectItem2(c)
+                        ScanProjectItem(c)
                         _renderSource.Flush()
                         CodeExtractor.DiagnosticLog.Write(String.Format(OutlinePrinter.DecodeString(7, Nothing, 2027932332), c.Name))
-                        PrintProjectItem3(c)
+                        PrintResourceItem(c)
                         _renderSource.Flush()
                         _state.PreviewDocument.Body.Children.Add(_renderArea)
                         AddWatermark(_state.PreviewDocument)
@@ -308,7 +308,7 @@ Namespace PrintPreview
                                     ' element. It is never written if the loop stops before any
                                     ' element.
                                     If Not itemPrinted Then
-                                        PrintProjectItem2(c)
+                                        ScanProjectItem(c)
                                         itemPrinted = True
                                     End If
                                     PrintElement(element, elementIndex, False)

@@ -391,7 +391,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             page = 1
             parser = New TokenParser
 
-            printer.GetOutputWindow(document, GetPreviewControl(), area, sourceCode)
+            printer.PrepareRenderAreas(document, GetPreviewControl(), area, sourceCode)
 
             codeRenderer = printer.SettingsSource()
             previewRenderer = printer.ConnectionSource()

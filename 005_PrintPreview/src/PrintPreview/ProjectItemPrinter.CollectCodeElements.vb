@@ -67,13 +67,13 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             key.FileName = NSC.ProjectItem.Name
 
                             ' The index is keyed by start line. If the first Add throws,
-                            ' PrintElements is given the entry and the Add is tried once more. If
+                            ' FindMemberLines is given the entry and the Add is tried once more. If
                             ' that retry also throws, the exception reaches the handler after the
                             ' Select, so the element is reported and its members are not visited.
                             Try
                                 _elementIndex.Add(key.StartLine, key)
                             Catch ex As Exception
-                                PrintElements(key)
+                                FindMemberLines(key)
                                 _elementIndex.Add(key.StartLine, key)
                             End Try
 
@@ -124,7 +124,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Try
                                 _elementIndex.Add(key.StartLine, key)
                             Catch ex As Exception
-                                PrintElements(key)
+                                FindMemberLines(key)
                                 _elementIndex.Add(key.StartLine, key)
                             End Try
 
@@ -155,7 +155,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Try
                                 _elementIndex.Add(key.StartLine, key)
                             Catch ex As Exception
-                                PrintElements(key)
+                                FindMemberLines(key)
                                 _elementIndex.Add(key.StartLine, key)
                             End Try
 
@@ -185,7 +185,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Try
                                 _elementIndex.Add(key.StartLine, key)
                             Catch ex As Exception
-                                PrintElements(key)
+                                FindMemberLines(key)
                                 _elementIndex.Add(key.StartLine, key)
                             End Try
 
@@ -217,7 +217,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Try
                                 _elementIndex.Add(key.StartLine, key)
                             Catch ex As Exception
-                                PrintElements(key)
+                                FindMemberLines(key)
                                 _elementIndex.Add(key.StartLine, key)
                             End Try
 
@@ -243,7 +243,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Try
                                 _elementIndex.Add(key.StartLine, key)
                             Catch ex As Exception
-                                PrintElements(key)
+                                FindMemberLines(key)
                                 _elementIndex.Add(key.StartLine, key)
                             End Try
 
@@ -298,7 +298,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Try
                                 _elementIndex.Add(key.StartLine, key)
                             Catch ex As Exception
-                                PrintElements(key)
+                                FindMemberLines(key)
                                 Try
                                     _elementIndex.Add(key.StartLine, key)
                                 Catch ex2 As Exception
@@ -355,7 +355,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Try
                                 _elementIndex.Add(key.StartLine, key)
                             Catch ex As Exception
-                                PrintElements(key)
+                                FindMemberLines(key)
                                 _elementIndex.Add(key.StartLine, key)
                             End Try
 
@@ -396,7 +396,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             Try
                                 _elementIndex.Add(key.StartLine, key)
                             Catch ex As Exception
-                                PrintElements(key)
+                                FindMemberLines(key)
                                 _elementIndex.Add(key.StartLine, key)
                             End Try
 

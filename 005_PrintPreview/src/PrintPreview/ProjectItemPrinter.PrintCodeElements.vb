@@ -72,7 +72,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                     If Not CodeExtractor.TryReset() Then
                         objSourceCodeDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
                         ApplyPrintSettings(objSourceCodeDocument)
-                        GetOutputWindow(objSourceCodeDocument, _previewControl, _renderArea, _renderSource)
+                        PrepareRenderAreas(objSourceCodeDocument, _previewControl, _renderArea, _renderSource)
                         objSourceCodeDocument.Body.Children.Add(_state.Context.BuildRenderArea(objSourceCodeDocument))
                         AddWatermark(objSourceCodeDocument)
                         BuildStyledTable(objSourceCodeDocument)
@@ -91,7 +91,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 If CodeExtractor.Provider.Orientation.Kind = CodeExtractor.ProjectKind.Project Then
                     objSourceCodeDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
                     ApplyPrintSettings(objSourceCodeDocument)
-                    GetOutputWindow(objSourceCodeDocument, _previewControl, _renderArea, _renderSource)
+                    PrepareRenderAreas(objSourceCodeDocument, _previewControl, _renderArea, _renderSource)
                     _state.FooterArea = New S1PrintPreviewControl.S1RenderArea(objSourceCodeDocument)
                     objSourceCodeDocument.Body.Children.Add(_state.Context.BuildRenderArea(objSourceCodeDocument))
                     GetMultiDocument().AddDocument(objSourceCodeDocument)
@@ -139,7 +139,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                     CodeExtractor.ActiveProject = CodeExtractor.ActiveItem.ContainingProject
                     CodeExtractor.ActiveSolution = CodeExtractor.ActiveProject.DTE.Solution
                 End If
-                PrintProjectItem2(CodeExtractor.ActiveItem)
+                ScanProjectItem(CodeExtractor.ActiveItem)
 
                 'init print stuff
                 _state.PreviewDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
@@ -149,7 +149,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 ' Markup-language processing is off for every render source built in this method.
                 _renderSource.ProcessingMarkupLanguage = False
                 _renderSource.Trace = CodeExtractor.Provider._showHeader
-                GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 ' A project matching none of these tests leaves IndentSize as the render source
                 ' has it. Setup projects are not listed, so they fall into that case.
@@ -213,7 +213,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                 _renderSource.ProcessingMarkupLanguage = False
                 _renderSource.Trace = CodeExtractor.Provider._showHeader
-                GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
                 ' The project kind is read below, so the node's project is made active first, as the other branches do.
                 CodeExtractor.ActiveProject = If(TypeOf nodeTag.Value Is EnvDTE.ProjectItem, CType(nodeTag.Value, EnvDTE.ProjectItem), CType(nodeTag.Value, EnvDTE.CodeElement).ProjectItem).ContainingProject
 
@@ -234,7 +234,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                     ApplyStyle(CType(202, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
                     'iterate over elements inside code item:
                     objProjCodeElements = CodeExtractor.ActiveItem.FileCodeModel.CodeElements
-                    PrintProjectItem2(CodeExtractor.ActiveItem)
+                    ScanProjectItem(CodeExtractor.ActiveItem)
                     ' TypeOf is False for Nothing, so a missing collection skips the loop.
                     If TypeOf objProjCodeElements Is EnvDTE.CodeElements Then
                         If objProjCodeElements.Count > 0 Then
@@ -266,7 +266,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                     codCurrentProjectItem = CType(nodeTag.Value, EnvDTE.CodeElement)
                     CodeExtractor.ActiveItem = codCurrentProjectItem.ProjectItem
                     ApplyStyle(CType(202, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
-                    PrintProjectItem2(CodeExtractor.ActiveItem)
+                    ScanProjectItem(CodeExtractor.ActiveItem)
                     PrintCodeElementLines(codCurrentProjectItem, firstprocline, lastprocline)
                     codesnippet = codCurrentProjectItem.StartPoint.CreateEditPoint().GetLines(firstprocline, lastprocline)
                     codesnippet = codesnippet.Replace(Tokenizer.ReadTableString(4, 8849780, Nothing, 0), OutlinePrinter.DecodeString(7, Nothing, 2027932071))
@@ -319,7 +319,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                 _renderSource.ProcessingMarkupLanguage = False
                 _renderSource.Trace = CodeExtractor.Provider._showHeader
-                GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 codCurrentProjectItem = CType(nodeTag.Value, EnvDTE.CodeElement)
                 If codCurrentProjectItem.Kind = EnvDTE.vsCMElement.vsCMElementNamespace Or codCurrentProjectItem.Kind = EnvDTE.vsCMElement.vsCMElementModule Or codCurrentProjectItem.Kind = EnvDTE.vsCMElement.vsCMElementClass Then
@@ -343,7 +343,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
                             lineCount = 0
                             lineOffset = 0
-                            PrintProjectItem2(CodeExtractor.ActiveItem)
+                            ScanProjectItem(CodeExtractor.ActiveItem)
                             lineCount = codCurrentProjectItem.EndPoint.Line - codCurrentProjectItem.StartPoint.Line
                             GetSessionState().BeginProgress(CodeExtractor.LogLevel.Info, lineCount, CodeExtractor.ActiveItem.Name)
                             PrintElement(codCurrentProjectItem, firstprocline, False)
@@ -360,9 +360,9 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             CodeExtractor.ActiveSolution = CodeExtractor.ActiveProject.DTE.Solution
                             namespaceLineCount = 0
                             lineOffset = 0
-                            PrintProjectItem2(CodeExtractor.ActiveItem)
+                            ScanProjectItem(CodeExtractor.ActiveItem)
                             ' The document created for this node before the Select is replaced
-                            ' here, after PrintProjectItem2. Unlike the class and module case, no
+                            ' here, after ScanProjectItem. Unlike the class and module case, no
                             ' indent size or header and footer is applied to this one.
                             _state.PreviewDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider._fonts)
                             _renderArea = New S1PrintPreviewControl.S1RenderArea(_state.PreviewDocument)
@@ -370,7 +370,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                             _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                             _renderSource.ProcessingMarkupLanguage = False
                             _renderSource.Trace = CodeExtractor.Provider._showHeader
-                            GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                            PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
                             namespaceLineCount = codCurrentProjectItem.EndPoint.Line - codCurrentProjectItem.StartPoint.Line
                             GetSessionState().BeginProgress(CodeExtractor.LogLevel.Info, namespaceLineCount, CodeExtractor.ActiveItem.Name)
                             PrintElement(codCurrentProjectItem, firstprocline, False)

@@ -74,7 +74,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 CodeExtractor.ProjectKindName = CodeExtractor.GetItemLanguage(c)
 
                 'Obtenemos las clases anexas del proyecto
-                Call PrintProjectItem2(c)
+                Call ScanProjectItem(c)
 
                 ' ColumnNumber is shared state, so it is reset to 1 for every print.
                 CodeExtractor.ColumnNumber = 1
@@ -95,7 +95,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 _renderSource.MarkupProcessing = False
 
                 _renderSource.Trace = CodeExtractor.Provider.TraceEnabled
-                Call GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                Call PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 ' Of the three print paths, only this one fills the document information from the
                 ' item's document.
@@ -195,7 +195,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 CodeExtractor.ProjectKindName = CodeExtractor.GetItemLanguage(c)
 
                 'Obtenemos las clases anexas del proyecto
-                Call PrintProjectItem2(c)
+                Call ScanProjectItem(c)
 
                 CodeExtractor.ColumnNumber = 1
 
@@ -210,7 +210,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 _renderSource.MarkupProcessing = False
 
                 _renderSource.Trace = CodeExtractor.Provider.TraceEnabled
-                Call GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                Call PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 Call ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
 
@@ -287,7 +287,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 End If
 
                 'Agregamos las clases Importadas
-                PrintProjectItem2(c)
+                ScanProjectItem(c)
 
                 '(3) Creamos todos los objetos necesarios para la impresión del documento
                 _state.PreviewDocument = New S1PrintPreviewControl.S1PrintDocument(CodeExtractor.Provider.ApplicationObject)
@@ -300,7 +300,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 _renderSource.MarkupProcessing = False
 
                 _renderSource.Trace = CodeExtractor.Provider.TraceEnabled
-                Call GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                Call PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 Call ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
 

@@ -9,7 +9,7 @@ Namespace PrintPreview
 Partial Friend NotInheritable Class ProjectItemPrinter
     Implements IDisposable
 
-    Friend Sub PrintProjectItem3(ByVal c As EnvDTE.ProjectItem)
+    Friend Sub PrintResourceItem(ByVal c As EnvDTE.ProjectItem)
         Dim sProcName As String = ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4)
         Dim sFile_Data As TextReader
         Dim FileContents As String
@@ -112,10 +112,10 @@ Write_All_Lines:
     End Sub
 
     ''' <summary>
-    ''' This follows the same steps as PrintProjectItem3, but renders with _fallbackWriter and the
+    ''' This follows the same steps as PrintResourceItem, but renders with _fallbackWriter and the
     ''' Markup kind, and sets indentation from the tab size.
     ''' </summary>
-    Friend Sub PrintProjectItemLegacy(ByVal c As EnvDTE.ProjectItem)
+    Friend Sub PrintCppItem(ByVal c As EnvDTE.ProjectItem)
         Dim sProcName As String = ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0)
         Dim sFile_Data As TextReader
         Dim FileContents As String
@@ -162,7 +162,7 @@ Write_All_Lines:
             FileContents = CodeExtractor.WrapText(TextHelpers.ReplaceText(Of String, String, String)(FileContents, Tokenizer.ReadTableString(10, 8849779, Nothing, 7), OutlinePrinter.DecodeString(1, Nothing, 2027932065), ChrW(412), ChrW(480)), 0, TokenParser.KeyBeta.Markup)
 
             ControlHelpers.ShowControl(Of Control)(GetSessionState(), 74, 29)
-            ' This uses the provider's tab size where PrintProjectItem3 uses its indent size.
+            ' This uses the provider's tab size where PrintResourceItem uses its indent size.
             My.MyApplication.SetIndentSize(Of S1RenderSourceCode)(_renderSource, CodeExtractor.Provider.GetTabSize(), 196, ChrW(253))
 
             ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
@@ -189,7 +189,7 @@ Write_All_Lines:
                 GetSessionState().UpdateProgress(CodeExtractor.LogLevel.Line, 0, OutlineWriter.FormatText(Of String, Object, Object)(Tokenizer.ReadTableString(19, 8850593, Nothing, 3), iLineCount, cFileContents.Length, ChrW(512), 613))
                 GetSessionState().UpdateProgress(CodeExtractor.LogLevel.File, iLineCount, ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2))
 
-                ' This is the same stop check as in PrintProjectItem3. A stopped job skips
+                ' This is the same stop check as in PrintResourceItem. A stopped job skips
                 ' CompleteProgress.
                 If CodeExtractor.IsEnabled Then Exit Try
             Next iLineCount

@@ -8,7 +8,7 @@ Namespace PrintPreview
         ''' <summary>
         ''' Print preview of a project item's file, read from disk
         ''' </summary>
-        Friend Sub PrintProjectItem4(ByVal c As EnvDTE.ProjectItem)
+        Friend Sub PrintFormItem(ByVal c As EnvDTE.ProjectItem)
             Dim text As String
             Dim fileName As String
             Dim reader As StreamReader
@@ -208,12 +208,12 @@ Namespace PrintPreview
                 text = CodeExtractor.WrapText(TextHelpers.ReplaceText(text, Tokenizer.ReadTableString(25, 8849776, Nothing, 4), OutlinePrinter.DecodeString(0, Nothing, 2027932064), ChrW(963), ChrW(959)), 0, TokenParser.KeyBeta.Source)
 
                 pendingText = ResourceLookup.GetString(Nothing, Nothing, 1348464053, 1)
-                ' Tab size comes from the code setting here, while PrintProjectItem4 uses the text
+                ' Tab size comes from the code setting here, while PrintFormItem uses the text
                 ' setting.
                 My.MyApplication.SetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(_renderSource, CodeExtractor.Provider.GetCodeTabSize(), 432, ChrW(393))
 
                 PreviewPresenter.SetMarkupProcessing(Of S1PrintPreviewControl.S1RenderSourceCode)(_renderSource, True, ChrW(144), 131)
-                GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
                 Me.ApplyStyle(CType(67, S1PrintPreviewControl.S1PrintDocument.enSTYLES))

@@ -81,7 +81,7 @@ Namespace PrintPreview
                         Dim currentLine As Integer = -1
                         Dim currentOffset As Integer = 0
                         Dim selectionLine As Integer = -1
-                        PrintProjectItem2(VBPItem)
+                        ScanProjectItem(VBPItem)
 
                         ' The document has to exist before the area and source renderer, because
                         ' both are built on it, and the source renderer is also bound to the area.
@@ -91,7 +91,7 @@ Namespace PrintPreview
                         _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                         _renderSource.UseDropCaps = False
                         OutlineRenderer.SetTrace(_renderSource, CodeExtractor.ConnectContext.TraceEnabled, ChrW(159), 230)
-                        GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                        PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                         ' The header and footer go onto the area before any code is rendered into
                         ' it.
@@ -180,10 +180,10 @@ Namespace PrintPreview
                 _renderSource = New S1PrintPreviewControl.S1RenderSourceCode(_renderArea, _state.PreviewDocument)
                 _renderSource.UseDropCaps = False
                 OutlineRenderer.SetTrace(_renderSource, CodeExtractor.ConnectContext.TraceEnabled, ChrW(899), 1018)
-                GetOutputWindow(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
+                PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
-                PrintProjectItem2(CodeExtractor.ActiveItem)
+                ScanProjectItem(CodeExtractor.ActiveItem)
 
                 ApplyStyle(CType(67, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
                 AddAnchor(CodeExtractor.GetItemDisplayName(CodeExtractor.ActiveItem), CreateRenderObject(ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8)))

@@ -29,54 +29,54 @@ Partial Friend NotInheritable Class ProjectItemPrinter
     ' ----------------------------------------------------------------------------------
     ' ----------------------------------------------------------------------------------
     ' 1) READ CODE
-    Public Sub PrintElements(ByRef drwCustRef As CodeExtractor.CodeMember)
-        Dim myObject As System.Collections.IEnumerable
+    Public Sub FindMemberLines(ByRef member As CodeExtractor.CodeMember)
+        Dim codeElements As System.Collections.IEnumerable
         Dim iLineCount As Integer, currentLine As Integer
-        Dim myPage As EnvDTE.EditPoint, eachPara As EnvDTE.CodeElement
+        Dim editPoint As EnvDTE.EditPoint, element As EnvDTE.CodeElement
         Dim textPoint As EnvDTE.TextPoint
         Dim kindName As String, keyPrefix As String, keyword As String
         Dim lineText As String, lines As String
 
         CodeExtractor.Logger.Write(TokenParser.DecodeCachedString(5, 667825040, Nothing), SourceCodeRenderer.LookupString(1345252006, 1L, 3), ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2))
-        ' Errors raised outside the inner scan are swallowed silently, and drwCustRef then keeps
+        ' Errors raised outside the inner scan are swallowed silently, and member then keeps
         ' whatever StartLine and EndLine it already had.
         Try
             ' Without a code model there is nothing to search, so StartLine and EndLine are left
             ' unchanged.
             If CodeExtractor.ActiveItem.FileCodeModel Is Nothing Then Exit Sub
-            myObject = CodeExtractor.ActiveItem.FileCodeModel.CodeElements
-            If CType(myObject, EnvDTE.CodeElements) IsNot Nothing Then
+            codeElements = CodeExtractor.ActiveItem.FileCodeModel.CodeElements
+            If CType(codeElements, EnvDTE.CodeElements) IsNot Nothing Then
                 ' whether the selected file contains procedures...
-                If CType(myObject, EnvDTE.CodeElements).Count > 0 Then
+                If CType(codeElements, EnvDTE.CodeElements).Count > 0 Then
                     Try
                         ' Every top-level element is searched, and a later match overwrites
                         ' StartLine and EndLine, so the last matching element wins.
-                        For Each eachPara In CType(myObject, EnvDTE.CodeElements)
-                            myPage = eachPara.StartPoint.CreateEditPoint()
+                        For Each element In CType(codeElements, EnvDTE.CodeElements)
+                            editPoint = element.StartPoint.CreateEditPoint()
                             ' The line range runs from 1 to the element's end line, not from its
                             ' start line, so the lines before each element are also scanned.
-                            For iLineCount = 1 To eachPara.EndPoint.Line
-                                kindName = PrintPreviewRenderer.EnumToName(drwCustRef.Kind, 382, "Ē"c)
+                            For iLineCount = 1 To element.EndPoint.Line
+                                kindName = PrintPreviewRenderer.EnumToName(member.Kind, 382, "Ē"c)
                                 keyPrefix = StringDecryptor.LookupString(5, GetType(CodeExtractor.PageLayout2), 272576832)
                                 keyword = CodeExtractor.ExtractBetween(kindName, keyPrefix)
-                                lineText = GetLineText(myPage, iLineCount)
+                                lineText = GetLineText(editPoint, iLineCount)
                                 ' Option Compare Text makes both InStr tests case-insensitive. A
                                 ' line matches only when it holds the member's name and the
                                 ' keyword with the same delimiter on each side. Because And does
                                 ' not short-circuit, both tests always run.
-                                If InStr(lineText, drwCustRef.Name) > 0 And InStr(lineText, OutlinePrinter.DecodeString(2, Nothing, 2027932058) & keyword & OutlinePrinter.DecodeString(2, Nothing, 2027932058)) > 0 Then
+                                If InStr(lineText, member.Name) > 0 And InStr(lineText, OutlinePrinter.DecodeString(2, Nothing, 2027932058) & keyword & OutlinePrinter.DecodeString(2, Nothing, 2027932058)) > 0 Then
 
                                     ' This copies the reference, not the point, so moving
-                                    ' textPoint also moves myPage.
-                                    textPoint = myPage
-                                    drwCustRef.StartLine = iLineCount
+                                    ' textPoint also moves editPoint.
+                                    textPoint = editPoint
+                                    member.StartLine = iLineCount
                                     ' The offset is 1-based, so this goes to the first character
                                     ' of the start line.
                                     CType(textPoint, EnvDTE.EditPoint).MoveToLineAndOffset(iLineCount, 1)
 
                                     ' The end search begins on the start line itself, so a member
                                     ' written on one line can end where it starts.
-                                    For currentLine = iLineCount To eachPara.EndPoint.Line
+                                    For currentLine = iLineCount To element.EndPoint.Line
 
                                         ' The end line of GetLines is exclusive, so this returns
                                         ' the single line currentLine.
@@ -86,7 +86,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                                             ' The first line that matches the end text plus the
                                             ' keyword closes the member. If none matches, EndLine
                                             ' keeps its earlier value.
-                                            drwCustRef.EndLine = currentLine
+                                            member.EndLine = currentLine
                                             Exit For
                                         End If
                                     Next
@@ -114,7 +114,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
     ' ----------------------------------------------------------------------------------
     ' ----------------------------------------------------------------------------------
     ' 2) SCAN CODE
-    Private Sub PrintProjectItem2(ByVal realProjectBase As EnvDTE.ProjectItem)
+    Private Sub ScanProjectItem(ByVal item As EnvDTE.ProjectItem)
         Dim obj As Object, oCodeElement As EnvDTE.CodeElement
         Dim procName As String
 
@@ -124,13 +124,13 @@ Partial Friend NotInheritable Class ProjectItemPrinter
         _elementIndex.Clear()
         Try
             CodeExtractor.Logger.Write(TokenParser.DecodeCachedString(8, 667825053, Nothing), ResourceLookup.GetString(Nothing, Nothing, 1348463757, 0), ResourceLookup.GetString(Nothing, Nothing, 1348464050, 6))
-            If Not realProjectBase Is Nothing Then
+            If Not item Is Nothing Then
                 ' Leaving here also skips the element count message below.
-                If realProjectBase.FileCodeModel Is Nothing Then Exit Sub
+                If item.FileCodeModel Is Nothing Then Exit Sub
 
                 GetSessionState().Add(SourceCodeRenderer.LookupString(1345252036, 6L, 5))
                 Try
-                    obj = realProjectBase.FileCodeModel.CodeElements
+                    obj = item.FileCodeModel.CodeElements
                     ' TypeOf is false for Nothing, so a missing collection is skipped without
                     ' raising an error.
                     If TypeOf obj Is EnvDTE.CodeElements Then
@@ -142,7 +142,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
 
                                 For Each oCodeElement In CType(obj, EnvDTE.CodeElements)
                                     ' once the ProjectItem object is found, we start creating the list
-                                    CollectCodeElements(TryCast(oCodeElement, EnvDTE.CodeElement), realProjectBase)
+                                    CollectCodeElements(TryCast(oCodeElement, EnvDTE.CodeElement), item)
                                 Next
 
                             Catch ex As Exception
@@ -178,58 +178,54 @@ Partial Friend NotInheritable Class ProjectItemPrinter
     ' ----------------------------------------------------------------------------------
     ' ----------------------------------------------------------------------------------
     ' 3)  RENDER AREAS
-    Friend Sub GetOutputWindow(ByVal doc As S1PrintPreviewControl.S1PrintDocument, ByVal objGetAreaData As S1PrintPreviewControl.S1PrintPreviewControl, ByVal objGetArea As S1PrintPreviewControl.S1RenderArea, ByVal objGetAreaSourceCode As S1PrintPreviewControl.S1RenderSourceCode)
-        Dim estTableData As String, estDocument As Object = Nothing
-        Dim managationStyle As C1.C1Preview.IDictionaryItemLinkOwner = Nothing
+    Friend Sub PrepareRenderAreas(ByVal doc As S1PrintPreviewControl.S1PrintDocument, ByVal previewControl As S1PrintPreviewControl.S1PrintPreviewControl, ByVal renderArea As S1PrintPreviewControl.S1RenderArea, ByVal sourceCode As S1PrintPreviewControl.S1RenderSourceCode)
+        Dim stageName As String
+        Dim gridLabelStyle As C1.C1Preview.IDictionaryItemLinkOwner = Nothing
 
-        ' estTableData is the label passed to ShowError. It is reassigned before each stage, so an
+        ' stageName is the label passed to ShowError. It is reassigned before each stage, so an
         ' error names the last stage reached.
-        estTableData = ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8)
+        stageName = ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8)
         Try
             CodeExtractor.Logger.Write(TokenParser.DecodeCachedString(3, 667825046, Nothing), PreviewPresenter.LookupString(1270822014, 4, "Æ"c), ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2))
             CodeExtractor.Logger.Write(AboutDialog.FormatText(Of String, Object)(Tokenizer.ReadTableString(0, 8849981, Nothing, 8), ResourceLookup.GetString(Nothing, Nothing, 1348464055, 3), 244, 230))
 
-            estTableData = Tokenizer.ReadTableString(15, 8849971, Nothing, 6)
+            stageName = Tokenizer.ReadTableString(15, 8849971, Nothing, 6)
             ' This must come before ResolveStyle, which reads PreviewDocument.
             _state.PreviewDocument = doc
             CodeExtractor.Logger.Write(AboutDialog.FormatText(Of String, Object)(OutlinePrinter.DecodeString(2, Nothing, 2027931746), ResourceLookup.GetString(Nothing, Nothing, 1348464051, 7), 499, 481))
 
-            estTableData = ResourceLookup.GetString(Nothing, Nothing, 1348463843, 6)
-            _renderArea = objGetArea
-            estTableData = CodeTreeForm.ReadCachedText(3, 1926742055, ChrW(1))
-            _renderSource = objGetAreaSourceCode
-            ' estDocument holds the source-code area as Object. CType throws if it is not an
-            ' S1RenderSourceCode, while TryCast yields Nothing.
-            estDocument = _renderSource
+            stageName = ResourceLookup.GetString(Nothing, Nothing, 1348463843, 6)
+            _renderArea = renderArea
+            stageName = CodeTreeForm.ReadCachedText(3, 1926742055, ChrW(1))
+            _renderSource = sourceCode
 
-            managationStyle = VSNETcodePrint2010.ColorEventArgs.ResolveStyle(_state.PreviewDocument, S1PrintPreviewControl.S1PrintDocument.enSTYLES.Stl_GRID_LABEL, 132, "Ï"c)
+            gridLabelStyle = VSNETcodePrint2010.ColorEventArgs.ResolveStyle(_state.PreviewDocument, S1PrintPreviewControl.S1PrintDocument.enSTYLES.Stl_GRID_LABEL, 132, "Ï"c)
             ' The grid label style is linked to the line number style.
-            ReportPrinter.LinkStyle(ControlHelpers.GetLineNumberStyle(TryCast(estDocument, S1PrintPreviewControl.S1RenderSourceCode), 483, "Ǝ"c), TryCast(managationStyle, C1.C1Preview.Style), "]"c, 54)
-            TraceLogger.SetAmbientParent(ControlHelpers.GetLineNumberStyle(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), 897, "Ϭ"c), TryCast(managationStyle, C1.C1Preview.Style), 703, "ʔ"c)
+            ReportPrinter.LinkStyle(ControlHelpers.GetLineNumberStyle(_renderSource, 483, "Ǝ"c), TryCast(gridLabelStyle, C1.C1Preview.Style), "]"c, 54)
+            TraceLogger.SetAmbientParent(ControlHelpers.GetLineNumberStyle(_renderSource, 897, "Ϭ"c), TryCast(gridLabelStyle, C1.C1Preview.Style), 703, "ʔ"c)
 
-            SourceCodeRenderer.SetLineNumbers(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), CodeExtractor.Provider.Borders.ShowLineNumbers, 247, 201)
-            SourceCodeRenderer.SetLineNumberIncrement(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), CodeExtractor.Provider.Borders.LineNumberIncrement, 421, "Ƈ"c)
+            SourceCodeRenderer.SetLineNumbers(_renderSource, CodeExtractor.Provider.Borders.ShowLineNumbers, 247, 201)
+            SourceCodeRenderer.SetLineNumberIncrement(_renderSource, CodeExtractor.Provider.Borders.LineNumberIncrement, 421, "Ƈ"c)
 
-            CodeTreeForm.SetConnectingLines(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), CodeExtractor.Provider.Footer.ShowConnectingLines, "Ϸ"c, "Ϯ"c)
+            CodeTreeForm.SetConnectingLines(_renderSource, CodeExtractor.Provider.Footer.ShowConnectingLines, "Ϸ"c, "Ϯ"c)
             ' IIf evaluates both colours before choosing one, and its Object result is cast back
             ' to Color.
-            FontColorImporter.SetConnectingLinesColor(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), CType(IIf(TokenParser.GetColorMode(CodeExtractor.Provider._fonts, 578, 565), CodeExtractor.Provider.Footer.LineStyle.Color, IsolatedSettingsStore.GetColor(309, 315)), Color), "Ϡ"c, "Μ"c)
-            OutlineFormatter.SetConnectingLinesThickness(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), CodeExtractor.Provider.Footer.LineStyle.Thickness, 679, "˴"c)
+            FontColorImporter.SetConnectingLinesColor(_renderSource, CType(IIf(TokenParser.GetColorMode(CodeExtractor.Provider._fonts, 578, 565), CodeExtractor.Provider.Footer.LineStyle.Color, IsolatedSettingsStore.GetColor(309, 315)), Color), "Ϡ"c, "Μ"c)
+            OutlineFormatter.SetConnectingLinesThickness(_renderSource, CodeExtractor.Provider.Footer.LineStyle.Thickness, 679, "˴"c)
 
-            TraceLogger2.SetIndentLevel(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), 0, "ϩ"c, "Ν"c)
-            PagePreviewRenderer.ApplyOutlineFlags(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), True, 582, 604)
+            TraceLogger2.SetIndentLevel(_renderSource, 0, "ϩ"c, "Ν"c)
+            PagePreviewRenderer.ApplyOutlineFlags(_renderSource, True, 582, 604)
 
             ' Both branches set a colour and an alpha blend, so the renderer always gets explicit
             ' values.
             If CodeExtractor.Provider.Layout.UseAlternativeColor Then
-                ControlHelpers.SetAlternativeLineColor(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), CodeExtractor.Provider.Layout.AlternativeColor, 840, 882)
-                OutlineFormatter.SetAlternativeLineColorAlphaBlend(TryCast(estDocument, S1PrintPreviewControl.S1RenderSourceCode), CodeExtractor.Provider.Layout.AlphaBlend, 621, 517)
+                ControlHelpers.SetAlternativeLineColor(_renderSource, CodeExtractor.Provider.Layout.AlternativeColor, 840, 882)
+                OutlineFormatter.SetAlternativeLineColorAlphaBlend(_renderSource, CodeExtractor.Provider.Layout.AlphaBlend, 621, 517)
             Else
-                ControlHelpers.SetAlternativeLineColor(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), TraceLogger2.GetNamedColor(640, 675), 292, 286)
-                OutlineFormatter.SetAlternativeLineColorAlphaBlend(CType(estDocument, S1PrintPreviewControl.S1RenderSourceCode), CodeExtractor.Provider.Layout.AlphaBlend, 471, 447)
+                ControlHelpers.SetAlternativeLineColor(_renderSource, TraceLogger2.GetNamedColor(640, 675), 292, 286)
+                OutlineFormatter.SetAlternativeLineColorAlphaBlend(_renderSource, CodeExtractor.Provider.Layout.AlphaBlend, 471, 447)
             End If
 
-            estDocument = Nothing
             CodeExtractor.Logger.Write(AboutDialog.FormatText(Of String, Object)(Tokenizer.ReadTableString(28, 8849931, Nothing, 7), ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4), 353, 371))
 
             ' The renderers all take _renderSource and _renderArea, so they must be built after
@@ -253,7 +249,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
             _state.Lines = New PreviewPresenter(GetSessionState(), _renderSource, _elementIndex, _state.Context, _renderArea, _renderCache)
 
         Catch ex As Exception
-            CodeExtractor.ShowError(ex, estTableData)
+            CodeExtractor.ShowError(ex, stageName)
         End Try
     End Sub
 #End Region
