@@ -509,7 +509,7 @@ Namespace PrintPreview
 		''' Runs its body once. disposedValue is set even when disposing is False. Only the scanner
 		''' is released.
 		''' </summary>
-		Protected Sub Dispose2(ByVal disposing As Boolean)
+		Protected Overloads Sub Dispose(ByVal disposing As Boolean)
 			If Not (disposedValue) Then
 				If disposing Then
 					If Not (state.Source Is Nothing) Then
@@ -519,10 +519,10 @@ Namespace PrintPreview
 				End If
 			End If
 			disposedValue = True
-		End Sub	'Dispose2
+		End Sub	'Dispose
 
 		Friend Overloads Sub Dispose() Implements IDisposable.Dispose
-			Dispose2(True)
+			Dispose(True)
 			GC.SuppressFinalize(Me)
 		End Sub	'Dispose
 

@@ -577,7 +577,7 @@ Namespace PrintPreview
         ''' Drops only the area reference. The document belongs to the caller and is never disposed
         ''' here.
         ''' </summary>
-        Protected Sub Dispose5(ByVal disposing As Boolean)
+        Protected Sub Dispose(ByVal disposing As Boolean)
             If Not m_Disposed Then
                 If disposing Then
                     If m_Context.Area IsNot Nothing Then
@@ -589,7 +589,7 @@ Namespace PrintPreview
         End Sub
 
         Friend Sub Dispose() Implements IDisposable.Dispose
-            Me.Dispose5(True)
+            Me.Dispose(True)
             GC.SuppressFinalize(Me)
         End Sub
     End Class

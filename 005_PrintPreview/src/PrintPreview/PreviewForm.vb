@@ -138,7 +138,7 @@ Partial Friend NotInheritable Class PreviewForm
         If last IsNot Nothing Then last.BreakAfter = C1.C1Preview.BreakEnum.Page
     End Sub
 
-    Friend Shared Sub AddDocument2(ByVal documents As S1PrintPreviewControl.S1MultiDocument, ByVal document As S1PrintPreviewControl.S1PrintDocument, ByVal key1 As Char, ByVal key2 As Integer)
+    Friend Shared Sub AddDocument(ByVal documents As S1PrintPreviewControl.S1MultiDocument, ByVal document As S1PrintPreviewControl.S1PrintDocument, ByVal key1 As Char, ByVal key2 As Integer)
         documents.AddDocument(document)
     End Sub
 

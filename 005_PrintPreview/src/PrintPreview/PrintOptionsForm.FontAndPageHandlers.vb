@@ -145,7 +145,7 @@ Namespace PrintPreview
             End If
         End Sub
 
-        Private Sub OnColorChanged2(ByVal sender As System.Object, ByVal e As VSNETcodePrint2010.ColorEventArgs)
+        Private Sub OnAlternativeColorChanged(ByVal sender As System.Object, ByVal e As VSNETcodePrint2010.ColorEventArgs)
             Dim procName As String = ""
             If Not CodeExtractor.IsFolder Then
                 Try

@@ -148,7 +148,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             AddHandler GetShowPreviewCheck.CheckedChanged, AddressOf ApplyHeaderOption
             AddHandler FooterCheck.CheckedChanged, AddressOf ApplyFooterOption
             AddHandler GetLineNumberCheck.CheckedChanged, AddressOf OnListSelectionChanged
-            AddHandler ForeColorPicker.ColorChanged, AddressOf OnColorChanged2
+            AddHandler ForeColorPicker.ColorChanged, AddressOf OnAlternativeColorChanged
             AddHandler HighlightColorPicker.ColorChanged, AddressOf OnColorChanged
             AddHandler GetTextColorPicker.ColorChanged, AddressOf OnTextColorApplied
             AddHandler GetBackgroundColorPicker.ColorChanged, AddressOf OnFontColorApplied
@@ -184,9 +184,9 @@ Partial Friend NotInheritable Class PrintOptionsForm
             AddHandler LayoutRadio1.CheckedChanged, AddressOf RadioButtonChanged
             AddHandler LayoutRadio2.CheckedChanged, AddressOf RadioButtonChanged
             AddHandler LayoutRadio3.CheckedChanged, AddressOf RadioButtonChanged
-            AddHandler ColorModeRadio1.CheckedChanged, AddressOf ApplySettings2
-            AddHandler GetPlainRadio.CheckedChanged, AddressOf ApplySettings2
-            AddHandler ColorModeRadio2.CheckedChanged, AddressOf ApplySettings2
+            AddHandler ColorModeRadio1.CheckedChanged, AddressOf OnColorModeChanged
+            AddHandler GetPlainRadio.CheckedChanged, AddressOf OnColorModeChanged
+            AddHandler ColorModeRadio2.CheckedChanged, AddressOf OnColorModeChanged
             AddHandler OptionsToolBar.ButtonClick, AddressOf OnToolBarButtonClick
             AddHandler OptionsTree.AfterSelect, AddressOf UpdateNodeImages
             AddHandler OptionsTree.AfterExpand, AddressOf SelectMatchingNode

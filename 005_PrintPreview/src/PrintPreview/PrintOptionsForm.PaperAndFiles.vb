@@ -181,7 +181,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
     End Sub
 
 
-    Private Sub ApplySettings2(ByVal c As Object, ByVal e As System.EventArgs)
+    Private Sub OnColorModeChanged(ByVal c As Object, ByVal e As System.EventArgs)
         ' Acts only outside the load in PrintDocument and only while _settings.HasChanges is
         ' False.
         If PrintPreview.CodeExtractor.IsFolder = False And _settings.HasChanges = False Then

@@ -168,7 +168,7 @@ Namespace PrintPreview
                                     ApplyPrintSettings(_state.PreviewDocument)
                                     builder.BuildPage(project, _state.PreviewDocument)
                                     GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(2, 1926742479, "l"c))
-                                    PreviewForm.AddDocument2(GetMultiDocument(), _state.PreviewDocument, ChrW(253), 221)
+                                    PreviewForm.AddDocument(GetMultiDocument(), _state.PreviewDocument, ChrW(253), 221)
                                     GetSessionState().SetStatus(ResourceLookup.GetText(Nothing, Nothing, 1348464055, 3))
                                     builder.Dispose()
                                     builder = Nothing
@@ -187,7 +187,7 @@ Namespace PrintPreview
                                         ApplyPrintSettings(_state.PreviewDocument)
                                         builder.BuildPage(project, _state.PreviewDocument)
                                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(0, 1926742477, ChrW(22)))
-                                        PreviewForm.AddDocument2(GetMultiDocument(), _state.PreviewDocument, ChrW(170), 138)
+                                        PreviewForm.AddDocument(GetMultiDocument(), _state.PreviewDocument, ChrW(170), 138)
                                         GetSessionState().SetStatus(ResourceLookup.GetText(Nothing, Nothing, 1348464060, 8))
                                         builder = Nothing
                                     Catch ex As Exception
@@ -227,7 +227,7 @@ Namespace PrintPreview
                                         ApplyPrintSettings(indexDocument)
                                         indexDocument.Body.Children.Add(_state.Context.BuildRenderArea(indexDocument))
                                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(2, 1926742479, "m"c))
-                                        PreviewForm.AddDocument2(GetMultiDocument(), indexDocument, ChrW(1011), 979)
+                                        PreviewForm.AddDocument(GetMultiDocument(), indexDocument, ChrW(1011), 979)
                                         GetSessionState().SetStatus(ResourceLookup.GetText(Nothing, Nothing, 1348464060, 8))
                                     End If
                                 End If
@@ -530,7 +530,7 @@ Namespace PrintPreview
                             ApplyPrintSettings(indexDocument)
                             indexDocument.Body.Children.Add(_state.Context.BuildRenderArea(indexDocument))
                             GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(2, 1926742479, "<"c))
-                            PreviewForm.AddDocument2(GetMultiDocument(), indexDocument, "u"c, 85)
+                            PreviewForm.AddDocument(GetMultiDocument(), indexDocument, "u"c, 85)
                             GetSessionState().SetStatus(ResourceLookup.GetText(Nothing, Nothing, 1348464050, 6))
                         End If
                     End If

@@ -403,7 +403,7 @@ Namespace PrintPreview
         ''' Managed members are disposed only when disposing is True. The view type is reset and the
         ''' style table is cleared in both cases. A second call does nothing.
         ''' </summary>
-        Protected Sub Dispose4(ByVal disposing As Boolean)
+        Protected Sub Dispose(ByVal disposing As Boolean)
             If Not mDisposed Then
                 If disposing Then
                     If mCodeRenderer IsNot Nothing Then
@@ -428,7 +428,7 @@ Namespace PrintPreview
         End Sub
 
         Friend Sub Dispose() Implements IDisposable.Dispose
-            Me.Dispose4(True)
+            Me.Dispose(True)
             TraceLogger.DisposeObject(Of Object)(Me, 374, ChrW(329))
         End Sub
 

@@ -84,7 +84,7 @@ Namespace PrintPreview
         End Sub
 
         Friend Sub Dispose() Implements IDisposable.Dispose
-            Dispose3(True)
+            Dispose(True)
             GC.SuppressFinalize(Me)
         End Sub
 #End Region 'public functions
@@ -288,7 +288,7 @@ Namespace PrintPreview
             EmitToken(ActionKind.LineBreak, OutlinePrinter.DecodeString(7, Nothing, 2027932071))
         End Sub
 
-        Protected Sub Dispose3(ByVal disposing As Boolean)
+        Protected Sub Dispose(ByVal disposing As Boolean)
             ' _context.IsActive is set after the first call, so later calls skip the scanner and
             ' it is disposed at most once.
             If Not _context.IsActive Then
