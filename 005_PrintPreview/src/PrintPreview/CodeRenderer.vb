@@ -87,7 +87,7 @@ Namespace PrintPreview
                 ' ColorKind is reset only when something was replayed. An empty list leaves it
                 ' unchanged.
                 If Lines.Count > 0 Then
-                    ColorKind = CType(0, CodeExtractor.ColorItemKind)
+                    ColorKind = CodeExtractor.ColorItemKind.None
                 End If
                 Lines.Clear()
             Catch ex As Exception
@@ -190,12 +190,12 @@ Namespace PrintPreview
                 ' Exit Sub inside the Try still returns through the same catch scope. Errors
                 ' anywhere below are reported under the current ProcStr.
                 Initialize()
-                ParseSession.ApplyLineConnection(oSourceCode, CType(1, LineConnectionType), ChrW(418), 397)
+                ParseSession.ApplyLineConnection(oSourceCode, LineConnectionType.None, ChrW(418), 397)
                 If CodeExtractor.IsEnabled Then
                     Exit Sub
                 End If
 
-                sLine = CodeExtractor.WrapText(sText, CodeExtractor.Provider.GetWrapWidth(), CType(9, TokenParser.KeyBeta))
+                sLine = CodeExtractor.WrapText(sText, CodeExtractor.Provider.GetWrapWidth(), TokenParser.KeyBeta.PlainText)
                 If Not bFromBuffer Then
                     sTrimmed = MainForm2.TrimText(sLine, ChrW(355), 332)
                     ' And binds tighter than Or, so this reads as "matches the start pattern, or
@@ -238,13 +238,13 @@ Namespace PrintPreview
                 Select Case CodeExtractor.Provider.ColorItems(CInt(ColorKind)).FontStyle
                     Case CType(2, CodeExtractor.FontStyleFlag)
                         PrintPageOutline(ColorKind, CodeOutlines, oCurrentOutline)
-                    Case CType(3, CodeExtractor.FontStyleFlag)
+                    Case CodeExtractor.FontStyleFlag.SectionBreak
                         With oSourceCode
                             FlushSource()
                         End With
                 End Select
 
-                ColorKind = CType(0, CodeExtractor.ColorItemKind)
+                ColorKind = CodeExtractor.ColorItemKind.None
                 bPrinted = False
                 ' er.Lookup is keyed by line number. A missing list or a missing key leaves no
                 ' current outline.
@@ -259,7 +259,7 @@ Namespace PrintPreview
                 End If
 
                 ' For a printable outline the line's items are collected first. The banner text is
-                ' then appended as a single kind-4 item.
+                ' then appended as a single Heading item.
                 If IsOutlinePrintable(oCurrentOutline) Then
                     sBanner = oCurrentOutline.BannerText
                     If TraceLogger2.MatchText(sBanner, SourceCodeRenderer.LookupString(1345251952, 13L, 5), 420, 463) Then
@@ -269,7 +269,7 @@ Namespace PrintPreview
                     er.Node.CollectOutlineEntries(sLine.ToCharArray(), 0, oItems, bHandled, ElementType, True, oCurrentOutline, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(oSourceCode, 904, 899), OutlineWriter2.GetIndentSize(oSourceCode, ChrW(826), 846))
                     sLine = sBanner
                     oItem.Text = sLine
-                    oItem.Kind = CType(4, CodeExtractor.CodeItemKind)
+                    oItem.Kind = CodeExtractor.CodeItemKind.Heading
                     oItem.IsLineStart = False
                     oItem.IsLineEnd = False
                     oItems.Add(oItem)
@@ -278,22 +278,22 @@ Namespace PrintPreview
                     er.Node.CollectOutlineEntries(sLine.ToCharArray(), 0, oItems, bHandled, ElementType, True, oCurrentOutline, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(oSourceCode, 29, 22), OutlineWriter2.GetIndentSize(oSourceCode, ChrW(612), 528))
                 End If
 
-                ' iItem starts at -1 and is handed to GetRenderItem on each call. Leading kind-3
-                ' items are skipped. If the first remaining item is kind 5, the line renders
+                ' iItem starts at -1 and is handed to GetRenderItem on each call. Leading Whitespace
+                ' items are skipped. If the first remaining item is a Comment, the line renders
                 ' nothing.
                 If Not CodeExtractor.Provider.Router.IsActive Then
                     iItem = -1
                     Do
                         oItem = GetRenderItem(oItems, iItem)
-                    Loop While oItem.Kind = CType(3, CodeExtractor.CodeItemKind)
-                    If oItem.Kind = CType(5, CodeExtractor.CodeItemKind) Then
+                    Loop While oItem.Kind = CodeExtractor.CodeItemKind.Whitespace
+                    If oItem.Kind = CodeExtractor.CodeItemKind.Comment Then
                         Exit Sub
                     End If
                 End If
 
                 If er.Mode IsNot Nothing AndAlso Not bPrinted AndAlso Not IsOutlinePrintable(oCurrentOutline) Then
                     bPrinted = True
-                    ParseSession.ApplyLineConnection(oSourceCode, CType(1, LineConnectionType), ChrW(197), 234)
+                    ParseSession.ApplyLineConnection(oSourceCode, LineConnectionType.None, ChrW(197), 234)
                     ' The tokens are normalized on a clone, so oItems keeps its original tokens
                     ' while the first token is checked. On a match the header's tokens are added
                     ' to oItems.
@@ -313,11 +313,11 @@ Namespace PrintPreview
                         ' set picks the connection type: locked 2, read-only 4, hidden 3.
                         TraceLogger2.SetIndentLevel(oSourceCode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(oSourceCode, 931, 936) + oOptions.Width, ChrW(711), ChrW(691))
                         If oOptions.IsLocked Then
-                            ParseSession.ApplyLineConnection(oSourceCode, CType(2, LineConnectionType), ChrW(503), 472)
+                            ParseSession.ApplyLineConnection(oSourceCode, LineConnectionType.Open, ChrW(503), 472)
                         ElseIf oOptions.IsReadOnly Then
-                            ParseSession.ApplyLineConnection(oSourceCode, CType(4, LineConnectionType), ChrW(908), 931)
+                            ParseSession.ApplyLineConnection(oSourceCode, LineConnectionType.OpenClose, ChrW(908), 931)
                         ElseIf oOptions.IsHidden Then
-                            ParseSession.ApplyLineConnection(oSourceCode, CType(3, LineConnectionType), ChrW(501), 474)
+                            ParseSession.ApplyLineConnection(oSourceCode, LineConnectionType.Close, ChrW(501), 474)
                         End If
                     End If
                 End If
@@ -336,12 +336,12 @@ Namespace PrintPreview
                 lastElement = Nothing
                 ProcStr = OutlinePrinter.DecodeString(6, Nothing, 2027932314)
                 oItem = GetRenderItem(oItems, iItem)
-                er.Style = GetStyle(CType(6, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_VISIBLE_WHITESPACE)
                 sTrimmed = oItem.Text
-                ' When the first item matches, the whole item is rendered word by word in style 31
+                ' When the first item matches, the whole item is rendered word by word in TOKEN_COMMENT
                 ' and nothing else on the line is drawn.
                 If CodeExtractor.EqualsIgnoreCase(MainForm2.ConvertToString(Tokenizer.TransformText(sTrimmed, ChrW(578), 532), 6, 33), ResourceLookup.GetString(Nothing, Nothing, 1348463360, 1)) Then
-                    er.Style = GetStyle(CType(31, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                    er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_COMMENT)
                     astrWords = oItem.Text.Split(" "c)
                     For i = 0 To astrWords.Length - 1
                         oRenderObject = CreateRenderObject(astrWords(i) & OutlinePrinter.DecodeString(4, Nothing, 2027932060), er.Style)
@@ -357,7 +357,7 @@ Namespace PrintPreview
                         ' Cases 900–902 all close the line. For locked or read-only options they
                         ' also add oOptions.Limit to the indent. The TypeOf test below behaves
                         ' like IsNot Nothing here, because TypeOf Nothing is False.
-                        Case CType(902, CodeExtractor.CodeItemKind)
+                        Case CodeExtractor.CodeItemKind.EndOfText
                             RenderOutline(oCurrentOutline)
                             If oOptions IsNot Nothing Then
                                 If oOptions.IsLocked Or oOptions.IsReadOnly Then
@@ -365,7 +365,7 @@ Namespace PrintPreview
                                 End If
                             End If
                             Exit Sub
-                        Case CType(900, CodeExtractor.CodeItemKind)
+                        Case CodeExtractor.CodeItemKind.NewLine
                             RenderOutline(oCurrentOutline)
                             If TypeOf oOptions Is ParseOptions Then
                                 If oOptions.IsLocked Or oOptions.IsReadOnly Then
@@ -373,7 +373,7 @@ Namespace PrintPreview
                                 End If
                             End If
                             Exit Sub
-                        Case CType(901, CodeExtractor.CodeItemKind)
+                        Case CodeExtractor.CodeItemKind.LineContinuation
                             RenderOutline(oCurrentOutline)
                             If TypeOf oOptions Is ParseOptions Then
                                 If oOptions.IsLocked Or oOptions.IsReadOnly Then
@@ -381,16 +381,16 @@ Namespace PrintPreview
                                 End If
                             End If
                             Exit Sub
-                        Case CType(4, CodeExtractor.CodeItemKind)
-                            er.Style = GetStyle(CType(29, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                        Case CodeExtractor.CodeItemKind.Heading
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_COLLAPSIBLE_TEXT)
                             oRenderObject = CreateRenderObject(oItem.Text, er.Style)
-                        Case CType(3, CodeExtractor.CodeItemKind)
-                            er.Style = GetStyle(CType(6, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                        Case CodeExtractor.CodeItemKind.Whitespace
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_VISIBLE_WHITESPACE)
                             oRenderObject = CreateRenderObject(oItem.Text, er.Style)
                         Case CType(20, CodeExtractor.CodeItemKind)
-                            er.Style = GetStyle(CType(114, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_TEXT)
                             oRenderObject = CreateRenderObject(oItem.Text, er.Style)
-                        Case CType(5, CodeExtractor.CodeItemKind)
+                        Case CodeExtractor.CodeItemKind.Comment
                             sComment = ResourceLookup.GetString(Nothing, Nothing, 1348464050, 6)
                             ' Markers inside a comment trigger a page break only on the last pass.
                             If bLast Then
@@ -401,7 +401,7 @@ Namespace PrintPreview
                                     ProcessOutline(oCurrentOutline, True)
                                 End If
                             End If
-                            er.Style = GetStyle(CType(31, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_COMMENT)
                             If String.Compare(oItem.Text, ResourceLookup.GetString(Nothing, Nothing, 1348464050, 6), True) <> 0 Then
                                 ' Each word is a separate render object with a separator appended,
                                 ' so the preview can wrap between words.
@@ -440,11 +440,11 @@ Namespace PrintPreview
                                         ' Alignment values other than 1–3 leave the image style's
                                         ' flow alignment unchanged.
                                         Select Case CodeExtractor.Provider.ImageSettings.Alignment
-                                            Case CType(1, CodeExtractor.ValueKind)
+                                            Case CodeExtractor.ValueKind.Left
                                                 SettingsAccess.SetFlowAlign(oImage.Style, CType(1, C1.C1Preview.FlowAlignEnum), ChrW(294), 283)
-                                            Case CType(2, CodeExtractor.ValueKind)
+                                            Case CodeExtractor.ValueKind.Center
                                                 SettingsAccess.SetFlowAlign(oImage.Style, CType(2, C1.C1Preview.FlowAlignEnum), ChrW(465), 492)
-                                            Case CType(3, CodeExtractor.ValueKind)
+                                            Case CodeExtractor.ValueKind.Right
                                                 SettingsAccess.SetFlowAlign(oImage.Style, CType(3, C1.C1Preview.FlowAlignEnum), ChrW(397), 432)
                                         End Select
                                         oArea.Children.Add(oImage)
@@ -452,43 +452,43 @@ Namespace PrintPreview
                                     End With
                                 End If
                             End If
-                        Case CType(28, CodeExtractor.CodeItemKind)
-                            er.Style = GetStyle(CType(107, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                        Case CodeExtractor.CodeItemKind.OperatorSign
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_STRING)
                             astrWords = oItem.Text.Split(" "c)
                             For i = 0 To astrWords.Length - 1
                                 oRenderObject = CreateRenderObject(astrWords(i) & OutlinePrinter.DecodeString(4, Nothing, 2027932060), er.Style)
                             Next i
-                        Case CType(24, CodeExtractor.CodeItemKind)
-                            er.Style = GetStyle(CType(73, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                        Case CodeExtractor.CodeItemKind.StringLiteral
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_NUMBER)
                             oRenderObject = CreateRenderObject(oItem.Text, er.Style)
-                        Case CType(23, CodeExtractor.CodeItemKind)
+                        Case CodeExtractor.CodeItemKind.TypeName
                             ' Neither And short-circuits, so lastElement.Text is read even when
-                            ' TryReadEntry fails. Text found in the buffer gets style 67 and no
+                            ' TryReadEntry fails. Text found in the buffer gets TOKEN_KEYWORD and no
                             ' index entry, unless the previous element matches either string.
                             ' Everything else is indexed.
                             If CodeExtractor.Buffer.TryReadEntry(oItem.Text, CType(0, TokenParser.KeyBeta)) And Not (lastElement.Text = CodeTreeForm.ReadCachedText(5, 1926742152, "B"c)) And Not (lastElement.Text = SourceCodeRenderer.LookupString(1345252751, 8L, 8)) Then
-                                er.Style = GetStyle(CType(67, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                                er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
                                 oRenderObject = CreateRenderObject(oItem.Text, er.Style)
                             Else
-                                er.Style = GetStyle(CType(66, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                                er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_IDENTIFIER)
                                 oRenderObject = CreateRenderObject(oItem.Text, er.Style)
                                 ' The index entry keeps the render object so the index can point
                                 ' at where this identifier was placed.
                                 er.Formatter.AddIndexEntry(oItem.Text, oRenderObject)
                             End If
-                        Case CType(22, CodeExtractor.CodeItemKind)
-                            er.Style = GetStyle(CType(66, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                        Case CodeExtractor.CodeItemKind.Identifier
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_IDENTIFIER)
                             oRenderObject = CreateRenderObject(oItem.Text, er.Style)
                             er.Formatter.AddIndexEntry(oItem.Text, oRenderObject)
-                        Case CType(25, CodeExtractor.CodeItemKind)
-                            er.Style = GetStyle(CType(114, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                        Case CodeExtractor.CodeItemKind.NumberLiteral
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_TEXT)
                             oRenderObject = CreateRenderObject(oItem.Text, er.Style)
-                        Case CType(29, CodeExtractor.CodeItemKind)
-                            er.Style = GetStyle(CType(114, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                        Case CodeExtractor.CodeItemKind.Directive
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_TEXT)
                             oRenderObject = CreateRenderObject(oItem.Text, er.Style)
                         ' Items whose text equals this string produce no render object.
                         Case Else
-                            er.Style = GetStyle(CType(66, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            er.Style = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_IDENTIFIER)
                             If oItem.Text <> ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2) Then
                                 oRenderObject = CreateRenderObject(oItem.Text, er.Style)
                             End If

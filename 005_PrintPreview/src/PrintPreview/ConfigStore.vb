@@ -99,9 +99,9 @@ Namespace PrintPreview
                         TryReadEntry = False
                     End If
 
-                Case CType(4, TokenParser.KeyBeta)
+                Case TokenParser.KeyBeta.CPlusPlus
                     If secondaryTable.Count = 0 Then
-                        LoadSection(CType(4, TokenParser.KeyBeta))
+                        LoadSection(TokenParser.KeyBeta.CPlusPlus)
                     End If
                     If secondaryTable.ContainsKey(lookupKey) Then
                         currentEntry = CType(secondaryTable(lookupKey), ControlHelpers)
@@ -165,7 +165,7 @@ Namespace PrintPreview
                         fileName = PrintOptionsForm.JoinStrings(fileName, CodeTreeForm.ReadCachedText(2, 1926744220, ChrW(&H9A)), "ǽ"c, 397)
                     Case CType(1, TokenParser.KeyBeta)
                         fileName = PrintOptionsForm.JoinStrings(fileName, StringDecryptor.LookupString(3, GetType(CodeExtractor.CodeElement2), 272578845), ChrW(&H32A), 858)
-                    Case CType(4, TokenParser.KeyBeta)
+                    Case TokenParser.KeyBeta.CPlusPlus
                         fileName = PrintOptionsForm.JoinStrings(fileName, TokenParser.DecodeCachedString(5, 667825446, Nothing), ChrW(&H2EC), 668)
                     Case CType(5, TokenParser.KeyBeta)
                         fileName = PrintOptionsForm.JoinStrings(fileName, OutlinePrinter.DecodeString(8, Nothing, 2027929912), "Ύ"c, 1022)
@@ -265,7 +265,7 @@ Namespace PrintPreview
                                     tables.Entries.Add(settingText, entry)
                                 Case CType(1, TokenParser.KeyBeta)
                                     primaryTable.Add(settingText, entry)
-                                Case CType(4, TokenParser.KeyBeta)
+                                Case TokenParser.KeyBeta.CPlusPlus
                                     secondaryTable.Add(settingText, entry)
                                 Case CType(5, TokenParser.KeyBeta)
                                     tables.Aliases.Add(settingText, entry)

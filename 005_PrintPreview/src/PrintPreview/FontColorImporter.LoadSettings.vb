@@ -202,7 +202,7 @@ Partial Friend NotInheritable Class FontColorImporter
 
             With CodeExtractor.Provider
                 sSection = StringDecryptor.LookupString(8, GetType(EventHub.StartHandler), 272578633)
-                .Header.Kind = CType(ParseValue(sSection, Tokenizer.ReadTableString(3, 8847505, Nothing, 2), CType(2, CodeExtractor.ValueKind), 0, 4), CodeExtractor.ValueKind)
+                .Header.Kind = CType(ParseValue(sSection, Tokenizer.ReadTableString(3, 8847505, Nothing, 2), CodeExtractor.ValueKind.Center, 0, 4), CodeExtractor.ValueKind)
                 .Header.Value = CStr(ParseValue(sSection, PreviewPresenter.LookupString(1270824568, 7, ChrW(&H88)), ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4), -1, -1))
             End With
 
@@ -234,9 +234,9 @@ Partial Friend NotInheritable Class FontColorImporter
                 .Margins.Text = CStr(ParseValue(sSection, SourceCodeRenderer.LookupString(1345250066, 15, 3), ResourceLookup.GetString(Nothing, Nothing, 1348464049, 5), -1, -1))
             End With
 
-            ApplyColorSetting(CType(2, CodeExtractor.ColorItemKind))
-            ApplyColorSetting(CType(3, CodeExtractor.ColorItemKind))
-            ApplyColorSetting(CType(1, CodeExtractor.ColorItemKind))
+            ApplyColorSetting(CodeExtractor.ColorItemKind.Type)
+            ApplyColorSetting(CodeExtractor.ColorItemKind.Namespace)
+            ApplyColorSetting(CodeExtractor.ColorItemKind.Member)
 
             With CodeExtractor.Provider
                 sSection = SourceCodeRenderer.LookupString(1345250072, 11, 6)
@@ -277,7 +277,7 @@ Partial Friend NotInheritable Class FontColorImporter
                 .Borders.LineNumberIncrement = CDec(ParseValue(sSection, PreviewPresenter.LookupString(1270824638, 6, ChrW(&HDB)), 1, 1, 100))
                 .Borders.Enabled = CBool(ParseValue(sSection, PreviewPresenter.LookupString(1270824579, 8, ChrW(&HC9)), True, -1, -1))
                 .Borders.Rounded = CBool(ParseValue(sSection, ResourceLookup.GetString(Nothing, Nothing, 1348461993, 4), False, -1, -1))
-                .Borders.Mode = CType(ParseValue(sSection, TokenParser.DecodeCachedString(3, 667826771, Nothing), CType(1, CodeExtractor.PreviewMode), 0, 5), CodeExtractor.PreviewMode)
+                .Borders.Mode = CType(ParseValue(sSection, TokenParser.DecodeCachedString(3, 667826771, Nothing), CodeExtractor.PreviewMode.Print, 0, 5), CodeExtractor.PreviewMode)
             End With
 
             With CodeExtractor.Provider

@@ -104,10 +104,10 @@ Namespace PrintPreview
                 ' instead.
                 rootNode = c.Nodes(0)
                 document = e.CodePrint
-                e.SetHeaderFooter("HEADER_TITLE", CodeExtractor.BuildReportHeader(), document.GetStyle(CType(201, S1PrintPreviewControl.S1PrintDocument.enSTYLES)), 0, False, True)
+                e.SetHeaderFooter("HEADER_TITLE", CodeExtractor.BuildReportHeader(), document.GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_PAGE_HEADER), 0, False, True)
                 document.DefaultUnit = CType(7, UnitTypeEnum)
                 document.ResolvedUnit = CType(7, UnitTypeEnum)
-                Dim tocStyle As Style = document.GetStyle(CType(203, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                Dim tocStyle As Style = document.GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_TABLE_OF_CONTENTS)
                 tocHolder.Toc = New RenderToc()
                 ' Setting both Parent and AmbientParent lets the table of contents take normal and
                 ' ambient properties from the document's table-of-contents style.

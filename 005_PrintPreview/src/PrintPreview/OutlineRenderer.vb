@@ -145,12 +145,12 @@ Public Class OutlineRenderer
             End If
         End If
 
-        ' Both render objects use style 6 and sit around the drawn line. The returned objects are
+        ' Both render objects use TOKEN_VISIBLE_WHITESPACE and sit around the drawn line. The returned objects are
         ' not kept.
-        e = CreateRenderObject(OutlinePrinter.DecodeString(8, Nothing, 2027932048), GetStyle(CType(6, S1PrintPreviewControl.S1PrintDocument.enSTYLES)))
+        e = CreateRenderObject(OutlinePrinter.DecodeString(8, Nothing, 2027932048), GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_VISIBLE_WHITESPACE))
 
         ControlHelpers.RenderLine(_renderSource, ChrW(982), ChrW(908))
-        e = CreateRenderObject("FormulaNode", GetStyle(CType(6, S1PrintPreviewControl.S1PrintDocument.enSTYLES)))
+        e = CreateRenderObject("FormulaNode", GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_VISIBLE_WHITESPACE))
 
     End Sub
 
@@ -170,7 +170,7 @@ Public Class OutlineRenderer
 
             ' Continuous numbering passes the current page. Otherwise -1 is passed.
             If CodeExtractor.Provider.PageOptions.ContinuePageNumbers Then
-                Dim lineStyle As Object = GetStyle(CType(5, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                Dim lineStyle As Object = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_LINE_NUMBER)
                 TokenParser.SetLineNumberStyle(_renderSource, CType(lineStyle, C1.C1Preview.Style), ";"c, 870)
                 Resources2.RenderSourceLine(_renderSource, CodeExtractor.CurrentPage, 444, 478)
             Else

@@ -128,7 +128,7 @@ Namespace PrintPreview
                 CodeExtractor.PageCount = savedPageCount
                 ' The pending colour kind is cleared only when something was buffered.
                 If entries.Count > 0 Then
-                    colorKind = CType(0, CodeExtractor.ColorItemKind)
+                    colorKind = CodeExtractor.ColorItemKind.None
                 End If
                 entries.Clear()
             Catch ex As Exception
@@ -200,8 +200,8 @@ Namespace PrintPreview
                 If CodeExtractor.IsEnabled Then
                     Return
                 End If
-                line = CodeExtractor.WrapText(text, CodeExtractor.Provider.GetMaxLineLength(), CType(9, TokenParser.KeyBeta))
-                state.CurrentStyle = GetStyle(CType(6, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                line = CodeExtractor.WrapText(text, CodeExtractor.Provider.GetMaxLineLength(), TokenParser.KeyBeta.PlainText)
+                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_VISIBLE_WHITESPACE)
 
                 If Not isFlushing Then
                     trimmed = MainForm2.TrimText(Of String)(line, "Ú"c, 245)
@@ -286,9 +286,9 @@ Namespace PrintPreview
 
                 ' A pending colour kind prints the page outline once and is then reset, so only
                 ' the first line after it is affected.
-                If colorKind <> CType(0, CodeExtractor.ColorItemKind) Then
+                If colorKind <> CodeExtractor.ColorItemKind.None Then
                     PrintPageOutline(colorKind, indentCount, state.OutlineNode)
-                    colorKind = CType(0, CodeExtractor.ColorItemKind)
+                    colorKind = CodeExtractor.ColorItemKind.None
                 End If
 
                 If IsOutlinePrintable(state.OutlineNode) Then
@@ -300,14 +300,14 @@ Namespace PrintPreview
                         formatter.WriteEntry(kind, chars, position, items, inComment, inString, element, forceNew, state.OutlineNode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 577, 586), OutlineWriter2.GetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, "ϡ"c, 917))
                     Else
                         ' The banner replaces the line and is padded to the line's indent. It
-                        ' becomes a single kind 4 item, so the original text is not parsed.
+                        ' becomes a single Heading item, so the original text is not parsed.
                         If indentCount > 1 Then
                             line = PrintOptionsForm.JoinStrings(Of String, String)(ProjectItemPrinter.PadText(indentCount - 1, "ǅ"c, 448), banner, "m"c, 29)
                         Else
                             line = banner
                         End If
                         item.Text = line
-                        item.Kind = CType(4, CodeExtractor.CodeItemKind)
+                        item.Kind = CodeExtractor.CodeItemKind.Heading
                         item.ContinuesComment = False
                         item.InComment = False
                         TextUtilities.AddToListIndex(Of ArrayList, Object)(items, item, "F"c, 20)
@@ -319,14 +319,14 @@ Namespace PrintPreview
                     formatter.WriteEntry(kind, chars, position, items, inComment, inString, element, forceNew, state.OutlineNode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 520, 515), OutlineWriter2.GetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, "ɫ"c, 543))
                 End If
 
-                ' When the router is inactive, a line whose first item is a comment (kind 5) is
+                ' When the router is inactive, a line whose first item is a Comment is
                 ' not drawn at all.
                 If Not CodeExtractor.Provider.Router.IsActive Then
                     index = -1
                     Do
                         item = GetRenderItem(items, index)
-                    Loop While item.Kind = CType(3, CodeExtractor.CodeItemKind)
-                    If item.Kind = CType(5, CodeExtractor.CodeItemKind) Then
+                    Loop While item.Kind = CodeExtractor.CodeItemKind.Whitespace
+                    If item.Kind = CodeExtractor.CodeItemKind.Comment Then
                         Return
                     End If
                 End If
@@ -345,10 +345,10 @@ Namespace PrintPreview
                 ' stage failed.
                 errorContext = OutlinePrinter.DecodeString(8, Nothing, 2027932308)
                 item = GetRenderItem(items, index)
-                state.CurrentStyle = GetStyle(CType(6, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_VISIBLE_WHITESPACE)
 
-                ' This loop has no exit condition. It ends only at an item of kind 900, 901 or
-                ' 902, or on an exception, so every item list must end with one of these.
+                ' This loop has no exit condition. It ends only at a NewLine, LineContinuation or
+                ' EndOfText item, or on an exception, so every item list must end with one of these.
                 Do
                     ' An item that continues a comment only keeps inComment set and draws nothing.
                     If item.ContinuesComment Then
@@ -356,38 +356,38 @@ Namespace PrintPreview
                     Else
                         inComment = item.InComment
                         Select Case item.Kind
-                            Case CType(902, CodeExtractor.CodeItemKind), CType(900, CodeExtractor.CodeItemKind), CType(901, CodeExtractor.CodeItemKind)
-                                If item.Kind = CType(900, CodeExtractor.CodeItemKind) Then
+                            Case CodeExtractor.CodeItemKind.EndOfText, CodeExtractor.CodeItemKind.NewLine, CodeExtractor.CodeItemKind.LineContinuation
+                                If item.Kind = CodeExtractor.CodeItemKind.NewLine Then
                                     RenderOutline(state.OutlineNode)
                                 End If
                                 Return
 
-                            Case CType(4, CodeExtractor.CodeItemKind)
-                                state.CurrentStyle = GetStyle(CType(200, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            Case CodeExtractor.CodeItemKind.Heading
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_OUTLINES)
                                 created = CreateRenderObject(item.Text, state.CurrentStyle)
 
-                            ' The first item is drawn in style 78 and the rest of the line in
-                            ' style 114, up to the end marker. The outer loop then moves past that
+                            ' The first item is drawn in TOKEN_PREPROCESSOR_KEYWORD and the rest of the line in
+                            ' TOKEN_TEXT, up to the end marker. The outer loop then moves past that
                             ' marker without acting on it.
-                            Case CType(26, CodeExtractor.CodeItemKind)
-                                state.CurrentStyle = GetStyle(CType(78, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            Case CodeExtractor.CodeItemKind.Preprocessor
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_PREPROCESSOR_KEYWORD)
                                 created = CreateRenderObject(item.Text, state.CurrentStyle)
-                                state.CurrentStyle = GetStyle(CType(114, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_TEXT)
                                 item = GetRenderItem(items, index)
-                                Do While Not (item.Kind = CType(900, CodeExtractor.CodeItemKind) Or item.Kind = CType(901, CodeExtractor.CodeItemKind) Or item.Kind = CType(902, CodeExtractor.CodeItemKind))
+                                Do While Not (item.Kind = CodeExtractor.CodeItemKind.NewLine Or item.Kind = CodeExtractor.CodeItemKind.LineContinuation Or item.Kind = CodeExtractor.CodeItemKind.EndOfText)
                                     created = CreateRenderObject(item.Text, state.CurrentStyle)
                                     item = GetRenderItem(items, index)
                                 Loop
                                 RenderOutline(state.OutlineNode)
 
-                            Case CType(3, CodeExtractor.CodeItemKind)
+                            Case CodeExtractor.CodeItemKind.Whitespace
                                 created = CreateRenderObject(item.Text, state.CurrentStyle)
 
-                            Case CType(13, CodeExtractor.CodeItemKind)
-                                state.CurrentStyle = GetStyle(CType(78, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            Case CodeExtractor.CodeItemKind.Keyword
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_PREPROCESSOR_KEYWORD)
                                 created = CreateRenderObject(item.Text, state.CurrentStyle)
 
-                            Case CType(5, CodeExtractor.CodeItemKind)
+                            Case CodeExtractor.CodeItemKind.Comment
                                 Dim commentText As String = ResourceLookup.GetText(Nothing, Nothing, 1348464048, 4)
                                 ' Outside the final pass, the break markers are searched for in
                                 ' the preset text rather than in the comment.
@@ -406,7 +406,7 @@ Namespace PrintPreview
                                     ParseSession.PrintPage(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 727, 672)
                                     ProcessOutline(state.OutlineNode, True)
                                 End If
-                                state.CurrentStyle = GetStyle(CType(31, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_COMMENT)
                                 If PreviewPresenter.CompareStrings(Of String, String)(item.Text, ResourceLookup.GetText(Nothing, Nothing, 1348464055, 3), True, 71, 4) <> 0 Then
                                     Dim commentChars As Char() = CharBuffer.ToChars(Of String)(item.Text, 150, 187)
                                     Dim lastChar As Integer = commentChars.Length - 1
@@ -462,11 +462,11 @@ Namespace PrintPreview
                                         ' the same number. Any other value keeps the default
                                         ' style.
                                         Select Case CodeExtractor.Provider.Settings.ImageAlignment
-                                            Case CType(1, CodeExtractor.ValueKind)
+                                            Case CodeExtractor.ValueKind.Left
                                                 SettingsAccess.SetFlowAlign(Of C1.C1Preview.Style)(My.MyComputer.GetRenderObjectStyle(Of C1.C1Preview.RenderObject)(image, 995, "ϲ"c), CType(1, C1.C1Preview.FlowAlignEnum), "e"c, 88)
-                                            Case CType(2, CodeExtractor.ValueKind)
+                                            Case CodeExtractor.ValueKind.Center
                                                 SettingsAccess.SetFlowAlign(Of C1.C1Preview.Style)(My.MyComputer.GetRenderObjectStyle(Of C1.C1Preview.RenderObject)(image, 745, "˸"c), CType(2, C1.C1Preview.FlowAlignEnum), "ͽ"c, 832)
-                                            Case CType(3, CodeExtractor.ValueKind)
+                                            Case CodeExtractor.ValueKind.Right
                                                 SettingsAccess.SetFlowAlign(Of C1.C1Preview.Style)(My.MyComputer.GetRenderObjectStyle(Of C1.C1Preview.RenderObject)(image, 387, "ƒ"c), CType(3, C1.C1Preview.FlowAlignEnum), "ô"c, 201)
                                         End Select
                                         ' The image gets its own RenderArea, so it sits in the
@@ -476,44 +476,44 @@ Namespace PrintPreview
                                     End If
                                 End If
 
-                            Case CType(28, CodeExtractor.CodeItemKind)
-                                state.CurrentStyle = GetStyle(CType(107, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            Case CodeExtractor.CodeItemKind.OperatorSign
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_STRING)
                                 created = CreateRenderObject(item.Text, state.CurrentStyle)
 
-                            Case CType(24, CodeExtractor.CodeItemKind)
-                                state.CurrentStyle = GetStyle(CType(73, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            Case CodeExtractor.CodeItemKind.StringLiteral
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_NUMBER)
                                 created = CreateRenderObject(item.Text, state.CurrentStyle)
 
-                            Case CType(23, CodeExtractor.CodeItemKind)
+                            Case CodeExtractor.CodeItemKind.TypeName
                                 ' With Option Compare Text these comparisons ignore case. A
                                 ' keyword that follows one of the two texts is drawn and indexed
                                 ' like an identifier.
                                 If CodeExtractor.Buffer.IsKeyword(item.Text, kind) And lastElement.Text <> CodeTreeForm.ReadCachedText(7, 1926742154, "K"c) And lastElement.Text <> SourceCodeRenderer.LookupString(1345252741, 0L, 2) Then
-                                    state.CurrentStyle = GetStyle(CType(67, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                                    state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
                                     created = CreateRenderObject(item.Text, state.CurrentStyle)
                                 Else
-                                    state.CurrentStyle = GetStyle(CType(66, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                                    state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_IDENTIFIER)
                                     created = CreateRenderObject(item.Text, state.CurrentStyle)
                                     indexBuilder.AddIndexEntry(item.Text, TryCast(created, C1.C1Preview.RenderObject))
                                 End If
 
                             ' Identifiers here and in the branch above go into the index. Keywords
                             ' and the other kinds do not.
-                            Case CType(22, CodeExtractor.CodeItemKind)
-                                state.CurrentStyle = GetStyle(CType(66, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            Case CodeExtractor.CodeItemKind.Identifier
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_IDENTIFIER)
                                 created = CreateRenderObject(item.Text, state.CurrentStyle)
                                 indexBuilder.AddIndexEntry(item.Text, TryCast(created, C1.C1Preview.RenderObject))
 
-                            Case CType(25, CodeExtractor.CodeItemKind)
-                                state.CurrentStyle = GetStyle(CType(74, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            Case CodeExtractor.CodeItemKind.NumberLiteral
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_OPERATOR)
                                 created = CreateRenderObject(item.Text, state.CurrentStyle)
 
-                            Case CType(29, CodeExtractor.CodeItemKind)
-                                state.CurrentStyle = GetStyle(CType(114, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                            Case CodeExtractor.CodeItemKind.Directive
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_TEXT)
                                 created = CreateRenderObject(item.Text, state.CurrentStyle)
 
                             Case Else
-                                state.CurrentStyle = GetStyle(CType(66, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                                state.CurrentStyle = GetStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_IDENTIFIER)
                                 ' Option Compare Text makes this comparison case-insensitive, and
                                 ' an item equal to the fixed text creates no render object.
                                 If item.Text <> ResourceLookup.GetText(Nothing, Nothing, 1348464052, 0) Then

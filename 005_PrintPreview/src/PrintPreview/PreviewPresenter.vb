@@ -89,35 +89,35 @@ Friend NotInheritable Class PreviewPresenter
                 Exit Sub
             End If
 
-            ParseSession.ApplyLineConnection(moSource, CType(1, BasPrintPreviewMain.LineConnectionType), ChrW(461), 482)
+            ParseSession.ApplyLineConnection(moSource, BasPrintPreviewMain.LineConnectionType.None, ChrW(461), 482)
             pos = -1
-            moStyle = GetStyle(CType(6, S1PrintDocument.enSTYLES))
+            moStyle = GetStyle(S1PrintDocument.enSTYLES.TOKEN_VISIBLE_WHITESPACE)
 
             For pos = 0 To lines.Count - 1
                 line = lines(pos)
                 Select Case line.Kind
                     Case Tokenizer.TokenKind.Comment
-                        moStyle = GetStyle(CType(40, S1PrintDocument.enSTYLES))
+                        moStyle = GetStyle(S1PrintDocument.enSTYLES.TOKEN_CSS_SELECTOR)
                         renderObj = CreateRenderObject(line.Text, moStyle)
 
                     Case Tokenizer.TokenKind.Keyword
-                        moStyle = GetStyle(CType(38, S1PrintDocument.enSTYLES))
+                        moStyle = GetStyle(S1PrintDocument.enSTYLES.TOKEN_CSS_PROPERTY_NAME)
                         renderObj = CreateRenderObject(line.Text, moStyle)
 
                     Case Tokenizer.TokenKind.StringLiteral
-                        moStyle = GetStyle(CType(39, S1PrintDocument.enSTYLES))
+                        moStyle = GetStyle(S1PrintDocument.enSTYLES.TOKEN_CSS_PROPERTY_VALUE)
                         renderObj = CreateRenderObject(line.Text, moStyle)
 
                     Case Tokenizer.TokenKind.Identifier
                         ' Identifiers render only when tracked is True; otherwise they are
                         ' skipped.
                         If tracked Then
-                            moStyle = GetStyle(CType(36, S1PrintDocument.enSTYLES))
+                            moStyle = GetStyle(S1PrintDocument.enSTYLES.TOKEN_CSS_COMMENT)
                             renderObj = CreateRenderObject(line.Text, moStyle)
                         End If
 
                     Case Tokenizer.TokenKind.Text
-                        moStyle = GetStyle(CType(6, S1PrintDocument.enSTYLES))
+                        moStyle = GetStyle(S1PrintDocument.enSTYLES.TOKEN_VISIBLE_WHITESPACE)
                         renderObj = CreateRenderObject(line.Text, moStyle)
 
                     ' A region start processes the outline before rendering it, while a region end
@@ -128,7 +128,7 @@ Friend NotInheritable Class PreviewPresenter
 
                     ' Numbers and operators share one style.
                     Case Tokenizer.TokenKind.Number, Tokenizer.TokenKind.Operator
-                        moStyle = GetStyle(CType(114, S1PrintDocument.enSTYLES))
+                        moStyle = GetStyle(S1PrintDocument.enSTYLES.TOKEN_TEXT)
                         renderObj = CreateRenderObject(line.Text, moStyle)
 
                     Case Tokenizer.TokenKind.RegionEnd

@@ -164,7 +164,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 End If
 
                 ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
-                ApplyStyle(CType(67, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                ApplyStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
                 AddAnchor(CodeExtractor.GetItemDisplayName(codCurrentProjectItem.ProjectItem), CreateRenderObject(ResourceLookup.GetString(Nothing, Nothing, 1348464050, 6)))
 
                 'print the lines in front of the procedure
@@ -231,7 +231,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
 
                 If TypeOf nodeTag.Value Is EnvDTE.ProjectItem Then
                     CodeExtractor.ActiveItem = CType(nodeTag.Value, EnvDTE.ProjectItem)
-                    ApplyStyle(CType(202, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                    ApplyStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_PROJECT_INFORMATION)
                     'iterate over elements inside code item:
                     objProjCodeElements = CodeExtractor.ActiveItem.FileCodeModel.CodeElements
                     ScanProjectItem(CodeExtractor.ActiveItem)
@@ -265,7 +265,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                 Else
                     codCurrentProjectItem = CType(nodeTag.Value, EnvDTE.CodeElement)
                     CodeExtractor.ActiveItem = codCurrentProjectItem.ProjectItem
-                    ApplyStyle(CType(202, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                    ApplyStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_PROJECT_INFORMATION)
                     ScanProjectItem(CodeExtractor.ActiveItem)
                     PrintCodeElementLines(codCurrentProjectItem, firstprocline, lastprocline)
                     codesnippet = codCurrentProjectItem.StartPoint.CreateEditPoint().GetLines(firstprocline, lastprocline)

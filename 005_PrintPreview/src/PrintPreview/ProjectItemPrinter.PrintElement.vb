@@ -188,7 +188,7 @@ Namespace PrintPreview
                                 objRender = StyleRegistry.GetLastRenderObject(_renderSource, 539, 589)
                             End If
 
-                            ApplyStyle(CType(67, S1PrintDocument.enSTYLES))
+                            ApplyStyle(S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
                             AddAnchor(objMember.Signature, objRender)
                             Select Case enuKind
                                 Case vsCMElement.vsCMElementNamespace

@@ -66,7 +66,7 @@ Write_All_Lines:
             My.MyApplication.SetIndentSize(Of S1RenderSourceCode)(_renderSource, CodeExtractor.Provider.GetIndentSize(), 750, ChrW(727))
 
             ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
-            ApplyStyle(CType(67, S1PrintDocument.enSTYLES))
+            ApplyStyle(S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
 
             AddAnchor(CodeExtractor.GetItemDisplayName(c), CreateRenderObject(ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4)))
 
@@ -166,7 +166,7 @@ Write_All_Lines:
             My.MyApplication.SetIndentSize(Of S1RenderSourceCode)(_renderSource, CodeExtractor.Provider.GetTabSize(), 196, ChrW(253))
 
             ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
-            ApplyStyle(CType(67, S1PrintDocument.enSTYLES))
+            ApplyStyle(S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
 
             AddAnchor(CodeExtractor.GetItemDisplayName(c), CreateRenderObject(ResourceLookup.GetString(Nothing, Nothing, 1348464049, 5)))
 

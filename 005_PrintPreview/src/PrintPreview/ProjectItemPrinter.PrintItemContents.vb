@@ -69,7 +69,7 @@ Namespace PrintPreview
                 My.MyApplication.SetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(_renderSource, CodeExtractor.Provider.GetTextTabSize(), 353, ChrW(344))
 
                 ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
-                Me.ApplyStyle(CType(67, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                Me.ApplyStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
 
                 AddAnchor(CodeExtractor.GetItemDisplayName(c), CreateRenderObject(ResourceLookup.GetString(Nothing, Nothing, 1348464055, 3)))
 
@@ -216,7 +216,7 @@ Namespace PrintPreview
                 PrepareRenderAreas(_state.PreviewDocument, _previewControl, _renderArea, _renderSource)
 
                 ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
-                Me.ApplyStyle(CType(67, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                Me.ApplyStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
 
                 AddAnchor(CodeExtractor.GetItemDisplayName(c), CreateRenderObject(ResourceLookup.GetString(Nothing, Nothing, 1348464052, 0)))
 

@@ -98,7 +98,7 @@ Namespace PrintPreview
                         ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
                         PopulateDocumentInfo(VBPItem.Document, _renderCache)
 
-                        ApplyStyle(CType(67, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                        ApplyStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
                         BuildTreeNodes()
                         CodeExtractor.ProjectKindName = CodeExtractor.GetItemLanguage(VBPItem)
                         ' The first matching language wins, so a file that matches none keeps the
@@ -125,7 +125,7 @@ Namespace PrintPreview
                         ' finished document is then handed to the multi-document view.
                         _state.PreviewDocument.Body.Children.Add(_renderArea)
                         GetMultiDocument().AddDocument(_state.PreviewDocument)
-                        GetSessionState().SetLogLevel(CType(1, CodeExtractor.LogLevel))
+                        GetSessionState().SetLogLevel(CodeExtractor.LogLevel.Info)
                     Catch ex As Exception
                         MsgBox(StringDecryptor.LookupString(0, GetType(CheckableTreeView.HitTestInfo), 272576557), MsgBoxStyle.Exclamation, Nothing)
                         Return True
@@ -185,7 +185,7 @@ Namespace PrintPreview
                 ApplyHeaderFooter(_renderArea, CodeExtractor.BuildReportFooter(), CodeExtractor.BuildReportHeader(), 0, False, True)
                 ScanProjectItem(CodeExtractor.ActiveItem)
 
-                ApplyStyle(CType(67, S1PrintPreviewControl.S1PrintDocument.enSTYLES))
+                ApplyStyle(S1PrintPreviewControl.S1PrintDocument.enSTYLES.TOKEN_KEYWORD)
                 AddAnchor(CodeExtractor.GetItemDisplayName(CodeExtractor.ActiveItem), CreateRenderObject(ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8)))
 
                 colKeys = Nothing
@@ -212,7 +212,7 @@ Namespace PrintPreview
                     For intLine = 0 To arrLines.Length - 1
                         CodeExtractor.PageCount += 1
                         CodeExtractor.CurrentPage = CodeExtractor.PageCount
-                        strLine = CodeExtractor.WrapText(arrLines(intLine), 0, CType(9, TokenParser.KeyBeta)) & OutlinePrinter.DecodeString(5, Nothing, 2027932069)
+                        strLine = CodeExtractor.WrapText(arrLines(intLine), 0, TokenParser.KeyBeta.PlainText) & OutlinePrinter.DecodeString(5, Nothing, 2027932069)
                         strLine = NormalizeText(strLine)
                         ' The first matching project kind decides how the line is rendered. A line
                         ' in a project that matches none of these kinds is still counted but is
@@ -236,7 +236,7 @@ Namespace PrintPreview
                 BuildStyledTable(_state.PreviewDocument)
                 _state.PreviewDocument.Body.Children.Add(_renderArea)
                 GetMultiDocument().AddDocument(_state.PreviewDocument)
-                GetSessionState().SetLogLevel(CType(1, CodeExtractor.LogLevel))
+                GetSessionState().SetLogLevel(CodeExtractor.LogLevel.Info)
             Catch ex As Exception
                 CodeExtractor.ShowError(ex, strProcName)
             End Try

@@ -75,8 +75,8 @@ Partial Friend Class SourceCodeRenderer
 
             If CodeExtractor.IsEnabled Then Exit Sub
 
-            text = CodeExtractor.WrapText(Line, CodeExtractor.Provider.TabSize(), CType(9, TokenParser.KeyBeta))
-            m_Context.CurrentStyle = GetStyle(CType(6, enSTYLES))
+            text = CodeExtractor.WrapText(Line, CodeExtractor.Provider.TabSize(), TokenParser.KeyBeta.PlainText)
+            m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_VISIBLE_WHITESPACE)
 
             If Not IsMember Then
                 trimmed = MainForm2.TrimText(text, ChrW(1007), 960)
@@ -136,9 +136,9 @@ Partial Friend Class SourceCodeRenderer
                 End If
             End If
 
-            If TableType <> CType(0, CodeExtractor.ColorItemKind) Then
+            If TableType <> CodeExtractor.ColorItemKind.None Then
                 PrintPageOutline(TableType, m_Context.Level, m_Outline)
-                TableType = CType(0, CodeExtractor.ColorItemKind)
+                TableType = CodeExtractor.ColorItemKind.None
             End If
 
             If IsOutlinePrintable(m_Outline) Then
@@ -158,7 +158,7 @@ Partial Friend Class SourceCodeRenderer
                 End If
 
                 item.SetText(text)
-                item.SetKind(CType(4, CodeExtractor.CodeItemKind))
+                item.SetKind(CodeExtractor.CodeItemKind.Heading)
                 item.SetFlag(False)
                 item.SetMarked(False)
                 TextUtilities.AddToListIndex(items, item, ChrW(510), 428)
@@ -191,7 +191,7 @@ Partial Friend Class SourceCodeRenderer
 
             If m_Context.Session IsNot Nothing AndAlso Not hasConnection AndAlso Not IsOutlinePrintable(m_Outline) Then
                 hasConnection = True
-                ParseSession.ApplyLineConnection(m_RenderSource, CType(1, LineConnectionType), ChrW(660), 699)
+                ParseSession.ApplyLineConnection(m_RenderSource, LineConnectionType.None, ChrW(660), 699)
                 If OutlineBuilder.ContainsSortedKey(m_Context.CodeLines, CObj(CodeExtractor.PageCount), 462, 386) Then
                     Obfuscation = True
                 End If
@@ -200,12 +200,12 @@ Partial Friend Class SourceCodeRenderer
 
                 If DirectCast(options, ParseOptions) IsNot Nothing Then
                     If DirectCast(options, ParseOptions).IsLocked Then
-                        ParseSession.ApplyLineConnection(m_RenderSource, CType(2, LineConnectionType), ChrW(906), 933)
+                        ParseSession.ApplyLineConnection(m_RenderSource, LineConnectionType.Open, ChrW(906), 933)
                     ElseIf DirectCast(options, ParseOptions).IsReadOnly Then
-                        ParseSession.ApplyLineConnection(m_RenderSource, CType(4, LineConnectionType), ChrW(613), 586)
+                        ParseSession.ApplyLineConnection(m_RenderSource, LineConnectionType.OpenClose, ChrW(613), 586)
                         TraceLogger2.SetIndentLevel(m_RenderSource, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(m_RenderSource, 675, 680) - 1, ChrW(507), ChrW(399))
                     ElseIf DirectCast(options, ParseOptions).IsHidden Then
-                        ParseSession.ApplyLineConnection(m_RenderSource, CType(3, LineConnectionType), ChrW(1005), 962)
+                        ParseSession.ApplyLineConnection(m_RenderSource, LineConnectionType.Close, ChrW(1005), 962)
                         TraceLogger2.SetIndentLevel(m_RenderSource, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(m_RenderSource, 729, 722) - 1, ChrW(693), ChrW(705))
                     End If
                 End If
@@ -223,7 +223,7 @@ Partial Friend Class SourceCodeRenderer
             If PreviewPresenter.CompareStrings(firstText, ResourceLookup.GetString(Nothing, Nothing, 1348464017, 7), True, 838, 773) = 0 OrElse PreviewPresenter.CompareStrings(firstText, ResourceLookup.GetString(Nothing, Nothing, 1348464012, 3), True, 746, 681) = 0 Then
                 OutlineWriter2.SetIndentLeft(m_RenderSource, True, ChrW(949), 996)
             End If
-            m_Context.CurrentStyle = GetStyle(CType(6, enSTYLES))
+            m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_VISIBLE_WHITESPACE)
 
             endOfLine = False
             Do
@@ -246,13 +246,13 @@ Partial Friend Class SourceCodeRenderer
                         endOfLine = True
 
                     Case 4
-                        m_Context.CurrentStyle = GetStyle(CType(200, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_OUTLINES)
                         renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
 
                     Case 26
-                        m_Context.CurrentStyle = GetStyle(CType(78, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_PREPROCESSOR_KEYWORD)
                         renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
-                        m_Context.CurrentStyle = GetStyle(CType(114, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_TEXT)
 
                         item = GetRenderItem(items, itemIndex)
                         If CInt(item.GetKind()) = 900 Or CInt(item.GetKind()) = 901 Or CInt(item.GetKind()) = 902 Then
@@ -263,7 +263,7 @@ Partial Friend Class SourceCodeRenderer
                         End If
 
                     Case 22
-                        m_Context.CurrentStyle = GetStyle(CType(66, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_IDENTIFIER)
                         renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
                         m_Context.IndexBuilder.AddIndexEntry(item.GetText(), TryCast(renderObject, RenderObject))
 
@@ -271,7 +271,7 @@ Partial Friend Class SourceCodeRenderer
                         renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
 
                     Case 13
-                        m_Context.CurrentStyle = GetStyle(CType(78, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_PREPROCESSOR_KEYWORD)
                         renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
 
                     Case 5
@@ -291,7 +291,7 @@ Partial Friend Class SourceCodeRenderer
                                 ProcessOutline(m_Outline, True)
                             End If
 
-                            m_Context.CurrentStyle = GetStyle(CType(31, enSTYLES))
+                            m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_COMMENT)
 
                             If PreviewPresenter.CompareStrings(item.GetText(), ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4), True, 1018, 953) <> 0 Then
                                 commentChars = CharBuffer.ToChars(item.GetText(), 280, 309)
@@ -363,33 +363,33 @@ Partial Friend Class SourceCodeRenderer
                         End If
 
                     Case 28
-                        m_Context.CurrentStyle = GetStyle(CType(107, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_STRING)
                         renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
 
                     Case 24
-                        m_Context.CurrentStyle = GetStyle(CType(73, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_NUMBER)
                         renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
 
                     Case 23
                         If CodeExtractor.Buffer.IsKnownIdentifier(item.GetText(), Scope) And m_LastElement.GetText() <> CodeTreeForm.ReadCachedText(0, 1926742157, "?"c) And m_LastElement.GetText() <> LookupString(1345252743, 9L, 0) Then
-                            m_Context.CurrentStyle = GetStyle(CType(67, enSTYLES))
+                            m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_KEYWORD)
                             renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
                         Else
-                            m_Context.CurrentStyle = GetStyle(CType(66, enSTYLES))
+                            m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_IDENTIFIER)
                             renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
                             m_Context.IndexBuilder.AddIndexEntry(item.GetText(), TryCast(renderObject, RenderObject))
                         End If
 
                     Case 25
-                        m_Context.CurrentStyle = GetStyle(CType(74, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_OPERATOR)
                         renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
 
                     Case 29
-                        m_Context.CurrentStyle = GetStyle(CType(114, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_TEXT)
                         renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
 
                     Case Else
-                        m_Context.CurrentStyle = GetStyle(CType(66, enSTYLES))
+                        m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_IDENTIFIER)
                         If item.GetText() <> ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4) Then
                             renderObject = CreateRenderObject(item.GetText(), m_Context.CurrentStyle)
                         End If

@@ -132,7 +132,7 @@ Partial Friend NotInheritable Class SourceCodeRenderer
 
             CodeExtractor.PageCount = savedPage
             If Reader.Count > 0 Then
-                Level = CType(0, CodeExtractor.ColorItemKind)
+                Level = CodeExtractor.ColorItemKind.None
             End If
             Reader.Clear()
         Catch ex As Exception

@@ -150,7 +150,7 @@ Namespace PrintPreview
                     _hasOutlines = False
                 End If
 
-                ParseSession.ApplyLineConnection(Of S1RenderSourceCode)(mSource, CType(1, BasPrintPreviewMain.LineConnectionType), ChrW(954), 917)
+                ParseSession.ApplyLineConnection(Of S1RenderSourceCode)(mSource, BasPrintPreviewMain.LineConnectionType.None, ChrW(954), 917)
 
                 For index = 0 To tokens.Count - 1
                     token = tokens(index)
