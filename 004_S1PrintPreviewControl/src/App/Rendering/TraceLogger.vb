@@ -30,6 +30,7 @@ Friend NotInheritable Class TraceLogger
         ' Nothing reaches the file while the switch is off, but lastMessage is still recorded, so
         ' it always holds the latest message.
         If switchSettings.DebugSwitch.Enabled Then
+            IO.Directory.CreateDirectory(IO.Path.GetTempPath() & My.Application.Info.AssemblyName)
             listener.WriteLine(CStr(Now) & "ႳႩ.ႰႲ.Ⴀ: " & switchSettings.Title & ".ႠႨ= '" & switchSettings.Caption & "', Ⴄ: '" & message)
         End If
     End Sub
