@@ -268,7 +268,7 @@ Public Class S1PrintDocument
 
                 ' This runs after the background is resolved, so a white background also prints as
                 ' transparent.
-                If objC1Style.BackColor = Color.White Then
+                If objC1Style.BackColor.ToArgb() = Color.White.ToArgb() Then
 
                     objC1Style.BackColor = Color.Transparent
                 End If
