@@ -216,13 +216,17 @@ Friend NotInheritable Class MainForm
 
     ''' <summary>
     ''' This also handles AfterCheck, so it runs alongside TreeView1_AfterCheck_1 for every check
-    ''' change. It pushes the node's state to its children and then puts the node's own state back.
+    ''' change. For a change made by the user, it pushes the node's state to its children and then
+    ''' puts the node's own state back.
     ''' </summary>
     Public Sub OnBeforeCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles NodeTree.AfterCheck
         Dim errorText As String = ""
         Dim wasChecked As Boolean
 
         Try
+            If e.Action = System.Windows.Forms.TreeViewAction.Unknown Then
+                Exit Sub
+            End If
             wasChecked = e.Node.Checked
             CheckChildNodes(e.Node, e.Node.Checked)
             e.Node.Checked = wasChecked
