@@ -17,6 +17,8 @@ Namespace PrintPreview
             Try
                 CodeExtractor.DiagnosticLog.Write(TokenParser.DecodeCachedString(0, 667825045, Nothing), StringDecryptor.LookupString(2, GetType(GenericHelpers), 272578377), ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8))
                 Dim skip As Boolean = False
+                Dim subProjectPrinted As Boolean = False
+                Dim itemsWalked As Boolean = False
                 ' The same flag ends the element loop below and suppresses the index and child
                 ' walk. When it is already set on entry, nothing for this item or its children is
                 ' printed.
@@ -268,6 +270,7 @@ Namespace PrintPreview
                                 ' Errors from it are swallowed so this item still prints.
                                 If c.Kind = SourceCodeRenderer.LookupString(1345251679, 5L, 6) Then
                                     If c.SubProject IsNot Nothing Then
+                                        subProjectPrinted = True
                                         Try
                                             CodeExtractor.DiagnosticLog.Write(TokenParser.DecodeCachedString(2, 667825765, Nothing))
                                             PrintProject(c.SubProject)
@@ -342,6 +345,7 @@ Namespace PrintPreview
                                         GetSessionState().SetStatus(ResourceLookup.GetString(Nothing, Nothing, 1348464054, 2))
                                     End If
                                     If c.ProjectItems IsNot Nothing Then
+                                        itemsWalked = True
                                         ProcessProjectItems(c.ContainingProject, c.ProjectItems)
                                     End If
                                 End If
@@ -358,8 +362,8 @@ Namespace PrintPreview
                 ' are still visited. A sub-project is walked as a project, anything else through
                 ' its child items.
                 If c.SubProject IsNot Nothing Then
-                    PrintProject(c.SubProject)
-                Else
+                    If Not subProjectPrinted Then PrintProject(c.SubProject)
+                ElseIf Not itemsWalked Then
                     ProcessProjectItems(c.ContainingProject, c.ProjectItems)
                 End If
             Catch ex As Exception
