@@ -223,6 +223,7 @@ Friend NotInheritable Class CheckableTreeView
         If Not node Is Nothing Then
             e.Cancel = True
         End If
+        MyBase.OnBeforeExpand(e)
     End Sub
 
     Protected Overrides Sub OnBeforeCollapse(ByVal e As System.Windows.Forms.TreeViewCancelEventArgs)
@@ -232,6 +233,7 @@ Friend NotInheritable Class CheckableTreeView
         If Not node Is Nothing Then
             e.Cancel = True
         End If
+        MyBase.OnBeforeCollapse(e)
     End Sub
 #End Region
 
