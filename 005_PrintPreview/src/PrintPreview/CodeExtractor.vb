@@ -2255,11 +2255,11 @@ Namespace PrintPreview
 
         ''' <summary>
         ''' found and kind reflect the last regex match, because every match overwrites them. With
-        ''' no matches at all, this returns True and kind stays vsCMElementOther.
+        ''' no matches at all, this returns False and kind stays vsCMElementOther.
         ''' </summary>
         Friend Function TryParseElementKind(ByVal line As String, ByRef kind As EnvDTE.vsCMElement) As Boolean
             Dim matches As System.Text.RegularExpressions.MatchCollection = ControlHelpers.MatchPattern(line, TokenParser.DecodeCachedString(0, 667824992, Nothing), System.Text.RegularExpressions.RegexOptions.IgnoreCase, ChrW(186), 182)
-            Dim found As Boolean = True
+            Dim found As Boolean = False
 
             kind = EnvDTE.vsCMElement.vsCMElementOther
 
