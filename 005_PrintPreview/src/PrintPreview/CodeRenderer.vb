@@ -135,6 +135,7 @@ Namespace PrintPreview
                         sText = astr(1) & OutlinePrinter.DecodeString(8, Nothing, 2027932072)
                         ' bHeader is True, so EmitRow resolves options against the joined header
                         ' rather than a single line.
+                        iIndent = i
                         EmitRow(sText, ElementType, sHeader, False, True, False, True, True, iIndent = 0, ColorKind, bLast)
                     Next i
                 End If
@@ -428,7 +429,6 @@ Namespace PrintPreview
                                 ElseIf String.Compare(CodeExtractor.Provider.ImageSettings.Folder, ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4), True) <> 0 Then
                                     sImage = CodeExtractor.Provider.ImageSettings.Folder & OutlinePrinter.DecodeString(2, sText, 2027932062) & sImage
                                 End If
-                                oRenderObject = CreateRenderObject(oItem.Text, er.Style)
                                 If MainForm2.FileExists(sImage, 928, ChrW(937)) Then
                                     ' Pending text is flushed first so the image lands after it in
                                     ' the render area.
