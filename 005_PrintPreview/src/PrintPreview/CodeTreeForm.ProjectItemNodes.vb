@@ -80,7 +80,7 @@ Namespace PrintPreview
                         ' Array.BinarySearch expects ResourceNames to be sorted under the default
                         ' comparer. Opening the window is best-effort, and failures are ignored.
                         If item.Kind = "" And Not item.IsOpen("") Then
-                            If Array.BinarySearch(CodeExtractor.ResourceNames, fileName) > 0 Then
+                            If Array.BinarySearch(CodeExtractor.ResourceNames, fileName) >= 0 Then
                                 Dim itemWindow As Window = item.Open("")
                             End If
                         End If
@@ -295,6 +295,7 @@ Namespace PrintPreview
                                     AddProjectItems(parentNode, project, item.ProjectItems, loadChildren)
                                 End If
                             Catch ex As Exception
+                                CodeExtractor.ShowError(ex, errorContext)
                             End Try
                         End If
                     End If
