@@ -273,7 +273,7 @@ Namespace PrintPreview
                                     tables.Indexes.Add(settingText, entry)
                             End Select
                         Catch ex As Exception
-                            Debugger.Break()
+                            If Debugger.IsAttached Then Debugger.Break()
                         End Try
                     Next
 
