@@ -296,8 +296,12 @@ Namespace PrintPreview
             Me.Tips.ShowAlways = True
             ' Replaces the tree control outright, so the panel is cleared and the tooltip is
             ' attached to the new control.
+            Dim oldTV As CheckableTreeView = Me.myTV
             Me.myTV = myFrm.BuildTree(CodeExtractor.HostInstance.Solution, True)
             Me.ContentPanel.Controls.Clear()
+            If oldTV IsNot Nothing AndAlso oldTV IsNot Me.myTV Then
+                oldTV.Dispose()
+            End If
             Me.ContentPanel.Controls.Add(Me.myTV)
 
             Me.myTV.Dock = System.Windows.Forms.DockStyle.Fill
