@@ -57,7 +57,7 @@ Namespace PrintPreview
             ' Each element was followed by the suffix, so the last one is trimmed. For example, a
             ' and b with ", " end in "a, b, " and become "a, b". An empty suffix leaves the text
             ' as is.
-            result = CStr(IIf(Right(result, OutlinePrinter.CountChars(Of String)(suffix, 462, 494)) = suffix, Left(result, Len(result) - Len(suffix)), result))
+            result = CStr(If(Right(result, OutlinePrinter.CountChars(Of String)(suffix, 462, 494)) = suffix, Left(result, Len(result) - Len(suffix)), result))
             RemoveSuffix = result
         End Function
 
