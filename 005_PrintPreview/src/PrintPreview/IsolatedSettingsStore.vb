@@ -114,12 +114,12 @@ Namespace PrintPreview
                 ' disk path.
                 storePath = Path.Combine(basePath, Path.GetFileName(fileName))
                 CodeExtractor.Logger.WriteLogFile(String.Format(OutlinePrinter.DecodeString(4, fileName, 2027929969), fileName))
-                ' The target is opened with FileMode.Create before the source is parsed. A Load
-                ' that fails therefore still leaves an existing copy truncated.
-                stream = New IsolatedStorageFileStream(storePath, FileMode.Create, FileAccess.Write, store)
+                ' The target is opened with FileMode.Create only after the source is parsed. A
+                ' Load that fails therefore leaves an existing copy untouched.
                 document = New XmlDocument()
                 CodeExtractor.Logger.WriteLogFile(String.Format(StringDecryptor.LookupString(4, GetType(CodeExtractor.StringKey), 272578925), fileName))
                 document.Load(fileName)
+                stream = New IsolatedStorageFileStream(storePath, FileMode.Create, FileAccess.Write, store)
                 CodeExtractor.Logger.WriteLogFile(String.Format(PreviewPresenter.LookupString(1270824146, 7, "°"c), fileName))
                 document.Save(stream)
                 stream.Close()
@@ -146,10 +146,10 @@ Namespace PrintPreview
                 End If
                 storePath = Path.Combine(basePath, Path.GetFileName(targetName))
                 CodeExtractor.Logger.WriteLogFile(String.Format(OutlinePrinter.DecodeString(0, targetName, 2027929973), sourceFile))
-                stream = New IsolatedStorageFileStream(storePath, FileMode.Create, FileAccess.Write, store)
                 document = New XmlDocument()
                 CodeExtractor.Logger.WriteLogFile(String.Format(StringDecryptor.LookupString(1, GetType(TypeMarker), 272578920), sourceFile))
                 document.Load(sourceFile)
+                stream = New IsolatedStorageFileStream(storePath, FileMode.Create, FileAccess.Write, store)
                 CodeExtractor.Logger.WriteLogFile(String.Format(PreviewPresenter.LookupString(1270824150, 3, "y"c), sourceFile))
                 document.Save(stream)
                 TryCast(stream, IsolatedStorageFileStream).Close()
@@ -190,6 +190,8 @@ Namespace PrintPreview
                         stream.Close()
                         stream.Dispose()
                     Catch ex As Exception
+                        If stream IsNot Nothing Then stream.Dispose()
+                        stream = Nothing
                         saved = False
                         attempt += 1
                         Threading.Thread.Sleep(1000)
@@ -262,6 +264,7 @@ Namespace PrintPreview
                 parentNode.AppendChild(importedNode)
                 sourceDocument = Nothing
             Catch ex As Exception
+                If stream IsNot Nothing Then stream.Dispose()
                 CodeExtractor.ShowError(ex, procName)
             End Try
         End Sub
