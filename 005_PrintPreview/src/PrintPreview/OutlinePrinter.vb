@@ -125,7 +125,8 @@ Namespace PrintPreview
                                 current = CStr(scanner.Read())
                                 buffer.Append(current)
                                 ' The closing sequence is two characters long. The first one alone
-                                ' does not end the comment, but it is kept as comment text.
+                                ' does not end the comment, but it is kept as comment text. The
+                                ' next character is left for the next pass of the loop.
                                 If CStr(scanner.Peek()) = TokenParser.DecodeCachedString(6, 667825426, Nothing) Then
                                     current = CStr(scanner.Read())
                                     buffer.Append(current)
@@ -134,11 +135,6 @@ Namespace PrintPreview
                                     ' normal tokens after the comment close on the same line.
                                     inBlockComment = False
                                     Exit Do
-                                Else
-                                    ' The peeked character is consumed as comment text whether or
-                                    ' not it completed the closing sequence.
-                                    current = CStr(scanner.Read())
-                                    buffer.Append(current)
                                 End If
                             Case Else
                                 current = CStr(scanner.Read())
@@ -304,7 +300,7 @@ Namespace PrintPreview
                             buffer = New StringBuilder
                             current = CStr(scanner.Read())
                             buffer.Append(current)
-                            current = CStr(scanner.Read())
+                            current = CStr(scanner.Peek())
                             If current = ResourceLookup.GetString(Nothing, Nothing, 1348463268, 3) Then
                                 isHex = True
                                 current = CStr(scanner.Read())
@@ -401,9 +397,6 @@ Namespace PrintPreview
                                                 items.Add(New CodeExtractor.CodeElement2(CodeExtractor.CodeItemKind.Comment, buffer.ToString(), isCode, inAttribute))
                                                 inBlockComment = False
                                                 Exit Do
-                                            Else
-                                                current = CStr(scanner.Read())
-                                                buffer.Append(current)
                                             End If
                                         Case Else
                                             current = CStr(scanner.Read())
