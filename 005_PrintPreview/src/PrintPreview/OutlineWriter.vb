@@ -415,10 +415,11 @@ Namespace PrintPreview
 							token = state.Source.Read()
 							sb.Append(token)
 							entries.Add(New CodeExtractor.CodeElement2(CodeExtractor.CodeItemKind.Operator, sb.ToString(), printable, state.Finished))
-							token = state.Source.Read()
-							' The character read just above begins the comment text only when this
-							' test holds.
-							If state.Source.StartsWithNext(ResourceLookup.GetString(Nothing, Nothing, 1348463362, 3)) Then
+							token = state.Source.Peek()
+							' The character peeked just above is read and begins the comment text
+							' only when it and the text after it pass this test.
+							If state.Source.StartsWithNext(token & ResourceLookup.GetString(Nothing, Nothing, 1348463362, 3)) Then
+								token = state.Source.Read()
 								sb = New StringBuilder
 								sb.Append(token)
 								Do
