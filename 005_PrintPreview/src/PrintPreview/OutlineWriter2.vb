@@ -350,7 +350,7 @@ Namespace PrintPreview
                                 builder = New StringBuilder()
                                 text = CStr(data.Scanner.Read())
                                 builder.Append(text)
-                                text = CStr(data.Scanner.Read())
+                                text = CStr(data.Scanner.Peek())
                                 If text = ResourceLookup.GetString(Nothing, Nothing, 1348463279, 8) Then
                                     isHex = True
                                     text = CStr(data.Scanner.Read())
