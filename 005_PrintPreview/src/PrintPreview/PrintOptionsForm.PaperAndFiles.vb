@@ -154,9 +154,9 @@ Partial Friend NotInheritable Class PrintOptionsForm
                 Next
             End If
 
-            ' Paper sizes are listed only when more than one printer is in the list. With zero or
-            ' one printer the paper list is left as it was.
-            If Me.GetPrinterCombo().Items.Count > 1 Then
+            ' Paper sizes are listed only when at least one printer is in the list. With no
+            ' printer the paper list is left as it was.
+            If Me.GetPrinterCombo().Items.Count > 0 Then
                 ' Cleared first so sizes from an earlier printer are not mixed with the new ones.
                 Me.GetPaperSizeCombo().Items.Clear()
 
