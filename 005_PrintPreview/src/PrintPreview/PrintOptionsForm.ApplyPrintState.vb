@@ -15,6 +15,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
         Dim f As clsFont
         Dim sValue As String
         Dim idx As Integer
+        Dim bOwnsFlag As Boolean
         Dim sProc As String = ResourceLookup.GetString(Nothing, Nothing, 1348464049, 5)
 
         Try
@@ -24,6 +25,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             If CodeExtractor.IsSingleFile Then Exit Sub
 
             CodeExtractor.IsSingleFile = True
+            bOwnsFlag = True
             f = PagePreviewRenderer.GetClipFont(CodeExtractor.Provider.Fonts, fontName, ChrW(&H20D), 583)
 
             sValue = PageBuilder.NormalizeText(PagePreviewRenderer.GetFontProperty(f, ChrW(&HD2), ChrW(&H87)), 411, 415)
@@ -74,6 +76,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             End If
         Catch ex As Exception
             ' Errors are reported under sProc instead of being rethrown.
+            If bOwnsFlag Then CodeExtractor.IsSingleFile = False
             CodeExtractor.ShowError(ex, sProc)
         End Try
     End Sub
