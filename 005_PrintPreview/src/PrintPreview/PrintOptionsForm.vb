@@ -46,7 +46,7 @@ Namespace PrintPreview
             If (e.State And DrawItemState.Selected) <> 0 Then
                 e.Graphics.DrawRectangle(highlightPen, rect)
             Else
-                e.Graphics.DrawRectangle(New Pen(Color.White), rect)
+                e.Graphics.DrawRectangle(Pens.White, rect)
             End If
 
             rect.Inflate(-4, -4)
@@ -56,6 +56,8 @@ Namespace PrintPreview
             y2 = y1
             e.Graphics.DrawLine(linePen, x1, y1, x2, y2)
             e.DrawFocusRectangle()
+            highlightPen.Dispose()
+            linePen.Dispose()
 
         End Sub
 
@@ -183,7 +185,7 @@ Namespace PrintPreview
             If (e.State And DrawItemState.Selected) <> 0 Then
                 e.Graphics.DrawRectangle(highlightPen, rect)
             Else
-                e.Graphics.DrawRectangle(New Pen(Color.White), rect)
+                e.Graphics.DrawRectangle(Pens.White, rect)
             End If
 
             rect.Inflate(-4, -4)
@@ -193,6 +195,8 @@ Namespace PrintPreview
             y2 = y1
             e.Graphics.DrawLine(linePen, x1, y1, x2, y2)
             e.DrawFocusRectangle()
+            highlightPen.Dispose()
+            linePen.Dispose()
 
         End Sub
 
