@@ -99,15 +99,14 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                                         fname = Path.Combine(proj_file_var, fname)
                                         ' Files that exist on disk go to _pageHandles and missing
                                         ' ones to _imageCache, both keyed by full path. A file
-                                        ' listed twice makes Hashtable.Add throw, which the
-                                        ' general Catch reports, and the remaining lines are not
-                                        ' read.
+                                        ' listed twice keeps a single entry and the remaining
+                                        ' lines are still read.
                                         If File.Exists(fname) Then
                                             CodeExtractor.Logger.Write("" & fname & "")
-                                            _pageHandles.Add(fname, fname)
+                                            _pageHandles(fname) = fname
                                         Else
                                             CodeExtractor.Logger.Write("" & fname & "")
-                                            _imageCache.Add(fname, fname)
+                                            _imageCache(fname) = fname
                                         End If
                                     Next cntr
                                 End If
