@@ -173,7 +173,7 @@ Namespace PrintPreview
                     PreviewPresenter.SetMarkupProcessing(Of S1PrintPreviewControl.S1RenderSourceCode)(_renderSource, True, ChrW(147), 128)
 
                     'read the text from the open document
-                    textDocument = CType(c.Document.Object(SourceCodeRenderer.LookupString(1345251985, 7L, 1)), EnvDTE.TextDocument)
+                    textDocument = TryCast(c.Document.Object(SourceCodeRenderer.LookupString(1345251985, 7L, 1)), EnvDTE.TextDocument)
 
                     ' If the object is not a TextDocument, readFromFile stays True and the file is
                     ' read from disk.
