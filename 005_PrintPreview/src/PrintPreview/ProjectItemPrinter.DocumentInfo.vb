@@ -59,6 +59,7 @@ Partial NotInheritable Class ProjectItemPrinter
                     End If
                     isFirst = False
                     startLine -= 1
+                    If startLine < 1 Then Exit Do
                     lineText = c.StartPoint.CreateEditPoint().GetLines(startLine, startLine + 1)
                 Loop
             End If
