@@ -152,9 +152,9 @@ Namespace PrintPreview
                         End If
                     Next
 
-                    ' After the loop oCurrItem holds the last member enumerated. Its edit point is
-                    ' only used to read lines from the same document.
-                    editPoint = oCurrItem.StartPoint.CreateEditPoint
+                    ' The edit point is taken from the type itself and is only used to read lines
+                    ' from the same document.
+                    editPoint = c.StartPoint.CreateEditPoint
                     lineText = ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4)
 
                     ' The ByRef startLine is the loop counter, so the caller sees where the scan
@@ -185,7 +185,7 @@ Namespace PrintPreview
                         If found Then Exit For
                     Next
 
-                    If oCurrItem.Language = CodeExtractor.VbKindId Then
+                    If c.Language = CodeExtractor.VbKindId Then
                         Do While lineText.IndexOf(ResourceLookup.GetString(Nothing, Nothing, 1348464025, 4)) < 0
                             startLine += 1
                             lineText = editPoint.GetLines(startLine, startLine + 1)
