@@ -189,6 +189,7 @@ Namespace PrintPreview
                                         GetSessionState().SetStatus(CodeTreeForm.ReadCachedText(0, 1926742477, ChrW(22)))
                                         PreviewForm.AddDocument(GetMultiDocument(), _state.PreviewDocument, ChrW(170), 138)
                                         GetSessionState().SetStatus(ResourceLookup.GetText(Nothing, Nothing, 1348464060, 8))
+                                        builder.Dispose()
                                         builder = Nothing
                                     Catch ex As Exception
                                         MsgBox(CodeTreeForm.ReadCachedText(4, 1926742463, ChrW(29)), MsgBoxStyle.Exclamation)
@@ -219,8 +220,8 @@ Namespace PrintPreview
                                 CodeExtractor.ResetState()
                                 ProcessProjects(CodeExtractor.HostInstance.Solution.Projects)
                                 ' For the Solution command an index is added here, right after the
-                                ' projects. The block below can append another index for Solution
-                                ' as well.
+                                ' projects. The block below then adds no second index for
+                                ' Solution.
                                 If CodeExtractor.ConnectContext.CommandRouter.Kind = CodeExtractor.ProjectKind.Index Then
                                     If CodeExtractor.ConnectContext.CommandRouter.Kind <> CodeExtractor.ProjectKind.None Then
                                         Dim indexDocument As S1PrintDocument = New S1PrintDocument(CodeExtractor.ConnectContext.DocumentSettings)
@@ -512,10 +513,10 @@ Namespace PrintPreview
                 ' first, then the index, the outline tree and the settings page.
                 If Not failed Then
                     ' An index document is appended for every multi-item command unless Kind is
-                    ' NoIndex. ProjectPage, PreviewDocument and Selection never get one from this
-                    ' block.
+                    ' NoIndex, or Solution already added one for Kind Index. ProjectPage,
+                    ' PreviewDocument and Selection never get one from this block.
                     If CodeExtractor.ConnectContext.CommandRouter.Kind <> CodeExtractor.ProjectKind.NoIndex Then
-                        If CodeExtractor.ConnectContext.CommandRouter.Command = CodeExtractor.CommandKind.Solution Or
+                        If (CodeExtractor.ConnectContext.CommandRouter.Command = CodeExtractor.CommandKind.Solution AndAlso CodeExtractor.ConnectContext.CommandRouter.Kind <> CodeExtractor.ProjectKind.Index) Or
                            CodeExtractor.ConnectContext.CommandRouter.Command = CodeExtractor.CommandKind.SelectedProjects Or
                            CodeExtractor.ConnectContext.CommandRouter.Command = CodeExtractor.CommandKind.ActiveProject Or
                            CodeExtractor.ConnectContext.CommandRouter.Command = CodeExtractor.CommandKind.SelectedItems Or
@@ -664,17 +665,18 @@ Namespace PrintPreview
 
             Catch ex As Exception
 
-                ' IsBusy is not cleared here. After an exception it stays True, so the Finally
-                ' cleanup does not run and later calls stop at the busy check.
+                ' IsBusy is cleared here, so the Finally cleanup runs and later calls are not
+                ' refused at the busy check.
                 CodeExtractor.ShowError(ex, errorText)
+                _state.IsBusy = False
 
             Finally
 
                 ' Cleanup runs only when IsBusy is False, which holds after a normal finish and
                 ' after the early exits that clear it. A call refused by the busy check leaves
                 ' IsBusy True, so it never tears down the objects of the command still running. An
-                ' exception before the end of the Try also leaves IsBusy True, so this whole block
-                ' is skipped.
+                ' exception before the end of the Try clears IsBusy in the Catch, so this block
+                ' runs.
                 If Not _state.IsBusy Then
 
                     If GetSessionState() IsNot Nothing Then
