@@ -48,7 +48,7 @@ Namespace PrintPreview
             Dim value As Object
 
             searching = True
-            startPos = 1
+            startPos = 0
             Do While searching
                 startPos = ExportForm.FindText(Of RichTextBox, String)(rtb, CodeTreeForm.ReadCachedText(8, 1926743849, "T"c), startPos, RichTextBoxFinds.None, 404, "ƫ"c)
                 If startPos >= 0 Then
@@ -138,12 +138,15 @@ Namespace PrintPreview
                     If Not CodeExtractor.EqualsIgnoreCase(CodeExtractor.Provider.Settings.HeaderFile, noneText) Then
                         Try
                             CodeTreeForm.OpenFile(Of String)(1, CodeExtractor.Provider.Settings.HeaderFile, OpenMode.Input, OpenAccess.Default, OpenShare.Default, -1, 904, 939)
-                            fileText = ParseSession.ReadInput(1, CInt(IsolatedSettingsStore.GetFileLength(Of String)(CodeExtractor.Provider.Settings.HeaderFile, 484, 485)), "ƫ"c, "ƽ"c)
-                            fileNumbers = New Integer(0) {}
-                            fileNumbers(0) = 1
-                            ' This closes file number 1, the one opened above, before the template
-                            ' is loaded into the box.
-                            CloseFile(fileNumbers, 969, "χ"c)
+                            Try
+                                fileText = ParseSession.ReadInput(1, CInt(IsolatedSettingsStore.GetFileLength(Of String)(CodeExtractor.Provider.Settings.HeaderFile, 484, 485)), "ƫ"c, "ƽ"c)
+                            Finally
+                                fileNumbers = New Integer(0) {}
+                                fileNumbers(0) = 1
+                                ' This closes file number 1, the one opened above, before the template
+                                ' is loaded into the box.
+                                CloseFile(fileNumbers, 969, "χ"c)
+                            End Try
 
                             If ConfigReader.MatchesText(Of String, String)(CodeExtractor.Provider.Settings.HeaderFile, PreviewPresenter.LookupString(1270823936, 4, "~"c), 816, "͟"c) Then
                                 SplashForm.LoadRichTextFile(Of RichTextBox, String)(rtb, CodeExtractor.Provider.Settings.HeaderFile, RichTextBoxStreamType.PlainText, 312, 325)
