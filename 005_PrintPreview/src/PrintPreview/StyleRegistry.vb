@@ -214,6 +214,7 @@ Namespace PrintPreview
                             ' the outer text keeps its own kind.
                             Dim savedKind As TokenParser.KeyBeta = CodeExtractor.CurrentKind
                             CodeExtractor.CurrentKind = mViewType.Language
+                            Dim savedBlockConnectingLines As Boolean = TextUtilities.ReadConnectingLinesFlag(Of S1RenderSourceCode)(mSource, 713, 682)
                             CodeTreeForm.SetConnectingLines(Of S1RenderSourceCode)(mSource, False, ChrW(889), ChrW(864))
                             Dim body As String = scanner.ReadUntil(TokenParser.DecodeCachedString(2, 667825573, Nothing))
                             ' The body is split on carriage returns only. Every line except the
@@ -256,6 +257,7 @@ Namespace PrintPreview
                             CreateRenderObject(SourceCodeRenderer.LookupString(1345251735, 7L, 7), _defaultStyle)
                             _previewHelper.SetState(TokenParser.ParseState.Idle)
                             CodeExtractor.CurrentKind = savedKind
+                            CodeTreeForm.SetConnectingLines(Of S1RenderSourceCode)(mSource, savedBlockConnectingLines, ChrW(516), ChrW(541))
                             _previewHelper.SetState(TokenParser.ParseState.Idle)
 
                         Case TokenParser.ActionKind.Word
