@@ -55,7 +55,6 @@ Namespace PrintPreview
                         result = ReadValue()
                     Case ParseState.Tag
                         result = ParseTag()
-                        result = True
                     Case ParseState.Text
                         result = ParseText()
                     Case ParseState.Processing
@@ -91,7 +90,6 @@ Namespace PrintPreview
 
 #Region "private/internal functions"
         Private Function ParseValue(ByVal inline As Boolean) As Boolean
-            Dim declared As Boolean
             Dim result As Boolean = False
             ' The prefixes are tested in this order, and the first match wins. Reordering them
             ' changes which handler runs when two prefixes share a start.
@@ -116,7 +114,7 @@ Namespace PrintPreview
                 _state = ParseState.Tag
             ElseIf _context.Options.StartsWithNext(ResourceLookup.GetString(Nothing, Nothing, 1348461921, 2)) Then
                 _state = ParseState.Declaration
-                declared = ReadDeclaration(inline)
+                result = ReadDeclaration(inline)
             ElseIf _context.Options.StartsWithNext(CodeTreeForm.ReadCachedText(2, 1926744809, "q"c)) Then
                 result = ParseComment()
             ElseIf _context.Options.StartsWithNext(CodeTreeForm.ReadCachedText(8, 1926744791, "Î"c)) Then
