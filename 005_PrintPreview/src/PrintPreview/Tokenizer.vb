@@ -161,7 +161,7 @@ Namespace PrintPreview
                                 c = state.table.Read()
                                 buffer.Append(c)
                             Else
-                                AddToken(TokenKind.Value, buffer.ToString())
+                                AddToken(TokenKind.Key, buffer.ToString())
                                 c = state.table.Read()
                                 AddToken(TokenKind.Delimiter, "")
                                 mode = ScanMode.Text
