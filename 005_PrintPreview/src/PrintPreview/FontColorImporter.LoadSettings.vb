@@ -327,6 +327,7 @@ Partial Friend NotInheritable Class FontColorImporter
                 sPrinterName = PageBuilder.NormalizeText(CStr(ParseValue(sSection, StringDecryptor.LookupString(6, GetType(CodeExtractor.PrintOptions), 272578593), OutlinePrinter.DecodeString(2, Nothing, 2027932058), -1, -1)), 93, 89)
                 oPrintDoc = New PrintDocument()
                 sDefaultPrinter = oPrintDoc.PrinterSettings.PrinterName
+                oPrintDoc.Dispose()
 
                 bFound = False
                 ' Option Compare Text makes this = comparison case-insensitive. A saved name that
