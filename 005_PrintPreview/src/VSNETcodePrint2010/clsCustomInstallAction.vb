@@ -348,7 +348,8 @@ Namespace VSNETcodePrint2010
 
 
             ' Delete Visual Studio 2010 add-in file
-            strVS2010AddinFilename = savedState.Item(STATE_SAVER_KEY_VS2010ADDIN_FILE_NAME).ToString
+            strVS2010AddinFilename = _
+                CStr(savedState.Item(STATE_SAVER_KEY_VS2010ADDIN_FILE_NAME))
 
             ' A copied file may carry the read-only flag, and File.Delete fails on read-only
             ' files, so the attributes are reset first.
