@@ -72,7 +72,7 @@ Public Class clsMessages
             End If
         Catch ex As Exception
             ' Lookup errors are not rethrown; the fallback built above is returned instead.
-            System.Diagnostics.Debugger.Break()
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
         End Try
         Return sResult
     End Function
