@@ -136,9 +136,6 @@ Namespace PrintPreview
                                     items.Add(New CodeExtractor.CodeElement2(CodeExtractor.CodeItemKind.Comment, builder.ToString(), lineFlag, blockFlag))
                                     data.InComment = False
                                     Exit Do
-                                Else
-                                    text = CStr(data.Scanner.Read())
-                                    builder.Append(text)
                                 End If
                             Case Else
                                 text = CStr(data.Scanner.Read())
@@ -457,9 +454,6 @@ Namespace PrintPreview
                                                     items.Add(New CodeExtractor.CodeElement2(CodeExtractor.CodeItemKind.Comment, builder.ToString(), lineFlag, blockFlag))
                                                     data.InComment = False
                                                     Exit Do
-                                                Else
-                                                    text = CStr(data.Scanner.Read())
-                                                    builder.Append(text)
                                                 End If
                                             Case Else
                                                 text = CStr(data.Scanner.Read())
