@@ -90,6 +90,7 @@ Namespace PrintPreview
                     BuildPrintPreview(False, mode)
                     CodeExtractor.IsFolder = False
                 Catch ex As Exception
+                    CodeExtractor.IsFolder = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If
@@ -120,6 +121,7 @@ Namespace PrintPreview
                     BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
                     CodeExtractor.IsFolder = False
                 Catch ex As Exception
+                    CodeExtractor.IsFolder = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If
@@ -140,6 +142,7 @@ Namespace PrintPreview
                         CodeExtractor.IsFolder = False
                     End If
                 Catch ex As Exception
+                    CodeExtractor.IsFolder = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If
@@ -154,6 +157,7 @@ Namespace PrintPreview
                     BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
                     CodeExtractor.IsFolder = False
                 Catch ex As Exception
+                    CodeExtractor.IsFolder = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If
@@ -174,6 +178,7 @@ Namespace PrintPreview
                     BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
                     CodeExtractor.IsFolder = False
                 Catch ex As Exception
+                    CodeExtractor.IsFolder = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If

@@ -109,6 +109,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             End If
 
         Catch ex As Exception
+            PrintPreview.CodeExtractor.IsFolder = False
             Dim x As Exception
             x = ex
             MsgBox(x.Message)
