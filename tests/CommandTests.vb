@@ -40,6 +40,21 @@ Public Class CommandTests
             Assert.True(session.Run(Kind & "s272578455"))
             ' Projects in name order, whatever order the host lists them in.
             AssertPrinted(AddInSession.Lines(), Customer, Invoice, Item)
+            Assert.Empty(session.Dialogs)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SolutionPreviewPrintsAFileThatDependsOnAnotherOnceAfterIt()
+        Dim designer = {"Partial Public Class Invoice", "    Private Total As Integer", "End Class"}
+        Using session As New AddInSession(("Billing/Billing.vbproj", {"<Project><ItemGroup><Compile Include=""Invoice.vb"" />",
+                                                                    "<Compile Include=""Invoice.Designer.vb""><DependentUpon>Invoice.vb</DependentUpon></Compile></ItemGroup></Project>"}),
+                                          ("Billing/Invoice.vb", Invoice), ("Billing/Invoice.Designer.vb", designer))
+            session.Open("Billing/Invoice.vb", 3)
+            Assert.True(session.Run(Kind & "s272578455"))
+            Dim lines = AddInSession.Lines()
+            AssertPrinted(lines, Invoice, designer)
+            Assert.Single(lines, Function(l) l.Contains(designer(1)))
         End Using
     End Sub
 

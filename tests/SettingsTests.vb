@@ -23,4 +23,20 @@ Public Class SettingsTests
             Assert.Equal(lines, settings.Footer.ShowConnectingLines)
         End Using
     End Sub
+
+    ''' <summary>The options' tree window (its regions to print): unchecking one node as the user does.</summary>
+    <Fact>
+    Public Sub UncheckingANodeInTheRegionTreeLeavesItsSiblingsChecked()
+        Using window As New CodeRegionPrinting.MainForm
+            window.Show()
+            Dim parent = window.NodeTree.Nodes.Add("Regions")
+            Dim children = {"First", "Second", "Third"}.Select(Function(n) parent.Nodes.Add(n)).ToList()
+            parent.Checked = True
+            Assert.All(children, Sub(c) Assert.True(c.Checked))
+            window.NodeTree.SelectedNode = children(1)
+            GetType(System.Windows.Forms.TreeView).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(window.NodeTree, {New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Space)})
+            Assert.False(children(1).Checked)
+            Assert.True(children(0).Checked AndAlso children(2).Checked)
+        End Using
+    End Sub
 End Class
