@@ -60,7 +60,7 @@ Friend NotInheritable Class MainForm
 
         options = New IsolatedSettingsStore
         settingsFile = CodeExtractor.GetAboutText()
-        options.FileExists(EventHub.GetPathPart(settingsFile, 285, 272))
+        options.OpenStore(EventHub.GetPathPart(settingsFile, 285, 272))
 
         details = optionsForm
 

@@ -144,7 +144,7 @@ Namespace PrintPreview
                 ElseIf CodeExtractor.ConfigDocument.HasChildNodes Then
                     Dim store As New IsolatedSettingsStore()
                     Dim settingsPath As String = CodeExtractor.GetVersionText()
-                    If store.FileExists(Path.GetDirectoryName(settingsPath)) Then
+                    If store.OpenStore(Path.GetDirectoryName(settingsPath)) Then
                         store.WriteXmlFile(CodeExtractor.ConfigDocument, Path.GetFileName(settingsPath))
                     Else
                         CodeExtractor.Logger.Write(StringDecryptor.LookupString(7, GetType(CodeExtractor.PrintJobError), 272580443))

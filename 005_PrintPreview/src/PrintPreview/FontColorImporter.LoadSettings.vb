@@ -58,7 +58,7 @@ Partial Friend NotInheritable Class FontColorImporter
             oStore = New IsolatedSettingsStore()
             ' Without this file nothing below is loaded. The method returns True with only
             ' FontEntries replaced.
-            If Not oStore.FileExists(EventHub.GetPathPart(CodeExtractor.GetVersionText(), 555, 550)) Then
+            If Not oStore.OpenStore(EventHub.GetPathPart(CodeExtractor.GetVersionText(), 555, 550)) Then
                 bAbort = True
             End If
 

@@ -217,7 +217,7 @@ Namespace PrintPreview
             ' A missing store file marks the load as failed before loading is tried. The document
             ' is still loaded, and a load error still shows its message, but the function returns
             ' False.
-            If Not store.FileExists(EventHub.GetPathPart(Of String)(CodeExtractor.GetVersionText(), 567, 570)) Then
+            If Not store.OpenStore(EventHub.GetPathPart(Of String)(CodeExtractor.GetVersionText(), 567, 570)) Then
                 failed = True
             End If
             Try

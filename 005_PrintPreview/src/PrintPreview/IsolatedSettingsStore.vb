@@ -30,19 +30,19 @@ Namespace PrintPreview
         ''' store and keeps folder as basePath. On any failure it returns False and store stays
         ''' Nothing.
         ''' </summary>
-        Friend Function FileExists(ByVal folder As String) As Boolean
-            FileExists = True
+        Friend Function OpenStore(ByVal folder As String) As Boolean
+            OpenStore = True
             Dim permission As New IsolatedStorageFilePermission(PermissionState.Unrestricted)
             permission.UsageAllowed = IsolatedStorageContainment.AssemblyIsolationByUser
             ' UserQuota is counted in bytes.
             permission.UserQuota = 512
             Try
                 permission.Demand()
-                FileExists = True
+                OpenStore = True
                 store = IsolatedStorageFile.GetUserStoreForAssembly()
                 basePath = folder
             Catch ex As Exception
-                FileExists = False
+                OpenStore = False
             End Try
         End Function
 
