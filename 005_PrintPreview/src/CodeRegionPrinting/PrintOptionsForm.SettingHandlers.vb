@@ -14,7 +14,7 @@ Namespace PrintPreview
         Private Sub OnToolBarButtonClick(ByVal c As Object, ByVal e As ToolBarButtonClickEventArgs)
             Dim context As Object = ResourceLoader.GetString(Nothing, Nothing, 1348464052, 0)
             Try
-                If Not CodeExtractor.IsFolder Then
+                If Not CodeExtractor.IsUpdatingControls Then
                     ' Option Compare Text is in effect, so this late-bound tag match ignores case.
                     If e.Button.Tag = OutlinePrinter.DecodeString(5, Nothing, 2027929728) Then
                         CodeExtractor.Provider.Header.Kind = CodeExtractor.ValueKind.TextSettings
@@ -124,7 +124,7 @@ Namespace PrintPreview
 
         Private Sub ApplyDecimalSetting(ByVal c As Object, ByVal e As EventArgs)
             Dim value As Decimal
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 value = GetLineHeightUpDown().Value
                 ' The preview is rebuilt only when the value really changes, which avoids
                 ' redundant layout passes.
@@ -136,14 +136,14 @@ Namespace PrintPreview
         End Sub
 
         Private Sub ApplyTextSetting(ByVal c As Object, ByVal e As EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.Provider.Margins.Text = GetHeaderFooterTextBox().Text
                 BuildPrintPreview(False, TokenParser.KeyBeta.Layout)
             End If
         End Sub
 
         Private Sub ReadTextInput(ByVal c As Object, ByVal e As EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 ' The printer name is stored trimmed and does not trigger a preview rebuild.
                 CodeExtractor.Provider._printerName = Trim(GetPrinterNameTextBox().Text)
             End If
@@ -151,7 +151,7 @@ Namespace PrintPreview
 
         Private Sub ApplyByteDecimalSetting(ByVal c As Object, ByVal e As EventArgs)
             Dim value As Decimal
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 value = GetHorizontalLineUpDown().Value
                 If CodeExtractor.Provider.Watermark.Metrics.HorizontalLineLength <> value Then
                     CodeExtractor.Provider.Watermark.Metrics.HorizontalLineLength = value
@@ -162,7 +162,7 @@ Namespace PrintPreview
 
         Private Sub ApplyCountSetting(ByVal c As Object, ByVal e As EventArgs)
             Dim value As Decimal
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 value = GetSymbolGapUpDown().Value
                 ' This value is written and the preview rebuilt even when it is unchanged.
                 CodeExtractor.Provider.Borders.LineNumberIncrement = value
@@ -172,7 +172,7 @@ Namespace PrintPreview
 
         Private Sub ApplyIndexSetting(ByVal c As Object, ByVal e As EventArgs)
             Dim value As Decimal
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 value = GetFillCharsUpDown().Value
                 If CodeExtractor.Provider.Watermark.Metrics.FillChars <> value Then
                     CodeExtractor.Provider.Watermark.Metrics.FillChars = value
@@ -183,7 +183,7 @@ Namespace PrintPreview
 
         Private Sub ApplyLevelSetting(ByVal c As Object, ByVal e As EventArgs)
             Dim value As Decimal
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 value = GetHeaderFillCharsUpDown().Value
                 If CodeExtractor.Provider.Watermark.Metrics.HeaderFillChars <> value Then
                     CodeExtractor.Provider.Watermark.Metrics.HeaderFillChars = value
@@ -193,7 +193,7 @@ Namespace PrintPreview
         End Sub
 
         Private Sub ApplyAndResetTextSetting(ByVal c As Object, ByVal e As EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.Provider.Paper.Text = GetDescriptionTextBox().Text
                 BuildPrintPreview(False, TokenParser.KeyBeta.Layout)
             End If

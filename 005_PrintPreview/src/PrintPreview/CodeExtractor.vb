@@ -1520,7 +1520,7 @@ Namespace PrintPreview
         Friend ProjectFlags As TokenParser.PrintOptions
 
         Friend IsSingleFile As Boolean
-        Friend IsFolder As Boolean
+        Friend IsUpdatingControls As Boolean
         Friend ItemIndex As Integer
 
         Friend AddInHost As EnvDTE.AddIn

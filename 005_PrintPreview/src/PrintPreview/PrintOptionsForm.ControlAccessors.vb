@@ -659,7 +659,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
     ''' Stores the three header templates as the header combos edit them.
     ''' </summary>
     Private Sub OnComboChanged(ByVal c As Object, ByVal e As EventArgs)
-        If Not CodeExtractor.IsFolder Then
+        If Not CodeExtractor.IsUpdatingControls Then
             CodeExtractor.Provider.Colors.Header.LeftText = GetColumnCombo().Text
             CodeExtractor.Provider.Colors.Header.CenterText = GetHeaderCombo().Text
             CodeExtractor.Provider.Colors.Header.RightText = GetOptionsCombo().Text
@@ -670,7 +670,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
     ''' Stores the three footer templates as the footer combos edit them.
     ''' </summary>
     Private Overloads Sub OnLoad(ByVal c As Object, ByVal e As EventArgs)
-        If Not CodeExtractor.IsFolder Then
+        If Not CodeExtractor.IsUpdatingControls Then
             CodeExtractor.Provider.Colors.Footer.LeftText = GetLineSpacingCombo().Text
             CodeExtractor.Provider.Colors.Footer.CenterText = GetZoomCombo().Text
             CodeExtractor.Provider.Colors.Footer.RightText = GetFontNameCombo().Text

@@ -27,10 +27,10 @@ Namespace PrintPreview
         End Sub
 
         Private Sub OnFontSelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-            ' IsFolder acts as a reentrancy guard. Handlers set it while they change controls or
-            ' rebuild the preview, so change events raised by that work return here without doing
-            ' anything.
-            If Not CodeExtractor.IsFolder Then
+            ' IsUpdatingControls acts as a reentrancy guard. Handlers set it while they change
+            ' controls or rebuild the preview, so change events raised by that work return here
+            ' without doing anything.
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.Provider._fonts.UseEditorFonts = GetLineNumberCheck.Checked
                 ' The wait cursor and disabled form block further input while fonts are imported
                 ' and the preview is regenerated.
@@ -57,7 +57,7 @@ Namespace PrintPreview
         Private Sub OnApplyFontsClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
             Dim procName As String = ""
             Try
-                If Not CodeExtractor.IsFolder Then
+                If Not CodeExtractor.IsUpdatingControls Then
                     ' Bold is applied to every selected style, and the preview is then rebuilt
                     ' once after the loop rather than once per style.
                     For Each item As PaperSizeItem In GetStyleList.SelectedItems
@@ -75,12 +75,12 @@ Namespace PrintPreview
             Dim mode As TokenParser.KeyBeta
             Dim o As Object
             Dim procName As String = ""
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 Try
                     ' The flag is raised before the combo item is read, so the rebuild below
                     ' cannot re-enter this handler.
                     o = CType(ColorModeCombo.SelectedItem, PaperSizeItem)
-                    CodeExtractor.IsFolder = True
+                    CodeExtractor.IsUpdatingControls = True
                     ' The item text holds the numeric mode. Text that is not a number makes CInt
                     ' throw, and the Catch reports it.
                     mode = CType(CInt(CType(o, PaperSizeItem).GetText()), TokenParser.KeyBeta)
@@ -88,9 +88,9 @@ Namespace PrintPreview
                     ' it.
                     CodeExtractor.Provider.Logo.Language = mode
                     BuildPrintPreview(False, mode)
-                    CodeExtractor.IsFolder = False
+                    CodeExtractor.IsUpdatingControls = False
                 Catch ex As Exception
-                    CodeExtractor.IsFolder = False
+                    CodeExtractor.IsUpdatingControls = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If
@@ -101,16 +101,16 @@ Namespace PrintPreview
         ''' rebuilding the preview many times.
         ''' </summary>
         Private Sub OnResetClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
-            CodeExtractor.IsFolder = True
+            CodeExtractor.IsUpdatingControls = True
             LoadSettingsIntoControls()
-            CodeExtractor.IsFolder = False
+            CodeExtractor.IsUpdatingControls = False
         End Sub
 
         Private Sub OnColorReset(ByVal sender As System.Object, ByVal e As System.EventArgs)
             Dim procName As String = ""
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 Try
-                    CodeExtractor.IsFolder = True
+                    CodeExtractor.IsUpdatingControls = True
                     ' The controls are set while the flag is raised, so their change events do not
                     ' rebuild. Their values are then copied into the layout, and the preview is
                     ' built once.
@@ -119,9 +119,9 @@ Namespace PrintPreview
                     CodeExtractor.Provider.Layout.AlternativeColor = LineColorPicker.Color
                     CodeExtractor.Provider.Layout.AlphaBlend = LineWidthInput.Value
                     BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
-                    CodeExtractor.IsFolder = False
+                    CodeExtractor.IsUpdatingControls = False
                 Catch ex As Exception
-                    CodeExtractor.IsFolder = False
+                    CodeExtractor.IsUpdatingControls = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If
@@ -130,19 +130,19 @@ Namespace PrintPreview
         Private Sub OnMarginChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
             Dim value As Decimal
             Dim procName As String = ""
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 Try
                     value = LineWidthInput.Value
                     ' The preview is rebuilt only when the width actually differs, so setting the
                     ' same value again costs nothing.
                     If CodeExtractor.Provider.Layout.AlphaBlend <> value Then
                         CodeExtractor.Provider.Layout.AlphaBlend = value
-                        CodeExtractor.IsFolder = True
+                        CodeExtractor.IsUpdatingControls = True
                         BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
-                        CodeExtractor.IsFolder = False
+                        CodeExtractor.IsUpdatingControls = False
                     End If
                 Catch ex As Exception
-                    CodeExtractor.IsFolder = False
+                    CodeExtractor.IsUpdatingControls = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If
@@ -150,14 +150,14 @@ Namespace PrintPreview
 
         Private Sub OnAlternativeColorChanged(ByVal sender As System.Object, ByVal e As VSNETcodePrint2010.ColorEventArgs)
             Dim procName As String = ""
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 Try
                     CodeExtractor.Provider.Layout.AlternativeColor = e.color
-                    CodeExtractor.IsFolder = True
+                    CodeExtractor.IsUpdatingControls = True
                     BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
-                    CodeExtractor.IsFolder = False
+                    CodeExtractor.IsUpdatingControls = False
                 Catch ex As Exception
-                    CodeExtractor.IsFolder = False
+                    CodeExtractor.IsUpdatingControls = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If
@@ -165,10 +165,10 @@ Namespace PrintPreview
 
         Private Sub OnOrientationChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
             Dim procName As String = ""
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 Try
                     CodeExtractor.Provider.Layout.UseAlternativeColor = GetShowHeaderCheck.Checked
-                    CodeExtractor.IsFolder = True
+                    CodeExtractor.IsUpdatingControls = True
                     ' The line color and width controls are usable only while lines are shown.
                     LineColorPicker.Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
                     LineWidthInput.Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
@@ -176,9 +176,9 @@ Namespace PrintPreview
                     LineWidthLabel.Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
                     LineWidthLabel.Enabled = CodeExtractor.Provider.Layout.UseAlternativeColor
                     BuildPrintPreview(False, CType(3, TokenParser.KeyBeta))
-                    CodeExtractor.IsFolder = False
+                    CodeExtractor.IsUpdatingControls = False
                 Catch ex As Exception
-                    CodeExtractor.IsFolder = False
+                    CodeExtractor.IsUpdatingControls = False
                     CodeExtractor.ShowError(ex, procName)
                 End Try
             End If

@@ -10,7 +10,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
         Dim procName As String = ""
         Try
             CodeExtractor.Logger.Write("", "", "")
-            CodeExtractor.IsFolder = True
+            CodeExtractor.IsUpdatingControls = True
             isDirty = False
             Height = Height + 5
             Height = Height - 5
@@ -333,7 +333,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             CodeExtractor.ResetState()
             OptionsTree.SelectedNode = OptionsTree.Nodes(0)
             PreviewPane.ZoomMode = C1.Win.C1Preview.ZoomModeEnum.Custom
-            CodeExtractor.IsFolder = False
+            CodeExtractor.IsUpdatingControls = False
         Catch ex As Exception
             CodeExtractor.ShowError(ex, procName)
         End Try

@@ -10,9 +10,9 @@ Namespace PrintPreview
 #Region "code"
 
         Private Sub OnFontsToggled(ByVal c As System.Object, ByVal e As System.EventArgs)
-            ' Each handler does nothing while IsFolder is true, so option changes are only taken
-            ' up otherwise.
-            If Not CodeExtractor.IsFolder Then
+            ' Each handler does nothing while IsUpdatingControls is true, so option changes are
+            ' only taken up otherwise.
+            If Not CodeExtractor.IsUpdatingControls Then
                 ' The colour mode is set to the inverse of the italic check box. The background
                 ' picker is then enabled from the mode just stored, not from the check box.
                 PageBuilder.SetColorMode(Of S1PrintPreviewControl.clsFonts)(CodeExtractor.ConnectContext.Fonts, Not VSNETcodePrint2010.ColorPicker.IsChecked(Of System.Windows.Forms.CheckBox)(GetItalicCheck(), 760, 680), ChrW(864), 775)
@@ -22,20 +22,20 @@ Namespace PrintPreview
         End Sub
 
         Private Sub OnHeaderOptionChanged(ByVal c As System.Object, ByVal e As System.EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.ConnectContext.CommandRouter.ShowHeader = VSNETcodePrint2010.ColorPicker.IsChecked(Of System.Windows.Forms.CheckBox)(GetHeaderCheck(), 759, 679)
             End If
         End Sub
 
         Private Sub OnFooterOptionChanged(ByVal c As System.Object, ByVal e As System.EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.ConnectContext.CommandRouter.PrintBackground = VSNETcodePrint2010.ColorPicker.IsChecked(Of System.Windows.Forms.CheckBox)(GetPrintBackgroundCheck(), 377, 297)
                 BuildPrintPreview(False, TokenParser.KeyBeta.Preview)
             End If
         End Sub
 
         Private Sub OnBreakOptionChanged(ByVal c As System.Object, ByVal e As System.EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.ConnectContext.Highlight = VSNETcodePrint2010.ColorPicker.IsChecked(Of System.Windows.Forms.CheckBox)(GetHighlightCheck(), 297, 377)
                 ' The check state is logged after Highlight has been stored.
                 CodeExtractor.DiagnosticLog.Write(GetHighlightCheck().Checked)
@@ -43,7 +43,7 @@ Namespace PrintPreview
         End Sub
 
         Private Sub OnValidateAndApply(ByVal c As System.Object, ByVal e As System.EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.ConnectContext.Indent.Enabled = VSNETcodePrint2010.ColorPicker.IsChecked(Of System.Windows.Forms.CheckBox)(GetIndentGuideCheck(), 55, 103)
                 ' The four indent controls follow the stored Enabled flag just written above.
                 Bootstrapper.SetEnabled(Of System.Windows.Forms.Control)(GetIndentColorLabel(), CodeExtractor.ConnectContext.Indent.Enabled, ChrW(488), 472)
@@ -78,13 +78,13 @@ Namespace PrintPreview
         End Sub
 
         Private Sub OnBorderOptionChanged(ByVal c As System.Object, ByVal e As System.EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.ConnectContext.CommandRouter.ShowBorder = VSNETcodePrint2010.ColorPicker.IsChecked(Of System.Windows.Forms.CheckBox)(GetBorderCheck(), 774, 854)
             End If
         End Sub
 
         Private Sub OnColorOptionChanged(ByVal c As System.Object, ByVal e As System.EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.ConnectContext.ColorSettings.Enabled = VSNETcodePrint2010.ColorPicker.IsChecked(Of System.Windows.Forms.CheckBox)(GetColorCheck(), 512, 592)
                 Bootstrapper.SetEnabled(Of System.Windows.Forms.Control)(GetColorLabel(), CodeExtractor.ConnectContext.ColorSettings.Enabled, ChrW(938), 922)
                 Bootstrapper.SetEnabled(Of System.Windows.Forms.Control)(GetColorPanel(), CodeExtractor.ConnectContext.ColorSettings.Enabled, ChrW(831), 783)
@@ -94,13 +94,13 @@ Namespace PrintPreview
         End Sub
 
         Private Sub OnCaptionOptionChanged(ByVal c As System.Object, ByVal e As System.EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.ConnectContext.CommandRouter.ShowCaption = VSNETcodePrint2010.ColorPicker.IsChecked(Of System.Windows.Forms.CheckBox)(GetCaptionCheck(), 814, 894)
             End If
         End Sub
 
         Private Sub OnListSelectionChanged(ByVal c As System.Object, ByVal e As System.EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 TokenParser.SetUseEditorFonts(Of S1PrintPreviewControl.clsFonts)(CodeExtractor.ConnectContext.Fonts, VSNETcodePrint2010.ColorPicker.IsChecked(Of System.Windows.Forms.CheckBox)(GetLineNumberCheck(), 300, 380), 740, 659)
                 ' The wait cursor and the disabled form cover the font load or restore below. Both
                 ' are put back at the end of this block.
@@ -137,7 +137,7 @@ Namespace PrintPreview
             ' The message is fetched before the Try so the Catch can pass it to the error report.
             Dim message As String = ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8)
             Try
-                If Not CodeExtractor.IsFolder Then
+                If Not CodeExtractor.IsUpdatingControls Then
                     CodeTreeForm.RefreshControl(Of System.Windows.Forms.Control)(GetColorPreview(), ChrW(217), 245)
                     For Each item As PaperSizeItem In ProjectItemPrinter.GetSelectedItems(Of System.Windows.Forms.ListBox)(GetColorList(), ChrW(415), 387)
                         ' Each selected entry's text is parsed as an integer and used as the
@@ -157,7 +157,7 @@ Namespace PrintPreview
         Private Sub OnFontColorApplied(ByVal c As System.Object, ByVal e As VSNETcodePrint2010.ColorEventArgs)
             Dim message As String = ResourceLookup.GetString(Nothing, Nothing, 1348464049, 5)
             Try
-                If Not CodeExtractor.IsFolder Then
+                If Not CodeExtractor.IsUpdatingControls Then
                     For Each item As PaperSizeItem In ProjectItemPrinter.GetSelectedItems(Of System.Windows.Forms.ListBox)(GetStyleList(), ChrW(938), 950)
                         Dim font As Object = PagePreviewRenderer.GetClipFont(Of S1PrintPreviewControl.clsFonts, String)(CodeExtractor.ConnectContext.Fonts, item.GetText(), ChrW(311), 381)
                         ' The colour is stored in the font as an HTML colour string, not as a
@@ -178,7 +178,7 @@ Namespace PrintPreview
         Private Sub OnTextColorApplied(ByVal c As System.Object, ByVal e As VSNETcodePrint2010.ColorEventArgs)
             Dim message As String = ResourceLookup.GetString(Nothing, Nothing, 1348464049, 5)
             Try
-                If Not CodeExtractor.IsFolder Then
+                If Not CodeExtractor.IsUpdatingControls Then
                     For Each item As PaperSizeItem In ProjectItemPrinter.GetSelectedItems(Of System.Windows.Forms.ListBox)(GetStyleList(), ChrW(778), 790)
                         Dim font As Object = PagePreviewRenderer.GetClipFont(Of S1PrintPreviewControl.clsFonts, String)(CodeExtractor.ConnectContext.Fonts, item.GetText(), ChrW(401), 475)
                         VSNETcodePrint2010.ColorEventArgs.SetFontBackground(Of String, S1PrintPreviewControl.clsFont)(TryCast(font, S1PrintPreviewControl.clsFont), OutlineWriter2.ColorToHtml(e.color, ChrW(269), ChrW(273)), ChrW(621), 559)
@@ -195,7 +195,7 @@ Namespace PrintPreview
         End Sub
 
         Private Sub OnBackColorChanged(ByVal c As System.Object, ByVal e As VSNETcodePrint2010.ColorEventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.ConnectContext.Indent.Guide.Color = e.color
                 ' The swatch is refreshed before the preview rebuild so it shows the new guide
                 ' colour.
@@ -205,7 +205,7 @@ Namespace PrintPreview
         End Sub
 
         Private Sub OnComboSelectionChanged(ByVal c As System.Object, ByVal e As System.EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 ' PaperName is stored first, so the size list repopulation and the preview rebuild
                 ' both run after the new name is in place.
                 CodeExtractor.ConnectContext.Watermark.Margins.PaperName = My.MyApplication.ToStringValue(Of Object)(PageBuilder.GetSelectedItem(Of System.Windows.Forms.ComboBox)(GetPaperCombo(), 712, ChrW(679)), 294, 301)

@@ -101,7 +101,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
         Dim radio As RadioButton
         radio = sender
 
-        If CodeExtractor.IsFolder = True Then
+        If CodeExtractor.IsUpdatingControls = True Then
             Exit Sub
         End If
 

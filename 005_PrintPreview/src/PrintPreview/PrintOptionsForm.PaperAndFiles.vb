@@ -11,11 +11,11 @@ Partial Friend NotInheritable Class PrintOptionsForm
 	Inherits System.Windows.Forms.Form
 
 	''' <summary>
-	''' Skipped while IsFolder is True, which PrintDocument sets while it fills the controls, so
-	''' loading values does not write them back or rebuild the preview.
+	''' Skipped while IsUpdatingControls is True, which PrintDocument sets while it fills the
+	''' controls, so loading values does not write them back or rebuild the preview.
 	''' </summary>
 	Private Sub LoadPaperSettings(ByVal c As System.Object, ByVal e As System.EventArgs)
-        If PrintPreview.CodeExtractor.IsFolder = False Then
+        If PrintPreview.CodeExtractor.IsUpdatingControls = False Then
             Dim item As PaperSizeItem = CType(Me.GetPaperSizeCombo().SelectedItem, PaperSizeItem)
             ' The item text holds the paper RawKind as a string, stored by PopulatePaperSizes, so
             ' a RawKind of 5 comes back here as "5" and then PaperKind 5.
@@ -100,16 +100,16 @@ Partial Friend NotInheritable Class PrintOptionsForm
             ' Nothing is loaded or previewed unless ValidateSettings(False) returns True.
             If PrintPreview.CodeExtractor.Provider.LoadSettings(False) = True Then
 
-                ' IsFolder stays True only while the controls are filled, so the change handlers
-                ' return early. It is cleared before the single preview rebuild below.
-                PrintPreview.CodeExtractor.IsFolder = True
+                ' IsUpdatingControls stays True only while the controls are filled, so the change
+                ' handlers return early. It is cleared before the single preview rebuild below.
+                PrintPreview.CodeExtractor.IsUpdatingControls = True
                 Me.LoadSettingsIntoControls()
-                PrintPreview.CodeExtractor.IsFolder = False
+                PrintPreview.CodeExtractor.IsUpdatingControls = False
                 Me.BuildPrintPreview(False, PrintPreview.TokenParser.KeyBeta.Normal)
             End If
 
         Catch ex As Exception
-            PrintPreview.CodeExtractor.IsFolder = False
+            PrintPreview.CodeExtractor.IsUpdatingControls = False
             Dim x As Exception
             x = ex
             MsgBox(x.Message)
@@ -185,7 +185,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
     Private Sub OnColorModeChanged(ByVal c As Object, ByVal e As System.EventArgs)
         ' Acts only outside the load in PrintDocument and only while _settings.HasChanges is
         ' False.
-        If PrintPreview.CodeExtractor.IsFolder = False And _settings.HasChanges = False Then
+        If PrintPreview.CodeExtractor.IsUpdatingControls = False And _settings.HasChanges = False Then
 
             If Me.GetColorItemList().SelectedItems.Count = 1 Then
                 ' Colour list entries reuse PaperSizeItem. Their text holds a ColorItemKind

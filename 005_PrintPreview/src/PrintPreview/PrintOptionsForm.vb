@@ -66,7 +66,7 @@ Namespace PrintPreview
 
             Try
                 ' In folder mode no per-entry widths are changed and the preview is not rebuilt.
-                If Not CodeExtractor.IsFolder Then
+                If Not CodeExtractor.IsUpdatingControls Then
                     For Each item As PaperSizeItem In GetEntryList().SelectedItems
                         ' Each selected entry's text must parse as an index into FontEntries.
                         ' CShort rounds half to even, so "2.5" becomes 2. Text that is not numeric
@@ -91,7 +91,7 @@ Namespace PrintPreview
             Dim font As S1PrintPreviewControl.clsFont
 
             ' Font names are applied only to a multi-file selection.
-            If CodeExtractor.IsFolder Then Exit Sub
+            If CodeExtractor.IsUpdatingControls Then Exit Sub
             If CodeExtractor.IsSingleFile Then Exit Sub
 
             ' Every selected style takes the combo's font name.
@@ -123,7 +123,7 @@ Namespace PrintPreview
             Try
                 CodeExtractor.Logger.WriteEntry(SourceCodeRenderer.LookupString(1345249338, 4L, 0), CodeTreeForm.ReadCachedText(7, 1926745753, ChrW(236)), ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8))
 
-                If Not CodeExtractor.IsFolder Then
+                If Not CodeExtractor.IsUpdatingControls Then
                     If Not CodeExtractor.IsSingleFile Then
                         selectedFont = Nothing
 
@@ -201,7 +201,7 @@ Namespace PrintPreview
         End Sub
 
         Private Sub ApplyPaperWidth(ByVal c As Object, ByVal e As EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 ' Parsing is not guarded here, so a non-numeric item throws to the caller. The
                 ' preview is rebuilt whether or not settings have changed.
                 CodeExtractor.Provider.Footer.LineStyle.Thickness = CShort(CDbl(GetFooterWidthCombo().SelectedItem.ToString()))
@@ -213,7 +213,7 @@ Namespace PrintPreview
         Private Sub ApplyDocumentTitle(ByVal c As Object, ByVal e As EventArgs)
             Dim item As PaperSizeItem
 
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 ' DirectCast throws if the selected item is not a PaperSizeItem. With no
                 ' selection, item is Nothing and GetText fails.
                 item = DirectCast(GetTitleCombo().SelectedItem, PaperSizeItem)
@@ -231,21 +231,21 @@ Namespace PrintPreview
         ''' rebuild.
         ''' </summary>
         Private Sub ApplyGridOption(ByVal c As Object, ByVal e As EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.Provider.Margins.ShowGrid = GetGridCheck().Checked
             End If
 
         End Sub
 
         Private Sub ApplyHeaderOption(ByVal c As Object, ByVal e As EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.Provider.Margins.Enabled = GetShowPreviewCheck().Checked
             End If
 
         End Sub
 
         Private Sub ApplyFooterOption(ByVal c As Object, ByVal e As EventArgs)
-            If Not CodeExtractor.IsFolder Then
+            If Not CodeExtractor.IsUpdatingControls Then
                 CodeExtractor.Provider.Footer.ShowConnectingLines = GetFooterCheck().Checked
             End If
 
