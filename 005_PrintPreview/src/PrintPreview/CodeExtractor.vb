@@ -1519,7 +1519,7 @@ Namespace PrintPreview
         Friend IsPrinting, IsPreview As Boolean
         Friend ProjectFlags As TokenParser.PrintOptions
 
-        Friend IsSingleFile As Boolean
+        Friend IsApplyingPrintState As Boolean
         Friend IsUpdatingControls As Boolean
         Friend ItemIndex As Integer
 

@@ -22,9 +22,9 @@ Partial Friend NotInheritable Class PrintOptionsForm
             CodeExtractor.Logger.Write(SourceCodeRenderer.LookupString(1345249343, 7L, 5), Tokenizer.ReadTableString(7, 8848938, Nothing, 1), ResourceLookup.GetString(Nothing, Nothing, 1348464055, 3))
             ' Re-entrancy guard: any call made while the flag is set returns at once, including
             ' one raised by a control change further down.
-            If CodeExtractor.IsSingleFile Then Exit Sub
+            If CodeExtractor.IsApplyingPrintState Then Exit Sub
 
-            CodeExtractor.IsSingleFile = True
+            CodeExtractor.IsApplyingPrintState = True
             bOwnsFlag = True
             f = PagePreviewRenderer.GetClipFont(CodeExtractor.Provider.Fonts, fontName, ChrW(&H20D), 583)
 
@@ -69,14 +69,14 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
             ' The flag is cleared only after every control is set, and before the label styles and
             ' preview are refreshed.
-            CodeExtractor.IsSingleFile = False
+            CodeExtractor.IsApplyingPrintState = False
             InitializeLabelStyles()
             If bRebuild Then
                 BuildPrintPreview(False, TokenParser.KeyBeta.Refresh)
             End If
         Catch ex As Exception
             ' Errors are reported under sProc instead of being rethrown.
-            If bOwnsFlag Then CodeExtractor.IsSingleFile = False
+            If bOwnsFlag Then CodeExtractor.IsApplyingPrintState = False
             CodeExtractor.ShowError(ex, sProc)
         End Try
     End Sub

@@ -164,9 +164,9 @@ Namespace PrintPreview
                         ' Color value.
                         TraceLogger2.SetForeground(Of S1PrintPreviewControl.clsFont, String)(TryCast(font, S1PrintPreviewControl.clsFont), OutlineWriter2.ColorToHtml(e.color, "d"c, "x"c), ChrW(195), 246)
                     Next
-                    ' With a single file, the foreground change is stored but the preview is not
-                    ' rebuilt here.
-                    If Not CodeExtractor.IsSingleFile Then
+                    ' While ApplyPrintState sets the controls, the foreground change is stored but
+                    ' the preview is not rebuilt here.
+                    If Not CodeExtractor.IsApplyingPrintState Then
                         BuildPrintPreview(False, TokenParser.KeyBeta.Preview)
                     End If
                 End If
@@ -183,9 +183,9 @@ Namespace PrintPreview
                         Dim font As Object = PagePreviewRenderer.GetClipFont(Of S1PrintPreviewControl.clsFonts, String)(CodeExtractor.ConnectContext.Fonts, item.GetText(), ChrW(401), 475)
                         VSNETcodePrint2010.ColorEventArgs.SetFontBackground(Of String, S1PrintPreviewControl.clsFont)(TryCast(font, S1PrintPreviewControl.clsFont), OutlineWriter2.ColorToHtml(e.color, ChrW(269), ChrW(273)), ChrW(621), 559)
                     Next
-                    ' As in the foreground handler, the preview is not rebuilt when a single file
-                    ' is printed.
-                    If Not CodeExtractor.IsSingleFile Then
+                    ' As in the foreground handler, the preview is not rebuilt while
+                    ' ApplyPrintState sets the controls.
+                    If Not CodeExtractor.IsApplyingPrintState Then
                         BuildPrintPreview(False, TokenParser.KeyBeta.Preview)
                     End If
                 End If

@@ -90,9 +90,9 @@ Namespace PrintPreview
             Dim selectedFont As S1PrintPreviewControl.clsFont = Nothing
             Dim font As S1PrintPreviewControl.clsFont
 
-            ' Font names are applied only to a multi-file selection.
+            ' Font names are not applied while the controls are being set.
             If CodeExtractor.IsUpdatingControls Then Exit Sub
-            If CodeExtractor.IsSingleFile Then Exit Sub
+            If CodeExtractor.IsApplyingPrintState Then Exit Sub
 
             ' Every selected style takes the combo's font name.
             For Each item As PaperSizeItem In GetStyleList().SelectedItems
@@ -109,7 +109,7 @@ Namespace PrintPreview
                 End If
             Next
 
-            If Not CodeExtractor.IsSingleFile Then
+            If Not CodeExtractor.IsApplyingPrintState Then
                 BuildPrintPreview(False, TokenParser.KeyBeta.Refresh)
             End If
 
@@ -124,7 +124,7 @@ Namespace PrintPreview
                 CodeExtractor.Logger.WriteEntry(SourceCodeRenderer.LookupString(1345249338, 4L, 0), CodeTreeForm.ReadCachedText(7, 1926745753, ChrW(236)), ResourceLookup.GetString(Nothing, Nothing, 1348464060, 8))
 
                 If Not CodeExtractor.IsUpdatingControls Then
-                    If Not CodeExtractor.IsSingleFile Then
+                    If Not CodeExtractor.IsApplyingPrintState Then
                         selectedFont = Nothing
 
                         ' selectedFont ends as the last selected style's font, and only that font
@@ -147,7 +147,7 @@ Namespace PrintPreview
                         End If
                     End If
 
-                    If Not CodeExtractor.IsSingleFile Then
+                    If Not CodeExtractor.IsApplyingPrintState Then
                         BuildPrintPreview(False, TokenParser.KeyBeta.Refresh)
                     End If
                 End If
