@@ -22,7 +22,7 @@ Namespace PrintPreview
                 ' The same flag ends the element loop below and suppresses the index and child
                 ' walk. When it is already set on entry, nothing for this item or its children is
                 ' printed.
-                If CodeExtractor.IsEnabled Then
+                If CodeExtractor.IsCancelled Then
                     Exit Sub
                 End If
 
@@ -304,7 +304,7 @@ Namespace PrintPreview
                                     ' The flag is checked before each element. Output already
                                     ' rendered is still flushed and added below, so a stop yields
                                     ' a partial document.
-                                    If CodeExtractor.IsEnabled Then
+                                    If CodeExtractor.IsCancelled Then
                                         Exit For
                                     End If
                                     ' The item-level output is written once, just before the first
@@ -333,7 +333,7 @@ Namespace PrintPreview
 
                                 ' The index and child items are handled only when printing was not
                                 ' stopped during the elements.
-                                If Not CodeExtractor.IsEnabled Then
+                                If Not CodeExtractor.IsCancelled Then
                                     If CodeExtractor.ConnectContext.CommandRouter.Kind = CodeExtractor.ProjectKind.Indexed Then
                                         ' The index is a separate document added after the item's
                                         ' own, so it follows it in the multi-document.

@@ -1466,7 +1466,7 @@ Namespace PrintPreview
         Friend HostApp As EnvDTE80.DTE2
         Friend DteInstance As EnvDTE80.DTE2
         Friend IsRunning As Boolean
-        Friend IsEnabled As Boolean
+        Friend IsCancelled As Boolean
         Friend IsCompleted As Boolean
 
         ''' <summary>

@@ -192,7 +192,7 @@ Namespace PrintPreview
                 ' anywhere below are reported under the current ProcStr.
                 Initialize()
                 ParseSession.ApplyLineConnection(oSourceCode, LineConnectionType.None, ChrW(418), 397)
-                If CodeExtractor.IsEnabled Then
+                If CodeExtractor.IsCancelled Then
                     Exit Sub
                 End If
 

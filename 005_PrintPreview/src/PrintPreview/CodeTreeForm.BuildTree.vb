@@ -64,7 +64,7 @@ Partial Friend Class CodeTreeForm
         ' The form is shown while the tree loads and hidden again before returning.
         Me.Show()
         CodeExtractor.ResetState()
-        CodeExtractor.IsEnabled = False
+        CodeExtractor.IsCancelled = False
         ' The tree control is created once and reused by later builds; DisposeTree clears it so
         ' the next build makes a new one.
         If treeView Is Nothing Then

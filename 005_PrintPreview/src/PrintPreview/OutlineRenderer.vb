@@ -42,7 +42,7 @@ Public Class OutlineRenderer
 
             If showLine Then
                 ' Exit Try jumps past the reset of c below, so c keeps its value here.
-                If CodeExtractor.IsEnabled Then
+                If CodeExtractor.IsCancelled Then
                     Exit Try
                 End If
 
@@ -68,7 +68,7 @@ Public Class OutlineRenderer
 
 
     ''' <summary>
-    ''' Never returns Nothing. When IsEnabled is set or the append fails, the caller gets an empty
+    ''' Never returns Nothing. When IsCancelled is set or the append fails, the caller gets an empty
     ''' RenderEmpty object.
     ''' </summary>
     Friend Function CreateRenderObject(ByVal c As String, ByVal e As C1.C1Preview.Style) As C1.C1Preview.RenderObject
@@ -79,7 +79,7 @@ Public Class OutlineRenderer
 
             CodeExtractor.Logger.Write(StringDecryptor.LookupString(1, GetType(OutlinePrinter), 272578872), "", "Line")
 
-            If Not CodeExtractor.IsEnabled Then
+            If Not CodeExtractor.IsCancelled Then
                 result = ProjectItemPrinter.AppendRenderText(_renderSource, c, e, 897, ChrW(1004))
             End If
         Catch ex As Exception
@@ -139,7 +139,7 @@ Public Class OutlineRenderer
     Friend Sub RenderOutline(ByVal c As OutlinesSupport.Outline)
         Dim e As Object
 
-        If Not CodeExtractor.IsEnabled Then
+        If Not CodeExtractor.IsCancelled Then
             If Not c Is Nothing Then
                 PagePreviewRenderer.ApplyOutlineFlags(_renderSource, IsOutlinePrintable(c), 764, 741)
             End If

@@ -194,10 +194,10 @@ Namespace PrintPreview
                 Dim index As Integer
                 Dim chars As Char()
                 Dim position As Integer
-                ' When CodeExtractor.IsEnabled is set, nothing is rendered and no state changes
+                ' When CodeExtractor.IsCancelled is set, nothing is rendered and no state changes
                 ' beyond Initialize.
                 Initialize()
-                If CodeExtractor.IsEnabled Then
+                If CodeExtractor.IsCancelled Then
                     Return
                 End If
                 line = CodeExtractor.WrapText(text, CodeExtractor.Provider.GetMaxLineLength(), TokenParser.KeyBeta.PlainText)

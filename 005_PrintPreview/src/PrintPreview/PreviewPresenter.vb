@@ -83,9 +83,9 @@ Friend NotInheritable Class PreviewPresenter
             moWork.Tokenize(source, position, lines)
             Initialize()
 
-            ' When IsEnabled is True, this returns after tokenizing and Initialize but before any
+            ' When IsCancelled is True, this returns after tokenizing and Initialize but before any
             ' rendering.
-            If CodeExtractor.IsEnabled Then
+            If CodeExtractor.IsCancelled Then
                 Exit Sub
             End If
 

@@ -164,8 +164,8 @@ Friend NotInheritable Class PrintPreviewRenderer : Inherits OutlineRenderer : Im
             Initialize()
             suppressConnect = False
             isSplit = False
-            ' No output at all while CodeExtractor.IsEnabled is set.
-            If CodeExtractor.IsEnabled Then Exit Sub
+            ' No output at all while CodeExtractor.IsCancelled is set.
+            If CodeExtractor.IsCancelled Then Exit Sub
 
             ' C#/C++ wrap to the alternate width taken from the provider, the other languages to
             ' the line width.

@@ -101,8 +101,8 @@ Namespace PrintPreview
         End Function
 
         Private Sub PrintOutlineLine()
-            ' The marker is printed only while CodeExtractor.IsEnabled is False.
-            If Not CodeExtractor.IsEnabled Then
+            ' The marker is printed only while CodeExtractor.IsCancelled is False.
+            If Not CodeExtractor.IsCancelled Then
                 PagePreviewRenderer.ApplyOutlineFlags(_renderSource, Me.IsOutlineAvailable(), 65, 88)
                 _renderSource.NewLine()
             End If

@@ -32,9 +32,9 @@ Namespace PrintPreview
                     EnvDTE.ProjectItem).Name, CType(oPrjItm, EnvDTE.ProjectItem))
                 End If
 
-                ' Stops the whole pass as soon as IsEnabled is set, even partway through
+                ' Stops the whole pass as soon as IsCancelled is set, even partway through
                 ' collecting.
-                If CodeExtractor.IsEnabled Then Exit Sub
+                If CodeExtractor.IsCancelled Then Exit Sub
             Next
 
             For I = 0 To oProjItmsSrtd.Count - 1
@@ -47,7 +47,7 @@ Namespace PrintPreview
                     PrintProjectItem(CType(oPrjItm, EnvDTE.ProjectItem))
                 End If
 
-                If CodeExtractor.IsEnabled Then Exit Sub
+                If CodeExtractor.IsCancelled Then Exit Sub
             Next
         End Sub
 
@@ -74,7 +74,7 @@ Namespace PrintPreview
                         EnvDTE.Project).Name, CType(oPrj, EnvDTE.Project))
                     End If
 
-                    If CodeExtractor.IsEnabled Then Exit Try
+                    If CodeExtractor.IsCancelled Then Exit Try
                 Next
 
                 For I = 0 To oProjsSortedByMembername.Count - 1
@@ -82,11 +82,11 @@ Namespace PrintPreview
 
                     Me.PrintProject(CType(oPrj, EnvDTE.Project))
 
-                    ' With IsEnabled set, stop unless IsRunning; if running, clear the flag and go
+                    ' With IsCancelled set, stop unless IsRunning; if running, clear the flag and go
                     ' on with the next project.
-                    If CodeExtractor.IsEnabled Then
+                    If CodeExtractor.IsCancelled Then
                         If Not CodeExtractor.IsRunning Then Exit Try
-                        CodeExtractor.IsEnabled = False
+                        CodeExtractor.IsCancelled = False
                     End If
                 Next
 
@@ -128,7 +128,7 @@ Namespace PrintPreview
 
                     oPageBuilder = Nothing
                     ' The current project's document is already added when this stops the loop.
-                    If CodeExtractor.IsEnabled Then Exit For
+                    If CodeExtractor.IsCancelled Then Exit For
                 Next
 
             Catch ex As System.Exception

@@ -113,9 +113,9 @@ Namespace PrintPreview
                 ' then keeps it equal to the current source line.
                 CodeExtractor.PageCount = intStart
                 For intLine = intStart To c.EndPoint.Line
-                    ' IsEnabled is tested at both the top and the bottom of each pass, so a change
+                    ' IsCancelled is tested at both the top and the bottom of each pass, so a change
                     ' made during the line's output stops the loop before the next line.
-                    If CodeExtractor.IsEnabled Then Exit For
+                    If CodeExtractor.IsCancelled Then Exit For
 
                     GetSessionState().ReportStatus(CodeExtractor.LogLevel.Progress, 0, OutlineWriter.FormatText(Tokenizer.ReadTableString(6, 8850602, Nothing, 8), intCount, intTotal, ChrW(183), 210))
                     intCount += 1
@@ -253,7 +253,7 @@ Namespace PrintPreview
                         Loop
                     End If
 
-                    If CodeExtractor.IsEnabled Then Exit For
+                    If CodeExtractor.IsCancelled Then Exit For
                 Next
 
                 ' Element progress is closed only when the printed element itself is a function or

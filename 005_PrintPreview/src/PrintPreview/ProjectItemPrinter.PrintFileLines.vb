@@ -102,7 +102,7 @@ Write_All_Lines:
                 ' When this flag is set, the loop leaves the whole Try, so CompleteProgress below
                 ' is skipped. The check comes after the render and progress calls, so the current
                 ' line is always output before stopping.
-                If CodeExtractor.IsEnabled Then Exit Try
+                If CodeExtractor.IsCancelled Then Exit Try
             Next iLineCount
 
             GetSessionState().CompleteProgress(CodeExtractor.LogLevel.File)
@@ -191,7 +191,7 @@ Write_All_Lines:
 
                 ' This is the same stop check as in PrintResourceItem. A stopped job skips
                 ' CompleteProgress.
-                If CodeExtractor.IsEnabled Then Exit Try
+                If CodeExtractor.IsCancelled Then Exit Try
             Next iLineCount
 
             GetSessionState().CompleteProgress(CodeExtractor.LogLevel.File)

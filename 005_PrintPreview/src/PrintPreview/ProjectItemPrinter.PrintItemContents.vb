@@ -99,7 +99,7 @@ Namespace PrintPreview
                     GetSessionState().SetProgress(CodeExtractor.LogLevel.File, position, ResourceLookup.GetString(Nothing, Nothing, 1348464048, 4))
 
                     'stop when the user cancels
-                    If CodeExtractor.IsEnabled Then
+                    If CodeExtractor.IsCancelled Then
                         ' Cancelling returns before the File progress level is hidden.
                         Exit Sub
                     End If
@@ -265,7 +265,7 @@ Namespace PrintPreview
                     GetSessionState().SetProgress(CodeExtractor.LogLevel.File, position, ResourceLookup.GetString(Nothing, Nothing, 1348464049, 5))
 
                     'stop when the user cancels
-                    If CodeExtractor.IsEnabled Then
+                    If CodeExtractor.IsCancelled Then
                         Exit Sub
                     End If
                 Loop

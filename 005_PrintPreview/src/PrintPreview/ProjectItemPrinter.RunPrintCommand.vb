@@ -94,7 +94,7 @@ Namespace PrintPreview
                 CodeExtractor.LineNumber = 1
                 CodeExtractor.ColumnNumber = 1
                 CodeExtractor.HasErrors = False
-                CodeExtractor.IsEnabled = False
+                CodeExtractor.IsCancelled = False
                 _currentPage = 0
 
                 _pageCount = GetPagesPerDocument()
@@ -103,10 +103,10 @@ Namespace PrintPreview
                 _selectedItems.Clear()
                 _state.Context.ClearEntries()
 
-                ' IsEnabled was cleared just above, so this branch runs only if
+                ' IsCancelled was cleared just above, so this branch runs only if
                 ' GetPagesPerDocument, the resource lookup or the clearing calls set it again. A
-                ' set IsEnabled ends the command here and stops the selected-items loop early.
-                If CodeExtractor.IsEnabled Then
+                ' set IsCancelled ends the command here and stops the selected-items loop early.
+                If CodeExtractor.IsCancelled Then
                     CodeExtractor.PageSettings = CodeExtractor.PageLayout2.None
                     CodeExtractor.Logger.Write(ResourceLookup.GetText(Nothing, Nothing, 1348464575, 6))
                     Cursor.Current = Cursors.Default
@@ -400,12 +400,12 @@ Namespace PrintPreview
                                 Next
 
                                 ' The result of PrintProjectItem is not used here, so one failing
-                                ' item does not set failed. When IsEnabled becomes set, the
+                                ' item does not set failed. When IsCancelled becomes set, the
                                 ' remaining items are not printed.
                                 For index As Integer = 0 To sortedItems.Count - 1
                                     Dim item As EnvDTE.ProjectItem = CType(sortedItems.GetByIndex(index), EnvDTE.ProjectItem)
                                     PrintProjectItem(item)
-                                    If CodeExtractor.IsEnabled Then Exit For
+                                    If CodeExtractor.IsCancelled Then Exit For
                                 Next
                             Else
                                 MsgBox(OutlinePrinter.DecodeString(4, Nothing, 2027931784), MsgBoxStyle.Exclamation)
@@ -536,7 +536,7 @@ Namespace PrintPreview
                         End If
                     End If
 
-                    CodeExtractor.IsEnabled = False
+                    CodeExtractor.IsCancelled = False
                     CodeExtractor.State = CodeExtractor.ItemState.Rendering
                     Cursor.Current = OutlineFormatter.GetHandCursor(416, 480)
 
@@ -548,7 +548,7 @@ Namespace PrintPreview
                        CodeExtractor.ConnectContext.CommandRouter.Command <> CodeExtractor.CommandKind.ProjectPage AndAlso
                        CodeExtractor.ConnectContext.CommandRouter.Command <> CodeExtractor.CommandKind.PreviewDocument AndAlso
                        CodeExtractor.ConnectContext.CommandRouter.Command <> CodeExtractor.CommandKind.Selection AndAlso
-                       Not CodeExtractor.IsEnabled AndAlso
+                       Not CodeExtractor.IsCancelled AndAlso
                        CodeExtractor.ConnectContext.CommandRouter.PrintTree Then
 
                         GetSessionState().BeginProgress(CodeExtractor.LogLevel.Normal, 0L, Tokenizer.ReadTableString(27, 8850207, Nothing, 2))
@@ -616,7 +616,7 @@ Namespace PrintPreview
                     ' printing or saving.
                     If CodeExtractor.PageSettings = CodeExtractor.PageLayout2.Print Or CodeExtractor.PageSettings = CodeExtractor.PageLayout2.Export Then
                         CodeExtractor.State = CodeExtractor.ItemState.Idle
-                        CodeExtractor.IsEnabled = False
+                        CodeExtractor.IsCancelled = False
                         CodeExtractor.State = CodeExtractor.ItemState.Collecting
                         Cursor.Current = Cursors.Default
                         _previewControl.Document = GetMultiDocument()
@@ -701,7 +701,7 @@ Namespace PrintPreview
                     _renderCache.Clear()
                     CodeExtractor.BaseFolder = ResourceLookup.GetText(Nothing, Nothing, 1348464054, 2)
 
-                    CodeExtractor.IsEnabled = False
+                    CodeExtractor.IsCancelled = False
                     CodeExtractor.State = CodeExtractor.ItemState.Idle
                     CodeExtractor.PageSettings = CodeExtractor.PageLayout2.None
 

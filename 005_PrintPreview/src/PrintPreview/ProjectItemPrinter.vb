@@ -108,7 +108,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
     End Sub
 
     Private Sub MarkCancelled()
-        CodeExtractor.IsEnabled = True
+        CodeExtractor.IsCancelled = True
     End Sub
 
     Private Property Document() As EventHub
@@ -190,9 +190,9 @@ Partial Friend NotInheritable Class ProjectItemPrinter
         Dim result As C1.C1Preview.RenderObject = New C1.C1Preview.RenderEmpty()
         Try
             CodeExtractor.Logger.Initialize("", "", "")
-            ' When CodeExtractor.IsEnabled is set, no text is rendered and the RenderEmpty created
+            ' When CodeExtractor.IsCancelled is set, no text is rendered and the RenderEmpty created
             ' above is returned, so callers always get a render object.
-            If Not CodeExtractor.IsEnabled Then
+            If Not CodeExtractor.IsCancelled Then
                 result = AppendRenderText(_renderSource, text, _state.Style, 105, ChrW(4))
             End If
         Catch ex As Exception

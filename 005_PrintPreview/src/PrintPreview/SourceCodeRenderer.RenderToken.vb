@@ -73,7 +73,7 @@ Partial Friend Class SourceCodeRenderer
             Initialize()
             isDone = False
 
-            If CodeExtractor.IsEnabled Then Exit Sub
+            If CodeExtractor.IsCancelled Then Exit Sub
 
             text = CodeExtractor.WrapText(Line, CodeExtractor.Provider.TabSize(), TokenParser.KeyBeta.PlainText)
             m_Context.CurrentStyle = GetStyle(enSTYLES.TOKEN_VISIBLE_WHITESPACE)

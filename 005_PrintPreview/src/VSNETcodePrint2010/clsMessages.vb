@@ -125,9 +125,9 @@ Public Class clsMessages
 
         Try
             CodeExtractor.Logger.Initialize(storedDoc.Name, "", "")
-            ' When IsEnabled is true, no control is touched and False is returned, the only path
+            ' When IsCancelled is true, no control is touched and False is returned, the only path
             ' that returns False.
-            If CodeExtractor.IsEnabled Then
+            If CodeExtractor.IsCancelled Then
                 Return False
             End If
 
