@@ -191,7 +191,7 @@ Friend NotInheritable Class MainForm
 #End Region
 #End Region
 
-    Private Sub TreeView1_AfterCheck_1(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles NodeTree.AfterCheck
+    Private Sub NodeTree_AfterCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles NodeTree.AfterCheck
         Static busy As Boolean
         Dim errorText As String = ""
         Dim checkedNode As TreeNode
@@ -215,11 +215,11 @@ Friend NotInheritable Class MainForm
     End Sub
 
     ''' <summary>
-    ''' This also handles AfterCheck, so it runs alongside TreeView1_AfterCheck_1 for every check
+    ''' This also handles AfterCheck, so it runs alongside NodeTree_AfterCheck for every check
     ''' change. For a change made by the user, it pushes the node's state to its children and then
     ''' puts the node's own state back.
     ''' </summary>
-    Public Sub OnBeforeCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles NodeTree.AfterCheck
+    Public Sub ApplyCheckToChildNodes(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles NodeTree.AfterCheck
         Dim errorText As String = ""
         Dim wasChecked As Boolean
 
