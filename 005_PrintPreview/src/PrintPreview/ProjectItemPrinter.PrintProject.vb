@@ -66,8 +66,8 @@ Partial Friend NotInheritable Class ProjectItemPrinter
 
                             ' Both tables are emptied before refilling so entries from a
                             ' previously printed project don't carry over.
-                            _pageHandles.Clear()
-                            _imageCache.Clear()
+                            _existingFiles.Clear()
+                            _missingFiles.Clear()
 
                             If File.Exists(str1) Then
                                 Dim testreader As New StreamReader(str1)
@@ -97,16 +97,16 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                                         ' If the extracted name is already a rooted path,
                                         ' Path.Combine returns it unchanged.
                                         fname = Path.Combine(proj_file_var, fname)
-                                        ' Files that exist on disk go to _pageHandles and missing
-                                        ' ones to _imageCache, both keyed by full path. A file
+                                        ' Files that exist on disk go to _existingFiles and missing
+                                        ' ones to _missingFiles, both keyed by full path. A file
                                         ' listed twice keeps a single entry and the remaining
                                         ' lines are still read.
                                         If File.Exists(fname) Then
                                             CodeExtractor.Logger.Write("" & fname & "")
-                                            _pageHandles(fname) = fname
+                                            _existingFiles(fname) = fname
                                         Else
                                             CodeExtractor.Logger.Write("" & fname & "")
-                                            _imageCache(fname) = fname
+                                            _missingFiles(fname) = fname
                                         End If
                                     Next cntr
                                 End If

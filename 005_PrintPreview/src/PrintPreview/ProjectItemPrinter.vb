@@ -20,8 +20,8 @@ Partial Friend NotInheritable Class ProjectItemPrinter
     Private _outlineIndex As New SortedList
 
     Private _previewControl As S1PrintPreviewControl.S1PrintPreviewControl        'the preview control
-    Private _pageHandles As New Hashtable
-    Private _imageCache As New Hashtable
+    Private _existingFiles As New Hashtable
+    Private _missingFiles As New Hashtable
     Private WithEvents DocumentSource As PreviewForm
 
     Private WithEvents SessionState As ResourceLookup
