@@ -54,7 +54,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
 
         ' This guard makes a call that arrives while a build is running return at once. The flag
         ' is cleared in Finally, so an exception inside the Try does not leave it set.
-        If isDirty Then Exit Sub
+        If isBuildingPreview Then Exit Sub
 
         ' CType to PaperSizeItem throws InvalidCastException for any other non-Nothing item type.
         ' This line runs before the Try, so such an error reaches the caller instead of ShowError.
@@ -70,7 +70,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
             language = CType(PreviewForm.ParseInteger(Of String)(CType(selected, PaperSizeItem).GetText(), ChrW(490), 423), TokenParser.KeyBeta)
         End If
 
-        isDirty = True
+        isBuildingPreview = True
         Try
             multiDocument = New S1PrintPreviewControl.S1MultiDocument
             printer = New ProjectItemPrinter
@@ -564,10 +564,10 @@ Partial Friend NotInheritable Class PrintOptionsForm
         Finally
             ' This runs on success and on error, so the guard flag never stays set after the Try.
             ' The assignment after End Try repeats it.
-            isDirty = False
+            isBuildingPreview = False
         End Try
 
-        isDirty = False
+        isBuildingPreview = False
     End Sub
 
 

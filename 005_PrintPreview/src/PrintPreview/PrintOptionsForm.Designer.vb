@@ -73,7 +73,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
     Private pendingJobs As Microsoft.VisualBasic.Collection = New Microsoft.VisualBasic.Collection
     Private completedJobs As Microsoft.VisualBasic.Collection = New Microsoft.VisualBasic.Collection
     Private isLoaded As Boolean = False
-    Private isDirty As Boolean
+    Private isBuildingPreview As Boolean
     Private _settings As TraceLogger2.OptionsControls = New TraceLogger2.OptionsControls
 
     ' Controls the form's parts use that no other part declares.

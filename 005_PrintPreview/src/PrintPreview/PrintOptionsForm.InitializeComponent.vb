@@ -11,7 +11,7 @@ Partial Friend NotInheritable Class PrintOptionsForm
         Try
             CodeExtractor.Logger.Write("", "", "")
             CodeExtractor.IsUpdatingControls = True
-            isDirty = False
+            isBuildingPreview = False
             Height = Height + 5
             Height = Height - 5
             Text = CodeExtractor.OutputFolder
