@@ -236,7 +236,7 @@ Namespace PrintPreview
         ''' <summary>
         ''' In the counting pass it only stores counts. In the other pass it adds one row per
         ''' handled node, with folders, projects and the solution showing the total of the nodes
-        ''' below them. Each call that completes leaves level one lower than it came in.
+        ''' below them. Every call, a skipped or failed one too, leaves level one lower than it came in.
         ''' </summary>
         Private Sub WriteNode(ByRef tree As CheckableTreeView, ByVal n As TreeNode, ByVal isChecked As Boolean, _
             ByRef level As Integer, ByVal countPass As Boolean)
@@ -353,10 +353,11 @@ Namespace PrintPreview
                     level += 1
                     WriteNode(tree, obj, isChecked, level, countPass)
                 Next
-                level -= 1
 
             Catch ex As Exception
                 CodeExtractor.ShowError(ex, sProc)
+            Finally
+                level -= 1
             End Try
 
         End Sub
