@@ -50,10 +50,10 @@ Namespace PrintPreview
             available = AvailableWidth - 720
             colWidth = CLng(m_Context.Area.MeasureText("", m_Table.Style))
             ' Integer division, so MeasureText must give a nonzero width. For example, 8640
-            ' available and 360 per column gives 24, with 0 left over.
+            ' available and 360 per column gives colCount 23 (24 columns), with 0 left over.
             ' The measured text is blank here, so its width can be 0: then there are no indent columns.
-            colCount = If(colWidth = 0, 0, CInt(available \ colWidth))
-            rest = CInt(available - colWidth * colCount)
+            colCount = If(colWidth = 0, 0, CInt(available \ colWidth) - 1)
+            rest = CInt(available - colWidth * (colCount + 1))
             m_Table.ColumnSizingMode = TableSizingModeEnum.Auto
             ' The loop runs to colCount inclusive, so there are colCount + 1 indent columns. After
             ' Next, i is colCount + 1, which is the index of the leftover column.
