@@ -15,14 +15,6 @@ Partial Friend NotInheritable Class PrintOptionsForm
             ' unit-name matches, and the other string comparisons in this file, case-insensitive.
             Select Case CodeExtractor.Provider.Watermark.Margins.UnitName
                 Case TokenParser.DecodeCachedString(6, 667824341, Nothing)
-                    ' Maximum is lowered before converting. NumericUpDown clamps a current value
-                    ' above the new maximum, so a 12 cm margin becomes 5 before scaling and ends
-                    ' at about 1.97 in.
-                    TopMarginUpDown.Maximum = 5
-                    BottomMarginUpDown.Maximum = 5
-                    LeftMarginUpDown.Maximum = 5
-                    RightMarginUpDown.Maximum = 5
-
                     Try
                         ' Centimetres to inches: 2.54 cm × 0.394 ≈ 1.0 in. If the assignment
                         ' throws, the value is left as it was.
@@ -45,6 +37,14 @@ Partial Friend NotInheritable Class PrintOptionsForm
                     Catch ex As Exception
                         RightMarginUpDown.Value = RightMarginUpDown.Value
                     End Try
+
+                    ' Maximum is lowered after converting. NumericUpDown clamps a current value
+                    ' above the new maximum, so lowering it first would turn a 12 cm margin into 5
+                    ' before scaling.
+                    TopMarginUpDown.Maximum = 5
+                    BottomMarginUpDown.Maximum = 5
+                    LeftMarginUpDown.Maximum = 5
+                    RightMarginUpDown.Maximum = 5
 
                 Case OutlinePrinter.DecodeString(7, Nothing, 2027929753)
                     ' 12.7 is the 5 in ceiling × 2.54. Raising it before scaling lets a 5 in
