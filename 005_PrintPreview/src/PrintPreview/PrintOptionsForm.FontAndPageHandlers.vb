@@ -11,13 +11,13 @@ Namespace PrintPreview
             With CodeExtractor.Provider.Watermark.Margins
                 ' An out-of-range margin is replaced with a default that depends on the units, not
                 ' clamped to the nearest limit.
-                If .TopMargin < TopMarginInput.Value Or .TopMargin > TopMarginInput.Maximum Then
+                If .TopMargin < TopMarginInput.Minimum Or .TopMargin > TopMarginInput.Maximum Then
                     .TopMargin = CDec(IIf(.UnitName = "", 2, 0.5))
                 End If
-                If .LeftMargin < LeftMarginInput.Value Or .LeftMargin > LeftMarginInput.Maximum Then
+                If .LeftMargin < LeftMarginInput.Minimum Or .LeftMargin > LeftMarginInput.Maximum Then
                     .LeftMargin = CDec(IIf(.UnitName = "", 2, 0.5))
                 End If
-                If .RightMargin < RightMarginInput.Value Or .RightMargin > RightMarginInput.Maximum Then
+                If .RightMargin < RightMarginInput.Minimum Or .RightMargin > RightMarginInput.Maximum Then
                     .RightMargin = CDec(IIf(.UnitName = "", 2, 0.5))
                 End If
                 If .BottomMargin < BottomMarginInput.Minimum Or .BottomMargin > BottomMarginInput.Maximum Then
