@@ -27,6 +27,7 @@ Namespace PrintPreview
         End Sub
 
         Private Sub OnFontSelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            Dim procName As String = ""
             ' IsUpdatingControls acts as a reentrancy guard. Handlers set it while they change
             ' controls or rebuild the preview, so change events raised by that work return here
             ' without doing anything.
@@ -36,21 +37,26 @@ Namespace PrintPreview
                 ' and the preview is regenerated.
                 Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
                 Me.Enabled = False
-                ' When editor fonts are not used, the font and color settings are imported and
-                ' saved before the preview is rebuilt.
-                If Not GetLineNumberCheck.Checked Then
-                    CodeExtractor.Provider.ImportFontsAndColors()
-                    CodeExtractor.Provider.WriteSettings()
-                End If
-                Dim o As Object = CType(GetStyleList.Items(0), PaperSizeItem)
-                ' The preview is regenerated only when exactly one style is selected. With none or
-                ' several selected, it is left unchanged.
-                If GetStyleList.SelectedItems.Count = 1 Then
-                    o = CType(GetStyleList.SelectedItem, PaperSizeItem)
-                    ApplyPrintState(CType(o, PaperSizeItem).GetText(), True)
-                End If
-                Me.Enabled = True
-                Me.Cursor = System.Windows.Forms.Cursors.Default
+                Try
+                    ' When editor fonts are not used, the font and color settings are imported and
+                    ' saved before the preview is rebuilt.
+                    If Not GetLineNumberCheck.Checked Then
+                        CodeExtractor.Provider.ImportFontsAndColors()
+                        CodeExtractor.Provider.WriteSettings()
+                    End If
+                    Dim o As Object = CType(GetStyleList.Items(0), PaperSizeItem)
+                    ' The preview is regenerated only when exactly one style is selected. With none or
+                    ' several selected, it is left unchanged.
+                    If GetStyleList.SelectedItems.Count = 1 Then
+                        o = CType(GetStyleList.SelectedItem, PaperSizeItem)
+                        ApplyPrintState(CType(o, PaperSizeItem).GetText(), True)
+                    End If
+                Catch ex As Exception
+                    CodeExtractor.ShowError(ex, procName)
+                Finally
+                    Me.Enabled = True
+                    Me.Cursor = System.Windows.Forms.Cursors.Default
+                End Try
             End If
         End Sub
 
