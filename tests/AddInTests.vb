@@ -20,6 +20,8 @@ Public Class AddInTests
             Dim addIn = Registered().Single()
             Assert.Equal("VSNETcodePrint2010.Connect", addIn.ProgID)
             Assert.True(addIn.LoadAtStartup)
+            ' A copy for each version, each in its own folder.
+            Assert.Equal(3, {"VS2005AddinFilename", "VS2008AddinFilename", "VS2010AddinFilename"}.Select(Function(k) state(k)).Distinct().Count())
         Finally
             installer.Uninstall(state)
         End Try

@@ -24,7 +24,7 @@ Public Class AddInModel
     ''' </summary>
     Public Shared Function Folders() As String()
         Dim common = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-        Return {IO.Path.Combine(common, "VSNETcodePrint", "VSNETcodePrint2005", "VSNETcodePrint2005"), IO.Path.Combine(common, "clsCustomInstallAction")}
+        Return {"2005", "2008", "2010"}.Select(Function(v) IO.Path.Combine(common, "VSNETcodePrint", "VSNETcodePrint" & v, "VSNETcodePrint" & v)).ToArray()
     End Function
 
     ''' <summary>

@@ -177,10 +177,10 @@ Namespace VSNETcodePrint2010
                 "VSNETcodePrint\VSNETcodePrint2005\VSNETcodePrint2005")
             strVS2008ApplicationDataPath = IO.Path.Combine( _
                 System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), _
-                COMPONENT_NAME)
+                "VSNETcodePrint\VSNETcodePrint2008\VSNETcodePrint2008")
             strVS2010ApplicationDataPath = IO.Path.Combine( _
                 System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), _
-                COMPONENT_NAME)
+                "VSNETcodePrint\VSNETcodePrint2010\VSNETcodePrint2010")
 
             '   Get add-in file location
             strVS2005AddinAssemblyLocation = IO.Path.Combine( _
