@@ -206,7 +206,7 @@ Namespace PrintPreview
                 If Not isFlushing Then
                     trimmed = MainForm2.TrimText(Of String)(line, "Ú"c, 245)
                     ' Once buffering has started, every following line is buffered until the
-                    ' re-parse reports the formatter as no longer busy.
+                    ' re-parse of the buffered block leaves no comment open.
                     If state.IsEnabled OrElse TraceLogger2.MatchText(Of String, String)(trimmed, SourceCodeRenderer.LookupString(1345251928, 0L, 3), 505, 405) Then
                         ' The odd slots hold decoded text placed between the values. FlushEntries
                         ' and the loop below split on one of them to get page, element, kind and
@@ -232,7 +232,7 @@ Namespace PrintPreview
                         position = 0
                         Dim parser As New OutlineWriter2
                         parser.WriteEntry(kind, chars, position, items, inComment, inString, element, forceNew, state.OutlineNode, VSNETcodePrint2010.ColorEventArgs.GetIndentLevel(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, 96, 107), OutlineWriter2.GetIndentSize(Of S1PrintPreviewControl.S1RenderSourceCode)(state.SourceCode, "y"c, 13))
-                        state.IsEnabled = formatter.IsActive()
+                        state.IsEnabled = parser.IsActive()
                         Return
                     ElseIf TraceLogger2.MatchText(Of String, String)(trimmed, SourceCodeRenderer.LookupString(1345251393, 7L, 5), 401, 509) Then
                         Dim parts(6) As String
