@@ -285,10 +285,9 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                         End If
 
                         For codesnippetline = 0 To codesnippetlines.Length - 1
-                            ' This is set to firstprocline + 1 on every pass, so all lines of the
-                            ' snippet carry the same value; firstprocline 10 gives 11 for each
-                            ' line.
-                            CodeExtractor.PageCount = firstprocline + 1
+                            ' Each line of the snippet carries its own number; firstprocline 10
+                            ' gives 11, 12 and so on.
+                            CodeExtractor.PageCount = firstprocline + 1 + codesnippetline
                             If CodeExtractor.IsTestProject(CodeExtractor.ActiveProject) Then
                                 codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.SelectionStart(), TokenParser.KeyBeta.None)
                                 _state.Owner.EmitRow(codeline, codCurrentProjectItem.Kind, codeline, documentnamehidden, True, False, False, False, False, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
