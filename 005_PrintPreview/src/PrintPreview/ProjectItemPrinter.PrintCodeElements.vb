@@ -193,6 +193,7 @@ Partial Friend NotInheritable Class ProjectItemPrinter
                         codeline = CodeExtractor.WrapText(codesnippetlines(codesnippetline), CodeExtractor.Provider.MaxLength(), TokenParser.KeyBeta.None) & OutlinePrinter.DecodeString(0, Nothing, 2027932064)
                         _state.Cache.RenderItem(TokenParser.KeyBeta.Setup, CodeExtractor.PageCount, codeline, codCurrentProjectItem.Kind, ResourceLookup.GetString(Nothing, Nothing, 1348464053, 1), documentnamehidden, filedate, False, False, True, _printCursor, CodeExtractor.Provider.Orientation.Enabled)
                     End If
+                    CodeExtractor.PageCount += 1
                 Next
 
                 ' The element body is printed after its leading lines, so they come first in the
