@@ -1,5 +1,5 @@
 ' Stand-in for ComponentOne's C1.C1Preview.Export and C1.C1Preview.Forms (see README): the
-' exporters write the laid-out pages of their document, PDF through PDFsharp, RTF as plain RTF.
+' exporters write the laid-out pages of their document, PDF through PDFsharp, RTF and HTML as plain text.
 Imports System.IO
 Imports System.Text
 Imports PdfSharp.Drawing
@@ -170,6 +170,27 @@ Namespace C1.C1Preview.Export
         End Function
     End Class
 
+    ''' <summary>Writes the pages' texts line by line as HTML, each run in its font and colour; a rule after each page.</summary>
+    Public Class HtmlExporter
+        Inherits PagesExporter
+
+        Friend Overrides Sub Export(ByVal fileName As String)
+            Dim html As New StringBuilder("<html><body>" & vbCrLf)
+            For Each p As Page In SelectedPages()
+                Dim lastY As Double = Double.NaN
+                html.Append("<p>")
+                For Each b As Box In p.Texts()
+                    If Not Double.IsNaN(lastY) AndAlso Math.Round(b.Y, 1) <> lastY Then html.Append("</p>" & vbCrLf & "<p>")
+                    lastY = Math.Round(b.Y, 1)
+                    html.AppendFormat("<span style=""font-family:'{0}';font-size:{1}pt;color:#{2:X6}{3}{4}"">{5}</span>", b.Font.Name, b.Font.SizeInPoints, b.Color.ToArgb() And &HFFFFFF, If(b.Font.Bold, ";font-weight:bold", ""), If(b.Font.Italic, ";font-style:italic", ""), Net.WebUtility.HtmlEncode(p.TextOf(b)))
+                Next
+                html.Append("</p><hr>" & vbCrLf)
+            Next
+            System.IO.File.WriteAllText(fileName, html.Append("</body></html>").ToString(), Encoding.UTF8)
+            Finish(fileName)
+        End Sub
+    End Class
+
     ''' <summary>Another exporter kind; only its type is used.</summary>
     Public Class C1dxExporter
     End Class
@@ -189,6 +210,7 @@ Namespace C1.C1Preview.Export
     Public NotInheritable Class ExportProviders
         Public Shared ReadOnly PdfExportProvider As New ExportProvider(Function() New PdfExporter())
         Public Shared ReadOnly RtfExportProvider As New ExportProvider(Function() New RtfExporter())
+        Public Shared ReadOnly HtmlExportProvider As New ExportProvider(Function() New HtmlExporter())
     End Class
 
 End Namespace

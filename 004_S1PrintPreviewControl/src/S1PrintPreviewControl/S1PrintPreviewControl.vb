@@ -123,7 +123,7 @@ Namespace S1PrintPreviewControl
                     Me.PrintPreviewTool2.PreviewPane.Cursor = Cursors.WaitCursor
 
                     ' FilterIndex is 1-based and follows the order of the entries in Filter: 1 is
-                    ' PDF, 2 is RTF.
+                    ' PDF, 2 is RTF, 3 is HTML.
                     Select Case saveFile.FilterIndex
                         Case 1
                             ' Creating PDF Exporter
@@ -187,6 +187,11 @@ Namespace S1PrintPreviewControl
                             rtfExporter = Nothing
                             'Process the Document
                             C1.C1Preview.Forms.ProgressForm.DoExport(_rtfExporter, saveFile.FileName)
+                        Case 3
+                            ' Creating HTML Exporter
+                            pagesExporter = CType(C1.C1Preview.Export.ExportProviders.HtmlExportProvider.NewExporter(), C1.C1Preview.Export.HtmlExporter)
+                            pagesExporter.Document = PrintPreviewTool2.Document
+                            C1.C1Preview.Forms.ProgressForm.DoExport(pagesExporter, saveFile.FileName)
                     End Select
 
                     ' The cursor is reset both here and in the Catch, so a failed export does not
