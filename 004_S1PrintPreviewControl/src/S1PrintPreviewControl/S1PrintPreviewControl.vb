@@ -200,6 +200,7 @@ Namespace S1PrintPreviewControl
                 End If
             Catch ex As Exception
                 Me.PrintPreviewTool2.PreviewPane.Cursor = Cursors.Default
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation)
             End Try
         End Sub
 
