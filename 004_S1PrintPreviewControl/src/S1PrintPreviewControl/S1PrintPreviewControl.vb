@@ -290,10 +290,12 @@ Namespace S1PrintPreviewControl
 
         <Description("Flushes the contents of the current line and generates the document.")> _
         Public Sub ShowDocument(ByVal doc As Object)
-            ' The handlers are added again on every call, so after n calls one click runs Print or
-            ' Save n times.
+            ' The handlers are removed before they are added, so however many calls one click runs
+            ' Print or Save once.
             PrintPreviewTool2.Document = doc
             _document = TryCast(doc, S1MultiDocument)
+            RemoveHandler PrintPreviewTool2.ToolBars.File.Print.Click, AddressOf Print_Clicked
+            RemoveHandler PrintPreviewTool2.ToolBars.File.Save.Click, AddressOf Save_Clicked
             AddHandler PrintPreviewTool2.ToolBars.File.Print.Click, AddressOf Print_Clicked
             AddHandler PrintPreviewTool2.ToolBars.File.Save.Click, AddressOf Save_Clicked
             PrintPreviewTool2.ToolBars.File.Print.Tag = Nothing
