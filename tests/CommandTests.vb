@@ -105,6 +105,13 @@ Public Class CommandTests
                 Assert.Equal(projects.Contains(project.Item1), lines.Any(Function(l) l.Contains(project.Item1)))
                 Assert.Equal(projects.Contains(project.Item1), cells.Contains(project.Item2))
             Next
+            ' Each page's contents: the solution in the first column, its project (shown by the start
+            ' of its name) in the next, whether or not the other project, left out, comes before it.
+            Dim contents = AddInSession.Documents().SelectMany(Function(d) Tables(d.Body.Children)).Where(Function(t) t.Rows.Count > 1 AndAlso t.Cells(1, 0).Text.EndsWith(".sln")).ToList()
+            Assert.Equal(projects.Length, contents.Count)
+            For Each t In contents
+                Assert.Contains(Enumerable.Range(0, t.Rows.Count), Function(r) t.Cells(r, 1).Text.Length > 1 AndAlso projects.Any(Function(p) p.StartsWith(t.Cells(r, 1).Text)))
+            Next
         End Using
     End Sub
 
@@ -114,6 +121,10 @@ Public Class CommandTests
         Return tables.SelectMany(Function(t) From r In Enumerable.Range(0, t.Rows.Count) From c In Enumerable.Range(0, t.Cols.Count) Select t.Cells(r, c).RenderObject).
             OfType(Of C1.C1Preview.RenderTextBase)().Select(Function(t) t.Text).
             Concat(children.OfType(Of C1.C1Preview.RenderArea)().SelectMany(Function(a) CellTexts(a.Children)))
+    End Function
+
+    Private Shared Function Tables(ByVal children As IEnumerable(Of C1.C1Preview.RenderObject)) As IEnumerable(Of C1.C1Preview.RenderTable)
+        Return children.OfType(Of C1.C1Preview.RenderTable)().Concat(children.OfType(Of C1.C1Preview.RenderArea)().SelectMany(Function(a) Tables(a.Children)))
     End Function
 
     ''' <summary>Opens the tree window, toggles nodes with the space bar as the user does, then clicks preview.</summary>

@@ -118,4 +118,55 @@ Public Class PrintPreviewControlTests
         End Using
         Assert.Equal({"MessageBoxForm", "DialogForm"}, shown.Select(Function(f) f.GetType().Name))
     End Sub
+
+    ''' <summary>A control whose document was shown twice, as a preview that is built again shows it.</summary>
+    Private Shared Function ShownTwice() As S1PrintPreviewControl.S1PrintPreviewControl
+        Dim doc As New S1PrintDocument(Fonts(True))
+        doc.Body.Children.Add(New RenderText("text"))
+        Dim multi As New S1MultiDocument()
+        multi.AddDocument(doc)
+        Dim control As New S1PrintPreviewControl.S1PrintPreviewControl()
+        control.ShowDocument(multi)
+        control.ShowDocument(multi)
+        Return control
+    End Function
+
+    <Fact>
+    Public Sub PrintButtonOfADocumentShownTwiceAsksOnce()
+        Dim control = ShownTwice()
+        Dim shown As New List(Of Windows.Forms.Form)
+        Using answer As New Windows.Forms.Timer() With {.Interval = 100, .Enabled = True}
+            AddHandler answer.Tick, Sub()
+                                        For Each dialog In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(f) f.Modal AndAlso Not shown.Contains(f)).ToList()
+                                            shown.Add(dialog)
+                                            dialog.DialogResult = Windows.Forms.DialogResult.No
+                                        Next
+                                    End Sub
+            control.Controls.OfType(Of C1.Win.C1Preview.C1PrintPreviewControl)().Single().ToolBars.File.Print.PerformClick()
+        End Using
+        Assert.Single(shown)
+    End Sub
+
+    <Fact>
+    Public Sub SaveButtonWritesTheHtmlChosenInTheSaveDialog()
+        Dim control = ShownTwice()
+        Dim target = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".htm")
+        ' The user picks the third type, HTML, types the file's name and clicks Save.
+        Using answer As New Windows.Forms.Timer() With {.Interval = 100, .Enabled = True}
+            AddHandler answer.Tick, Sub()
+                                        For Each dialog In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(f) f.Modal).ToList()
+                                            Dim boxes = dialog.Controls.OfType(Of Windows.Forms.ComboBox)().ToList()
+                                            boxes.Single(Function(b) b.Text = "PDF").SelectedIndex = 2
+                                            boxes.Single(Function(b) b.Text = "").Text = target
+                                            dialog.Controls.OfType(Of Windows.Forms.Button)().Single(Function(b) b.Text = "Save").PerformClick()
+                                        Next
+                                    End Sub
+            control.Controls.OfType(Of C1.Win.C1Preview.C1PrintPreviewControl)().Single().ToolBars.File.Save.PerformClick()
+        End Using
+        Try
+            Assert.Contains(">text</span>", File.ReadAllText(target))
+        Finally
+            File.Delete(target)
+        End Try
+    End Sub
 End Class

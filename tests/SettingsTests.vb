@@ -24,6 +24,24 @@ Public Class SettingsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ResettingTheFontsWithNoStyleListedLeavesTheOptionsEnabled()
+        Using session As New AddInSession(("Sample.vb", {"Public Class Sample", "End Class"}))
+            Dim enabled As Boolean
+            session.InDialog = Sub(dialog)
+                                   If TypeOf dialog Is PrintPreview.PrintOptionsForm Then
+                                       Dim fonts = CType(dialog.Controls.Find("FontTab", True).Single(), System.Windows.Forms.TabPage)
+                                       CType(fonts.Parent, System.Windows.Forms.TabControl).SelectedTab = fonts
+                                       CType(dialog.Controls.Find("StyleList", True).Single(), System.Windows.Forms.ListBox).Items.Clear()
+                                       CType(dialog.Controls.Find("ResetButton", True).Single(), System.Windows.Forms.Button).PerformClick()
+                                       enabled = dialog.Enabled
+                                   End If
+                               End Sub
+            Assert.True(session.Run("s2027933473"))
+            Assert.True(enabled)
+        End Using
+    End Sub
+
     ''' <summary>The options' tree window (its regions to print): unchecking one node as the user does.</summary>
     <Fact>
     Public Sub UncheckingANodeInTheRegionTreeLeavesItsSiblingsChecked()
