@@ -119,21 +119,22 @@ Public Class PrintPreviewControlTests
         Assert.Equal({"MessageBoxForm", "DialogForm"}, shown.Select(Function(f) f.GetType().Name))
     End Sub
 
-    ''' <summary>A control whose document was shown twice, as a preview that is built again shows it.</summary>
-    Private Shared Function ShownTwice() As S1PrintPreviewControl.S1PrintPreviewControl
+    ''' <summary>A control whose document was shown the given times, as a preview that is built again shows it.</summary>
+    Private Shared Function PreviewShown(ByVal times As Integer) As S1PrintPreviewControl.S1PrintPreviewControl
         Dim doc As New S1PrintDocument(Fonts(True))
         doc.Body.Children.Add(New RenderText("text"))
         Dim multi As New S1MultiDocument()
         multi.AddDocument(doc)
         Dim control As New S1PrintPreviewControl.S1PrintPreviewControl()
-        control.ShowDocument(multi)
-        control.ShowDocument(multi)
+        For i = 1 To times
+            control.ShowDocument(multi)
+        Next
         Return control
     End Function
 
     <Fact>
     Public Sub PrintButtonOfADocumentShownTwiceAsksOnce()
-        Dim control = ShownTwice()
+        Dim control = PreviewShown(2)
         Dim shown As New List(Of Windows.Forms.Form)
         Using answer As New Windows.Forms.Timer() With {.Interval = 100, .Enabled = True}
             AddHandler answer.Tick, Sub()
@@ -147,15 +148,22 @@ Public Class PrintPreviewControlTests
         Assert.Single(shown)
     End Sub
 
-    <Fact>
-    Public Sub SaveButtonWritesTheHtmlChosenInTheSaveDialog()
-        Dim control = ShownTwice()
-        Dim target = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".htm")
-        ' The user picks the third type, HTML, types the file's name and clicks Save.
+    ''' <summary>
+    ''' Saves as the user does: picks the third type, HTML, types the file's name and clicks Save;
+    ''' returns the dialogs that showed after the save dialog (a message box answered OK).
+    ''' </summary>
+    Private Shared Function SaveAsHtml(ByVal target As String) As List(Of Windows.Forms.Form)
+        Dim control = PreviewShown(1)
+        Dim shown As New List(Of Windows.Forms.Form)
         Using answer As New Windows.Forms.Timer() With {.Interval = 100, .Enabled = True}
             AddHandler answer.Tick, Sub()
                                         For Each dialog In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(f) f.Modal).ToList()
                                             Dim boxes = dialog.Controls.OfType(Of Windows.Forms.ComboBox)().ToList()
+                                            If boxes.Count = 0 Then
+                                                shown.Add(dialog)
+                                                dialog.DialogResult = Windows.Forms.DialogResult.OK
+                                                Continue For
+                                            End If
                                             boxes.Single(Function(b) b.Text = "PDF").SelectedIndex = 2
                                             boxes.Single(Function(b) b.Text = "").Text = target
                                             dialog.Controls.OfType(Of Windows.Forms.Button)().Single(Function(b) b.Text = "Save").PerformClick()
@@ -163,10 +171,23 @@ Public Class PrintPreviewControlTests
                                     End Sub
             control.Controls.OfType(Of C1.Win.C1Preview.C1PrintPreviewControl)().Single().ToolBars.File.Save.PerformClick()
         End Using
+        Return shown
+    End Function
+
+    <Fact>
+    Public Sub SaveButtonWritesTheHtmlChosenInTheSaveDialog()
+        Dim target = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".htm")
         Try
+            Assert.Empty(SaveAsHtml(target))
             Assert.Contains(">text</span>", File.ReadAllText(target))
         Finally
             File.Delete(target)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveButtonTellsOfAFileThatCannotBeWritten()
+        ' /proc takes no new files, whoever writes.
+        Assert.Equal("MessageBoxForm", SaveAsHtml("/proc/preview.htm").Single().GetType().Name)
     End Sub
 End Class
